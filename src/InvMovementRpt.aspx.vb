@@ -1,0 +1,56 @@
+Imports System.Data.SqlClient
+Imports System.Web.UI.WebControls
+Imports iControls
+Imports System.Web
+Imports System
+Imports BizCubeMain
+
+Public Class InvMovementRpt
+    Inherits System.Web.UI.Page
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'NOTE: The following placeholder declaration is required by the Web Form Designer.
+    'Do not delete or move it.
+    Private designerPlaceholderDeclaration As System.Object
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If Not IsPostBack Then
+            ddlLocation.ConnectionString = ConnStr
+            ddlLocation.Populate(True, "-- Select a location --", "")
+        End If
+    End Sub
+
+    Private Sub btnGenerate_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles btnGenerate.Click
+
+        Dim strParam As String = String.Empty
+        Dim jobid As Integer
+
+        If jobid > 0 Then
+            Dim print As String = FetchPrintJobHTML(jobid, False, 500, 500, strParam, "MyFile.pdf")
+            If Len(print) > 0 Then
+                fmPrintPDF.Attributes("Src") = print
+            Else
+                ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strParam) & "');</script>")
+            End If
+        Else
+            ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strParam) & "');</script>")
+        End If
+
+
+    End Sub
+
+End Class

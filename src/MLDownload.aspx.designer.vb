@@ -1,0 +1,15 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class MLDownload
+
+    '''<summary>
+    '''dgMovementMaster control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents dgMovementMaster As Global.System.Web.UI.WebControls.DataGrid
+End Class

@@ -1,0 +1,23 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class Search
+
+    '''<summary>
+    '''frmTop control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected frmTop As Global.System.Web.UI.HtmlControls.HtmlIframe
+
+    '''<summary>
+    '''frmBottom control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected frmBottom As Global.System.Web.UI.HtmlControls.HtmlIframe
+End Class
