@@ -232,7 +232,7 @@ Public Class BarcodeInput
                         Sql = "SELECT SUM(Qty) FROM tblINVMovementDetails WHERE MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " AND SKU = " & SQLQuotes(ExtSKU, DBType.DBStringN)
                         currentQty = NZDbl(ExecSQLScalar(Sql, 240, False, ""), 0)
                         'update
-                        If CreateUpdateMovementDetails2(hMoveID.Value, 0, ExtSKU, 1, True, True, 0, "Scanned by barcode", "", lblError.Text) > 0 Then
+                        If iInvMgmt2.CreateUpdateMovementDetails2(hMoveID.Value, 0, ExtSKU, 1, True, True, 0, "Scanned by barcode", "", lblError.Text) > 0 Then
                             Sql = "SELECT SUM(Qty) FROM tblINVMovementDetails WHERE MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " AND SKU = " & SQLQuotes(ExtSKU, DBType.DBStringN)
                             actualQty = NZDbl(ExecSQLScalar(Sql, 240, False, ""), 0)
                             lblItems.Text = "<span style='font-size:14px;'>" & IIf(Abs(currentQty) > 0, "Updated", "Added") & " <b>1</b> (SKU:" & ExtSKU & ")<br /> Quantity = " & Abs(currentQty) & " -> <b>" & Abs(actualQty) & "</b></span>"
@@ -245,7 +245,7 @@ Public Class BarcodeInput
                                 Sql = "SELECT SUM(Qty) FROM tblINVMovementDetails WHERE MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " AND SKU = " & SQLQuotes(ViewState("LastSKU"), DBType.DBStringN)
                                 currentQty = NZDbl(ExecSQLScalar(Sql, 240, False, ""), 0)
                                 'update
-                                If CreateUpdateMovementDetails2(hMoveID.Value, 0, ViewState("LastSKU"), NZStr(inputQty, ""), True, True, 0, "Scanned by barcode", "", lblError.Text) > 0 Then
+                                If iInvMgmt2.CreateUpdateMovementDetails2(hMoveID.Value, 0, ViewState("LastSKU"), NZStr(inputQty, ""), True, True, 0, "Scanned by barcode", "", lblError.Text) > 0 Then
                                     Sql = "SELECT SUM(Qty) FROM tblINVMovementDetails WHERE MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " AND SKU = " & SQLQuotes(ViewState("LastSKU"), DBType.DBStringN)
                                     actualQty = NZDbl(ExecSQLScalar(Sql, 240, False, ""), 0)
                                     lblItems.Text = "<span style='font-size:14px;'>" & IIf(Abs(currentQty) > 0, "Updated", "Added") & " <b>" & inputQty & "</b> (SKU:" & ViewState("LastSKU") & ")<br /> Quantity = " & Abs(currentQty) & " -> <b>" & Abs(actualQty) & "</b></span>"

@@ -61,7 +61,7 @@ Public Class DeleteDocument
     Private Sub DeleteDocAttach(ByVal lCurrRecID As Integer, ByVal sFileName As String, ByVal iType As Integer)
         Dim sError As String
 
-        If DeleteDocument(Request.QueryString("DocID"), sFileName, Me.lblError.Text) Then
+        If modDocument.DeleteDocument(Request.QueryString("DocID"), sFileName, Me.lblError.Text) Then
             LoadData()
             RefreshParent(Me.Page)
             RefreshHeader()

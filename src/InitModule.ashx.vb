@@ -8,7 +8,7 @@ Public Class InitModule
         Dim tErr As String = ""
         context.Response.ContentType = "text/plain"
         ' Plain-text reply, either "OK" or "Err:" followed by the message InitModule returned.
-        If Module1.InitModule(tErr) Then
+        If iInvMgmt.InitModule(tErr) Then
             context.Response.Write("OK")
         Else
             context.Response.Write("Err:" & tErr)

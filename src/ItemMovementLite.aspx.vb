@@ -231,7 +231,7 @@ ErrHandler:
         ' The master is created with status 'P'. It only counts in the daily summary after
         ' btnConfirm sets it to 'C'.
         If ViewState("MovementID") Is Nothing Then
-            MovementID = iInvMgmt.CreateMovementMasterAutoGenID(dteRecDate.Text, iddlLocation.SelectedValue, , , "P", , , , , iddlMoveCat.SelectedValue, , , , , iddlMoveType.SelectedValue, lblError.Text)
+            MovementID = iInvMgmt.CreateMovementMasterAutoGenID(dteRecDate.Text, iddlLocation.SelectedValue, "", MovementType.Outgoing, "P", , , , , iddlMoveCat.SelectedValue, , , , , iddlMoveType.SelectedValue, lblError.Text)
             ViewState("MovementID") = MovementID
         End If
 

@@ -10,7 +10,7 @@ Partial Public Class Search
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected frmTop As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected frmTop As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''frmBottom control.
@@ -19,5 +19,5 @@ Partial Public Class Search
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected frmBottom As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected frmBottom As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 End Class

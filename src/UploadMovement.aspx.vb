@@ -342,7 +342,7 @@ Public Class UploadMovement
                             End If
 
                         Case Else
-                            IF CreateUpdateMovementDetails2(MovementID, 0, NZStr(DR("SKU"), ""), NZStr(DR("Qty"), ""), True, True, 0, NZStr(DR("Remarks"), ""), "", lblError.Text) <= 0 Then
+                            IF iInvMgmt2.CreateUpdateMovementDetails2(MovementID, 0, NZStr(DR("SKU"), ""), NZStr(DR("Qty"), ""), True, True, 0, NZStr(DR("Remarks"), ""), "", lblError.Text) <= 0 Then
                                 StrLoad = "UPDATE tblINVTempMovementImport SET ImportRemarks = 'Insert Failed' WHERE RowNo = " & SQLQuotes(NZInt(DR("RowNo"), 0), DBType.DBNumeric)
                                 ExecSQLNonQuery(StrLoad, 240, False, "")
                             End If

@@ -76,7 +76,7 @@ ErrHandler:
         ModuleLog(strData, _DebugLevel)
     End Sub
 
-    Friend Function FileLog2(strData As String, LogIfUnderOrEqualDebugLvl As Integer) As Boolean
+    Friend Function FileLog2(strData As String, Optional LogIfUnderOrEqualDebugLvl As Integer = 0) As Boolean
         ' write all logging info to a file
         On Error Resume Next
         ' Writes only when the requested level is at or below DebugLevel, so level 0 is written
@@ -91,7 +91,7 @@ ErrHandler:
         End If
     End Function
 
-    Friend Function FileLog2(Provider As String, Method As String, strData As String, LogIfUnderOrEqualDebugLvl As Integer) As Boolean
+    Friend Function FileLog2(Provider As String, Method As String, strData As String, Optional LogIfUnderOrEqualDebugLvl As Integer = 0) As Boolean
         ' write all logging info to a file
         On Error Resume Next
         ' This follows the same level and file rules as the single-text overload. Provider and
