@@ -26,8 +26,8 @@ start() {
       >"$RUN/logs/mariadb.log" 2>&1 &
     wait_for "$SQL -e 'SELECT 1'" 60
   fi
-  if [ -z "$($SQL -N -e "SHOW DATABASES LIKE 'iinv'")" ]; then
-    $SQL -e "CREATE DATABASE iinv"
+  if [ "$($SQL -N -e "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema='iinv'")" = 0 ]; then
+    $SQL -e "CREATE DATABASE IF NOT EXISTS iinv"
     for f in schema data; do sed "s|@@RUNDIR@@|$RUN|g" "$ROOT/db/$f.sql" >"$RUN/tmp/$f.sql"; done
     mono "$ROOT/stubs/SqlServer/bin/SqlServerLoad.exe" "$CS" "$RUN/tmp/schema.sql" "$RUN/tmp/data.sql"
   fi
