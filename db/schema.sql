@@ -126,7 +126,7 @@ CREATE TABLE tblINVShortlist (
   LoginID int NOT NULL,
   SKU nvarchar(50) NOT NULL,
   SearchID int NOT NULL DEFAULT 0,
-  Qty int NULL
+  Qty int NULL DEFAULT 1
 )
 GO
 CREATE TABLE tblINVSalesList (

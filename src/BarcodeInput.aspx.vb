@@ -65,6 +65,7 @@ Public Class BarcodeInput
                     End If
 
                     lblMoveID.Text = hMoveID.Value
+                    litMoveIdRef.Text = hMoveIDRef.Value
                     div2.Visible = Len(hMoveIDRef.Value) > 0
                     lblMoveType.Text = Lookup(hType.Value)
                     lblMoveDate.Text = Format(CDate(MoveDate), "d MMM yyyy")
@@ -176,6 +177,11 @@ Public Class BarcodeInput
         txtBarcode.Text = ""
     End Sub
 
+    ' Enter or the button on an empty box does not raise TextChanged, so it is checked here.
+    Private Sub sbtnUpdate_Click(sender As Object, e As EventArgs) Handles sbtnUpdate.Click, btnImHidden.Click
+        If Len(Request.Form(txtBarcode.UniqueID)) = 0 Then AddSKU()
+    End Sub
+
     Private Sub AddSKU()
         If DataOk(lblError.Text) > 0 Then
             Exit Sub
@@ -266,7 +272,7 @@ Public Class BarcodeInput
     End Sub
 
     Protected Sub clbtnDelete2_Click(sender As Object, e As EventArgs) Handles clbtnDelete2.Click
-        RemoveScannedItem(lblMoveID.Text, NZStr(ViewState("PreviousSKU"), ""), litMoveIdRef.Text, lblError.Text)
+        RemoveScannedItem(lblMoveID.Text, NZStr(ViewState("LastSKU"), ""), litMoveIdRef.Text, lblError.Text)
     End Sub
 
     Private Sub RemoveScannedItem(ByVal MID As String, ByVal SKU As String, Optional ByVal RefMid As String = "", Optional ByRef StrError As String = "")

@@ -108,8 +108,8 @@ Public Class DownloadImage
     ''' "D:\img\..\x.jpg" becomes "D:\x.jpg" and is rejected.
     ''' </summary>
     Private Shared Function IsPathInFolder(ByVal baseDir As String, ByVal fullPath As String) As Boolean
-        ' Exactly one trailing backslash, so "D:\img2\a.jpg" does not match base "D:\img".
-        Dim tBase As String = IO.Path.GetFullPath(baseDir & "\").TrimEnd("\"c) & "\"
+        ' Exactly one trailing separator, so "D:\img2\a.jpg" does not match base "D:\img".
+        Dim tBase As String = IO.Path.GetFullPath(baseDir & "\").TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
         Return IO.Path.GetFullPath(fullPath).StartsWith(tBase, StringComparison.OrdinalIgnoreCase)
     End Function
 

@@ -43,6 +43,8 @@ err_cUpload:
         Dim srcImage As System.Drawing.Image = Nothing
         Dim desImage As System.Drawing.Image = Nothing
 
+        ' System.Drawing opens files natively, outside the host's backslash path mapping.
+        SourcePath = SourcePath.Replace("\"c, IO.Path.DirectorySeparatorChar) : DestinationPath = DestinationPath.Replace("\"c, IO.Path.DirectorySeparatorChar)
         srcImage = System.Drawing.Image.FromFile(SourcePath)
         Try
             If Not srcImage Is Nothing Then

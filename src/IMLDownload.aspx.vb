@@ -37,7 +37,7 @@ Public Class IMLDownload
             Dim htmlTextWriter As New System.Web.UI.HtmlTextWriter(stringWriter)
 
             dgItemMaster.RenderControl(htmlTextWriter)
-            HttpContext.Current.Response.AddHeader("Content-Length", CStr(Len(stringWriter.ToString())))
+            HttpContext.Current.Response.AddHeader("Content-Length", CStr(HttpContext.Current.Response.ContentEncoding.GetByteCount(stringWriter.ToString())))
             HttpContext.Current.Response.Write(stringWriter.ToString())
         End If
     End Sub

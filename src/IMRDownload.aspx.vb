@@ -48,7 +48,7 @@ Public Class IMRDownload
         Dim HtmlWrite As New HtmlTextWriter(StringWrite)
 
         rptInventory.RenderControl(HtmlWrite)
-        HttpContext.Current.Response.AddHeader("Content-Length", CStr(Len(StringWrite.ToString)))
+        HttpContext.Current.Response.AddHeader("Content-Length", CStr(HttpContext.Current.Response.ContentEncoding.GetByteCount(StringWrite.ToString)))
         HttpContext.Current.Response.Write(StringWrite.ToString)
 
     End Sub
@@ -106,7 +106,7 @@ Public Class IMRDownload
 
         SQL = ""
         If Len(CriteriaOGO) > 0 Then
-            SQL = "SELECT IM.SKU, IM.Description, UOM, 0 AS CURBAL, 0 AS CURBALV, 0 AS BAL, 0 AS BALV, 0 AS ICO, 0 AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, '' AS Err, 0 AS Reorder FROM tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & CriteriaSearch & CriteriaOGO & CriteriaDate & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU " & IIf(Len(SQLCriteria) > 0, " WHERE " & SQLCriteria, "") & " ORDER BY IM.SKU"
+            SQL = "SELECT IM.SKU, IM.Description, UOM, 0 AS CURBAL, 0 AS CURBALV, 0 AS BAL, 0 AS BALV, 0 AS ICO, 0 AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, '' AS Err, NULL AS RQty, 0 AS Reorder FROM tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & CriteriaSearch & CriteriaOGO & CriteriaDate & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU " & IIf(Len(SQLCriteria) > 0, " WHERE " & SQLCriteria, "") & " ORDER BY IM.SKU"
         Else
             SQL = "SELECT IM.SKU, IM.Description, UOM, CURBAL.CURBAL, CURBAL.CURBAL * LastCost AS CURBALV, BAL.BAL, BAL.BAL * LastCost AS BALV, ISNULL(ICO.ICO,0) AS ICO, ISNULL(ICO.ICO,0) * LastCost AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, CASE WHEN CURBAL.CURBAL < 0 THEN 'warning' ELSE '' END AS Err, " &
                 "CASE WHEN UOM = 'M' THEN ISNULL(ReorderQty,5) ELSE ReorderQty END AS RQty, " &

@@ -69,7 +69,7 @@ Public Class ItemMovementLite
 
         SQL = "SELECT im.SKU AS SKU, md.Line_No, md.ParentLineNo, md.ParentSKU, " & _
             "im.Description AS [Name], " & _
-            "il.Description AS Type im, " & _
+            "il.Description AS Type, " & _
             "md.Qty, " & _
             "im.UOM AS Size, " & _
             "'$' + CONVERT(NVARCHAR, (CONVERT(MONEY, im.LastCost)), 1) AS Cost, " & _
@@ -116,7 +116,7 @@ ErrHandler:
 
         SQL = "SELECT im.SKU, " & _
             "im.Description AS [Name], " & _
-            "il.Description AS [Type]im, " & _
+            "il.Description AS [Type], " & _
             "ISNULL(Incoming.Incoming, 0) AS IncomingQty, " & _
             "ISNULL(Incoming.Incoming * im.LastCost, 0) AS IncomingValue, " & _
             "ISNULL(Outgoing.Outgoing, 0) AS OutgoingQty, " & _
@@ -350,7 +350,7 @@ ErrHandler:
 
         SQL = "SELECT * FROM (SELECT im.SKU, " & _
             "im.Description AS [Name], " & _
-            "il.Description AS [Type]im, " & _
+            "il.Description AS [Type], " & _
             "ISNULL(Incoming.Incoming, 0) AS IncomingQty, " & _
             "ISNULL(Incoming.Incoming * im.LastCost, 0) AS IncomingValue, " & _
             "ISNULL(Outgoing.Outgoing, 0) AS OutgoingQty, " & _
@@ -527,7 +527,7 @@ ErrHandler:
         ParentSKU = NZStr(dataItem.GetDataKeyValue("ParentSKU"), "")
 
         SQL = "SELECT im.SKU AS SKU, im.Description AS [Name], " & _
-            "il.Description AS Type im, " & _
+            "il.Description AS Type, " & _
             "md.Qty, im.UOM AS Size, " & _
             "'$' + CONVERT(NVARCHAR, (CONVERT(MONEY, im.LastCost)), 1) AS Cost, " & _
             "'$' + CONVERT(NVARCHAR, (CONVERT(MONEY, im.RRP)), 1) AS Sell, " & _
@@ -538,6 +538,7 @@ ErrHandler:
             "INNER JOIN tblINVLookup il " & _
             "ON im.Type = il.LookupKey " & _
             "WHERE md.Line_No = " & ParentLineNo & " " & _
+            "AND md.MovementID = " & SQLQuotes(ViewState("MovementID"), DBType.DBStringN) & " " & _
             "AND md.SKU = " & SQLQuotes(ParentSKU, DBType.DBStringN)
 
         ExecSQLDR(SQL, dt)

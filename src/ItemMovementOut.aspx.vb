@@ -127,7 +127,7 @@ Partial Class ItemMovementOut
 
         Call GetMovementMaster( _
             txtMoveID.Text(), ItemMovementDt, ItemMovementFrom, VendorMgmtSID, ItemMovementType, Status, litMoveIDRef.Text, _
-            txtOrderNo.Text, txtRefID.Text, ItemServiceSID, CustomerMgmtSID, UserMgmtRID, txtRemarks.Text(), ItemMgmtSID, _
+            txtRefID.Text, txtOrderNo.Text, ItemServiceSID, CustomerMgmtSID, UserMgmtRID, txtRemarks.Text(), ItemMgmtSID, _
             txtAddress.Text(), Nothing, lblError.Text())
 
         txtDate.xDate = NZDate(ItemMovementDt, Date.MinValue)
@@ -250,7 +250,7 @@ Partial Class ItemMovementOut
             If Trim(txtMoveID.Text) = "" Then
                 Call GetNextMovementID( _
                     ddlType.SelectedValue, txtMoveID.Text(), litMoveIDRef.Text())
-            Else
+            ElseIf Not txtMoveID.ReadOnly Then
                 Dim RetVal As String
                 Dim PromisedMoveID As String
                 PromisedMoveID = String.Empty
@@ -286,16 +286,27 @@ Partial Class ItemMovementOut
             Dim Q3 As Double
             Dim PromisedStatus3 As String
             Dim dgItem3 As DataGridItem
+            ' A loaded movement keeps its ID: its header is updated and its lines are written afresh.
+            Dim bUpdated As Boolean
+            If txtMoveID.ReadOnly Then
+                If UCase(ddlType.SelectedValue) = "T" Then
+                    bUpdated = UpdateMovementMasterDoubleEntry(txtMoveID.Text, litMoveIDRef.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, , ddlDestLocation.SelectedValue, , ddlStatus.SelectedValue, txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, ddlType.SelectedValue, lblError.Text) = 2
+                    DeleteMovementDetails2(litMoveIDRef.Text)
+                Else
+                    bUpdated = UpdateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, , , ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, txtRoleID.RoleID, txtAddress.Text, , ddlType.SelectedValue, lblError.Text) > 0
+                End If
+                If bUpdated Then DeleteMovementDetails2(txtMoveID.Text)
+            End If
 
             ' Compared upper-cased, like SetDisplayRows.
             Select Case UCase(ddlType.SelectedValue)
                 Case "O"
                     ' Detail lines are written only when the master insert returns a value above
                     ' 0.
-                    If CreateMovementMaster( _
+                    If If(txtMoveID.ReadOnly, bUpdated, CreateMovementMaster( _
                         txtMoveID.Text(), Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, "", _
                         ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text(), txtOrderNo.Text(), , , , _
-                        txtRemarks.Text(), txtRoleID.RoleID(), txtAddress.Text(), , lblError.Text()) > 0 Then
+                        txtRemarks.Text(), txtRoleID.RoleID(), txtAddress.Text(), , ddlType.SelectedValue, lblError.Text()) > 0) Then
                         ' Quantity and remarks are read from the grid text boxes, so edits made in
                         ' the grid are saved. Each line is keyed by its row's data key.
                         For Each dgItem In dgItems.Items
@@ -309,10 +320,10 @@ Partial Class ItemMovementOut
                         Next
                     End If
                 Case "I"
-                    If CreateMovementMaster( _
+                    If If(txtMoveID.ReadOnly, bUpdated, CreateMovementMaster( _
                         txtMoveID.Text(), Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, "", _
                         ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text(), txtOrderNo.Text(), , , , _
-                        txtRemarks.Text(), , , , lblError.Text()) > 0 Then
+                        txtRemarks.Text(), , , , ddlType.SelectedValue, lblError.Text()) > 0) Then
                         For Each dgItem2 In dgItems.Items
                             Q2 = NZDbl(CType(dgItem2.FindControl("txtDgQty"), TextBox).Text(), 0)
                             PromisedStatus2 = NZStr(CType(dgItem2.FindControl("txtDgRemarks"), TextBox).Text(), "")
@@ -326,8 +337,8 @@ Partial Class ItemMovementOut
                     ' A transfer writes both records: txtMoveID as the outgoing half and
                     ' litMoveIDRef as the incoming half. The date is passed as a Date, not a
                     ' formatted string.
-                    If CreateMovementMasterDoubleEntry( _
-                        txtMoveID.Text(), litMoveIDRef.Text, txtDate.xDate(), ddlLocation.SelectedValue(), "", ddlDestLocation.SelectedValue(), "", ddlStatus.SelectedValue(), , , , , , txtRemarks.Text(), ddlType.SelectedValue(), lblError.Text()) > 0 Then
+                    If If(txtMoveID.ReadOnly, bUpdated, CreateMovementMasterDoubleEntry( _
+                        txtMoveID.Text(), litMoveIDRef.Text, txtDate.xDate(), ddlLocation.SelectedValue(), "", ddlDestLocation.SelectedValue(), "", ddlStatus.SelectedValue(), , , , , , txtRemarks.Text(), ddlType.SelectedValue(), lblError.Text()) > 0) Then
                         For Each dgItem3 In dgItems.Items
                             Q3 = NZDbl(CType(dgItem3.FindControl("txtDgQty"), TextBox).Text(), 0)
                             PromisedStatus3 = NZStr(CType(dgItem3.FindControl("txtDgRemarks"), TextBox).Text(), "")

@@ -190,13 +190,13 @@ Public Class MoveMain
 
             Select Case UCase(ddlType.SelectedValue)
                 Case "O"
-                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, txtRoleID.RoleID, txtAddress.Text, , lblError.Text)
+                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, txtRoleID.RoleID, txtAddress.Text, , ddlType.SelectedValue, lblError.Text)
                 Case "I"
-                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, , , , lblError.Text)
+                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, , , , ddlType.SelectedValue, lblError.Text)
                 Case "T"
                     CreateMovementMasterDoubleEntry(txtMoveID.Text, litMoveIDRef.Text, txtDate.xDate, ddlLocation.SelectedValue, txtSubLocation.Text, ddlDestLocation.SelectedValue, txtDestSubLocation.Text, ddlStatus.SelectedValue, txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, ddlType.SelectedValue, lblError.Text)
                 Case "A"
-                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, , , , lblError.Text)
+                    CreateMovementMaster(txtMoveID.Text, Format(txtDate.xDate, "d MMM yyyy"), ddlLocation.SelectedValue, txtSubLocation.Text, ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text, txtOrderNo.Text, , , , txtRemarks.Text, , , , ddlType.SelectedValue, lblError.Text)
             End Select
             If lblError.Text = "" Then
                 JSAlert(Page, "Movement record saved successfully.")

@@ -170,15 +170,13 @@ Public Class SalesLists
         ' Upper-casing lets the command name match whatever case the markup uses.
         Dim strCmd As String = UCase(e.CommandName)
         If strCmd = "SHIFTDOWN" Then
-            Dim slid As String = CStr(e.CommandArgument)
-            ' CommandArgument carries the SLID, and the row's DataKey identifies the SalesListFor
-            ' entry being moved.
+            ' CommandArgument carries the row's priority and the DataKey its SLID. ShiftDown lowers
+            ' the priority number by one (the row moves up the list); ShiftUp raises it by one.
             Dim SLForID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
-            ShiftPriorityDown(slid, SLForID, Nothing)
+            ShiftPriorityDown(NZInt(e.CommandArgument, 0) - 1, SLForID, Nothing)
         ElseIf strCmd = "SHIFTUP" Then
-            Dim slid As String = CStr(e.CommandArgument)
             Dim SLForID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
-            ShiftPriorityUp(slid, SLForID, Nothing)
+            ShiftPriorityUp(NZInt(e.CommandArgument, 0) + 1, SLForID, Nothing)
         End If
         ' Rebinds only the grid so the user stays on the current page and sees the new order.
         LoadData(DGPaging2.Paging.RegenGridOnly)	' Rebind Data to the DataGrid

@@ -136,7 +136,7 @@ processEnd:
         Dim uplFileExt As String = Path.GetExtension(fileUploaderCtrl.PostedFile.FileName)
 
         'get the directory and filename 1st
-        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, strError, Nothing) Then
+        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, Nothing, strError) Then
             'ensure the has been a lock on it so that simultaneous process aren't allowed
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected
@@ -201,7 +201,7 @@ processEnd:
         Dim uplFileExt As String = Path.GetExtension(fileUploaderCtrl.UploadedFiles(0).FileName)
 
         'get the directory and filename 1st
-        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, strError, Nothing) Then
+        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, Nothing, strError) Then
             'ensure the has been a lock on it so that simultaneous process aren't allowed
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected
@@ -360,7 +360,7 @@ processEnd:
         Dim FileExt As String = String.Empty
 
         'get the directory and filename 1st
-        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, strError, Nothing) Then
+        If GetItemImageFileInfo(ImgID, strDir, FileName, FileExt, Nothing, strError) Then
             'ensure the has been a lock on it so that simultaneous process aren't allowed
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected

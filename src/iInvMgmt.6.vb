@@ -82,8 +82,8 @@ Partial Public Module iInvMgmt
                          "HighestCost = CASE WHEN HighestCost < " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE HighestCost END, " &
                          "LastCost = " & SQLQuotes(Cost, DBType.DBNumeric) & " " &
                          "FROM (SELECT SKU, SUM(Qty) QIH FROM tblINVMovementMaster MM " &
-                         "INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = 'SKU001' " &
-                         "INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = 'MV001' " &
+                         "INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " " &
+                         "INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " " &
                          "GROUP BY SKU) TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
 
                 ' intStatus is overwritten here, so when a numeric Cost is given the function

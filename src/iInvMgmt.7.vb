@@ -132,7 +132,7 @@ Partial Public Module iInvMgmt
         If UpdateSalesListDetails = 0 Then
             strError &= "Error updating sales list details. (SKU:" & SKU & ", SLID:" & SLID & ")<br>"
         ElseIf SLID = DefaultSalesListID And bUpdateItemMaster Then
-            UpdateItemMaster(fincenter, SKU, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, UnitPrice, "", Nothing, Nothing, Nothing, Nothing, Nothing, strError, False, Nothing)
+            UpdateItemMaster(fincenter, SKU, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, UnitPrice, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, strError, False, SKU)
         End If
 
     End Function

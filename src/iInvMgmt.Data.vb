@@ -17,7 +17,7 @@ Partial Public Module iInvMgmt
     ''' </summary>
     Friend Sub GetMovementMaster(ByVal MovementID As String, _
         Optional ByRef RecDate As String = Nothing, Optional ByRef LocationID As String = Nothing, _
-        Optional ByVal SubLocation As String = Nothing, Optional ByRef Type As String = Nothing, _
+        Optional ByRef SubLocation As String = Nothing, Optional ByRef Type As String = Nothing, _
         Optional ByRef Status As String = Nothing, Optional ByRef MovementIDRef As String = Nothing, _
         Optional ByRef Ref1 As String = Nothing, Optional ByRef Ref2 As String = Nothing, _
         Optional ByRef Ref3 As String = Nothing, Optional ByRef Ref4 As String = Nothing, _

@@ -439,7 +439,7 @@ Public Class iInvMgmtItemPickerACTB
         imgAdd.URL = ResolveUrl("~/iInvMgmt/Inventory/ItemViewer.htm?" & PopUpQueryString)
         ' The same script string splice as the add link, so the SKU picked on the client is
         ' escaped and added when the button is used.
-        imgView.URL = ResolveUrl("~/InvMgmt/Inventory/ItemViewer.htm?SKU='+escape(" & actb.JsID & ".GetValue())+'")
+        imgView.URL = ResolveUrl("~/iInvMgmt/Inventory/ItemViewer.htm?SKU='+escape(" & actb.JsID & ".GetValue())+'")
         ' This runs in PreRender, so a change to PickerAddVisible made at any time before then is
         ' applied to the list.
         SetActbAdditionalRow()

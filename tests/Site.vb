@@ -3,6 +3,9 @@ Imports System.Net.Http
 Imports System.Text.RegularExpressions
 Imports System.Web
 
+' The tests share one running site and database: run them one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>A browser session on the running site: GET a page, post its form back, read HTML or a download.</summary>
 Public Class Site
     Public Const Base As String = "http://127.0.0.1:8081/iInvMgmt/Inventory/"
@@ -42,7 +45,7 @@ Public Class Site
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim name = Attr(m.Groups(1).Value, "name")
-            If name IsNot Nothing Then f(name) = HttpUtility.HtmlDecode(m.Groups(2).Value)
+            If name IsNot Nothing Then f(name) = Regex.Replace(HttpUtility.HtmlDecode(m.Groups(2).Value), "^\r?\n", "")
         Next
         Return f
     End Function
@@ -79,9 +82,13 @@ Public Class Site
     End Function
 
     ''' <summary>Finds the full name (with naming-container prefix) of a form field whose name ends with id.</summary>
-    Public Function NameOf(id As String) As String
+    Public Function FieldName(id As String) As String
         Dim m = Regex.Match(Html, "name=""([^""]*\b" & Regex.Escape(id) & ")""")
         Assert.True(m.Success, "no field " & id & " on " & Url)
         Return m.Groups(1).Value
+    End Function
+
+    Public Function [NameOf](id As String) As String
+        Return FieldName(id)
     End Function
 End Class

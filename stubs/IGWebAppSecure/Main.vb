@@ -10,10 +10,11 @@ Namespace IGWebAppSecure
             Return v
         End Function
 
-        ' An SQL condition true where FieldName holds a recipient list that reaches LoginID. A recipient list is a
-        ' run of tokens: "{Everyone}" or "{Login:<id>}", e.g. "{Login:3}{Login:7}".
+        ' An SQL condition true where FieldName holds a recipient list that reaches LoginID: "|"-separated login IDs,
+        ' role names (tblSecLoginRoles) or {Everyone}, e.g. "{Everyone}" or "1|InvAdmin".
         Public Function GenerateRecipientQueryStringForLoginID(ByVal LoginID As Integer, ByVal FieldName As String) As String
-            Return "(" & FieldName & " LIKE N'%{Everyone}%' OR " & FieldName & " LIKE N'%{Login:" & LoginID & "}%')"
+            Dim f As String = "'|'+ISNULL(" & FieldName & ",'')+'|'"
+            Return "(" & f & " LIKE '%|{Everyone}|%' OR " & f & " LIKE '%|" & LoginID & "|%' OR EXISTS (SELECT 1 FROM tblSecLoginRoles SR WHERE SR.LoginID = " & LoginID & " AND " & f & " LIKE '%|'+SR.RoleName+'|%'))"
         End Function
 
         ' Script that opens URL in window WindowName. URL is put inside single quotes as given, so it may hold
