@@ -72,7 +72,7 @@ Namespace SqlServer
                     Dim c = CType(e, SearchedCaseExpression)
                     Return "CASE" & String.Concat(c.WhenClauses.Select(Function(w) " WHEN " & Bool(w.WhenExpression) & " THEN " & Expr(w.ThenExpression))) & If(c.ElseExpression Is Nothing, "", " ELSE " & Expr(c.ElseExpression)) & " END"
                 Case TypeOf e Is SimpleCaseExpression
-                    Dim c = CType(e, SimpleCaseExpression), ti = Ctx(Typ(c.InputExpression))
+                    Dim c = CType(e, SimpleCaseExpression), ti = Printer.Ctx(Typ(c.InputExpression))
                     Return "CASE " & Expr(c.InputExpression) & String.Concat(c.WhenClauses.Select(Function(w) " WHEN " & Expr(w.WhenExpression, ti) & " THEN " & Expr(w.ThenExpression))) & If(c.ElseExpression Is Nothing, "", " ELSE " & Expr(c.ElseExpression)) & " END"
                 Case TypeOf e Is CoalesceExpression
                     Return "COALESCE(" & Lst(CType(e, CoalesceExpression).Expressions, Function(z) Expr(z)) & ")"

@@ -1,9 +1,10 @@
 ' Stand-in for Telerik's RadGrid (grid, table views, columns, items, event arguments): only the members this
 ' application calls. The grid renders an HTML table: header, one row per data row (declared columns plus columns
 ' generated from the data), each row's first detail table (bound through DetailTableDataBind, always shown when
-' it has rows) and a footer. DataBind/Rebind bind once, just before rendering (or when Items are read), so
-' ItemDataBound runs once per request. On postback the rows are rebuilt from the data kept in view state
-' (without data-binding events), so template controls raise ItemCommand.
+' it has rows) and a footer. ItemDataBound is raised for the master table's items and footer. DataBind/Rebind
+' bind once, just before rendering (or when Items are read), so ItemDataBound runs once per request. On postback
+' the rows are rebuilt from the data kept in view state (without data-binding events), so template controls
+' raise ItemCommand.
 Imports System.ComponentModel
 
 Namespace Telerik.Web.UI
@@ -207,6 +208,7 @@ Namespace Telerik.Web.UI
         Public Property ShowHeader As Boolean = True
         Public Property ShowFooter As Boolean
         Public Property Name As String
+        Public Property NoMasterRecordsText As String = "No records to display."
         Public Property CssClass As String
         <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property Columns As New GridColumnCollection
         <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property DetailTables As New GridTableViewCollection
@@ -407,7 +409,7 @@ Namespace Telerik.Web.UI
                 Next
                 If Binding Then
                     it.DataBind()
-                    RaiseEvent ItemDataBound(Me, New GridItemEventArgs(it))
+                    If v Is _master Then RaiseEvent ItemDataBound(Me, New GridItemEventArgs(it))
                 End If
                 If v.DetailTables.Count > 0 Then
                     Dim dv As GridTableView = v.DetailTables(0).CloneFor(it), dt As DataTable
@@ -427,6 +429,11 @@ Namespace Telerik.Web.UI
                 End If
                 i += 1
             Next
+            If i = 0 AndAlso v Is _master Then
+                Dim nr As New TableRow With {.CssClass = "rgNoRecords"}
+                t.Rows.Add(nr)
+                nr.Cells.Add(New TableCell With {.ColumnSpan = Math.Max(1, Cols.Length), .Text = HttpUtility.HtmlEncode(v.NoMasterRecordsText)})
+            End If
             If v.ShowFooter Then
                 Dim f As New GridItem(v, GridItemType.Footer, -1) With {.ID = Prefix & "f", .CssClass = "rgFooter"}
                 t.Rows.Add(f)
@@ -438,7 +445,7 @@ Namespace Telerik.Web.UI
                 Next
                 If Binding Then
                     f.DataBind()
-                    RaiseEvent ItemDataBound(Me, New GridItemEventArgs(f))
+                    If v Is _master Then RaiseEvent ItemDataBound(Me, New GridItemEventArgs(f))
                 End If
             End If
         End Sub
