@@ -1,0 +1,158 @@
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+Public Class SettingsTests
+    Private Shared Function NewKey() As String
+        Return "T" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
+    End Function
+
+    ''' <summary>Adds a Storage setting through the edit popup, as the Lookups page's Add link opens it.</summary>
+    Private Shared Sub AddSetting(s As Site, key As String, desc As String)
+        s.Get("EditiInvMgmtSetting.aspx?Cat=Storage&DO=1")
+        s.Post("btnSave", New Dictionary(Of String, String) From {{"txtKey", key}, {"txtDesc", desc}, {"txtDispOrder", "0"}})
+    End Sub
+
+    Private Shared Sub ShowCategory(s As Site, cat As String)
+        s.Get("Lookups.aspx")
+        s.Post(changes:=New Dictionary(Of String, String) From {{"ddlCategory", cat}}, eventTarget:="ddlCategory")
+    End Sub
+
+    ''' <summary>The postback target of the link in the grid row that shows text.</summary>
+    Private Shared Function RowLink(s As Site, text As String, id As String) As String
+        Dim row = Regex.Match(s.Html, "<tr[^>]*>(?:(?!</tr>).)*>" & Regex.Escape(text) & "<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline)
+        Assert.True(row.Success, text & " not listed")
+        Return Regex.Match(row.Value, "__doPostBack\((?:'|&#39;)([^'&]*" & id & ")").Groups(1).Value
+    End Function
+
+    Private Shared Function Sql(query As String) As String
+        Dim p = Process.Start(New ProcessStartInfo("mariadb", "--no-defaults -h127.0.0.1 -P33061 -uroot -N iinv") With {
+            .RedirectStandardInput = True, .RedirectStandardOutput = True, .UseShellExecute = False})
+        p.StandardInput.WriteLine(query) : p.StandardInput.Close()
+        Dim r = p.StandardOutput.ReadToEnd() : p.WaitForExit()
+        Return r.Trim()
+    End Function
+
+    Private Shared Function PostJson(action As String, data As String) As String
+        Dim s As New Site
+        Dim r = s.Client.PostAsync(Site.Base & "JSON.ashx?Action=" & action, New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"data", data}})).Result
+        Assert.True(r.IsSuccessStatusCode)
+        Return r.Content.ReadAsStringAsync().Result
+    End Function
+
+    <Fact>
+    Public Sub Job68_LookupsListCategoryAndDeleteRow()
+        Dim s As New Site, key = NewKey()
+        AddSetting(s, key, "Shelf " & key)
+        ShowCategory(s, "Cat=Storage&DO=1")
+        Assert.Contains(">Cellar<", s.Html)
+        Assert.Contains("Add Storage areas", s.Html)
+        Assert.Contains("EditiInvMgmtSetting.aspx?Cat=Storage&DO=1", s.Html)
+        s.Post(eventTarget:=RowLink(s, key, "lbnDelete"))
+        Assert.DoesNotContain(">" & key & "<", s.Html)
+        Assert.Contains(">Cellar<", s.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Job69_AddEditSettingAndRefuseDuplicate()
+        Dim s As New Site, key = NewKey()
+        AddSetting(s, key, "Bin " & key)
+        Assert.Contains("alert('Setting Saved Successfully')", s.Html)
+        Assert.Contains("getElementById('hRefresh').value = '1'", s.Html)
+        AddSetting(s, key, "Again")
+        Assert.Contains("alert('Setting with same Key and Category already exists!')", s.Html)
+        s.Get("EditiInvMgmtSetting.aspx?Cat=Storage&DO=1&Key=" & key)
+        Assert.Contains("Edit Setting", s.Html)
+        Assert.Contains("value=""Bin " & key & """", s.Html)
+        s.Post("btnSave", New Dictionary(Of String, String) From {{"txtDesc", "Rack " & key}})
+        Assert.Contains("alert('Setting Saved Successfully')", s.Html)
+        ShowCategory(s, "Cat=Storage&DO=1")
+        Assert.Contains(">Rack " & key & "<", s.Html)
+        s.Post(eventTarget:=RowLink(s, key, "lbnDelete"))
+    End Sub
+
+    <Fact>
+    Public Sub LookupEditGroupStaysSelectedWhenThePopupRefreshesTheList()
+        Dim s As New Site
+        ShowCategory(s, "Cat=LookupEdit&DO=1")
+        Assert.Contains(">Storage areas<", s.Html)
+        s.Post(changes:=New Dictionary(Of String, String) From {{"hRefresh", "1"}})
+        Assert.Matches("<option selected=""selected"" value=""Cat=LookupEdit&amp;DO=1"">- Lookup Edit Group -</option>", s.Html)
+        Assert.Contains("Add - Lookup Edit Group -", s.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Job70_CreateAndEditLocation()
+        Dim s As New Site, name = "Store " & NewKey()
+        s.Get("LocationEntry.aspx")
+        s.Post("btnSave", New Dictionary(Of String, String) From {{"ddlType", "WH"}, {"txtName", name}, {"txtAddress", "1 Test St"}})
+        Assert.Contains("alert('Location saved successfully')", s.Html)
+        Dim id = Regex.Match(s.Html, "name=""txtID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*name=""txtID""")
+        Assert.True(id.Success)
+        s.Get("LocationEntry.aspx?LocID=" & id.Groups(1).Value & id.Groups(2).Value)
+        Assert.Contains("value=""" & name & """", s.Html)
+        Assert.Matches("<option[^>]*selected[^>]*value=""WH""|<option[^>]*value=""WH""[^>]*selected", s.Html)
+        s.Post("btnSave", New Dictionary(Of String, String) From {{"txtName", name & " B"}})
+        Assert.Contains("alert('Location saved syccesfully')", s.Html)
+        s.Post("btnSave", New Dictionary(Of String, String) From {{"txtName", " "}})
+        Assert.Contains("Location name is required.", s.Html)
+        Assert.DoesNotContain("alert(", s.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Job73_DeleteDocument()
+        Dim s As New Site, name = "doc" & NewKey() & ".txt"
+        Dim id = Sql("INSERT INTO tblComDocument (DocName, FileName, CreatedBy) VALUES ('Test document', '" & name & "', 1); SELECT LAST_INSERT_ID();")
+        s.Get("DeleteDocument.aspx?DocID=" & id)
+        Assert.Contains(name, s.Html)
+        s.Post(eventTarget:=RowLink(s, name, "ctl\d+"))
+        Assert.Contains("No document record found.", s.Html)
+        Assert.Contains("getElementById('hRefresh')", s.Html)
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM tblComDocument WHERE DocID = " & id))
+        s.Get("DeleteDocument.aspx?DocID=999999")
+        Assert.Contains("No document record found.", s.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Job75_ReloadModuleSettings()
+        Dim s As New Site
+        s.Get("InitModule.ashx")
+        Assert.Equal("OK", s.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Job76_ItemTabsJson()
+        Dim j = PostJson("GenItemTabs", "{""SKU"":""WN-00001""}")
+        Assert.Contains("""ResultCode"":0", j)
+        Assert.Contains("""Title"":""Item: WN-00001""", j)
+        Assert.Contains("""FullPath"":""ItemImages.aspx?SKU=WN-00001""", j)
+        j = PostJson("GenItemTabs", "{""SKU"":""""}")
+        Assert.Contains("""Title"":""Item Entry""", j)
+        Assert.Contains("""TabName"":""Images"",""TabKey"":""2"",""URL"":""ItemImages.aspx"",""Disabled"":true", j)
+    End Sub
+
+    <Fact>
+    Public Sub Job77_MovementTabsJson()
+        Dim j = PostJson("GenMovementTabs", "{""MoveID"":""SI2401-0001""}")
+        Assert.Contains("""ResultCode"":0", j)
+        Assert.Contains("""Title"":""Item Movement""", j)
+        Assert.Contains("""FullPath"":""MoveMain.aspx?MoveID=SI2401-0001""", j)
+    End Sub
+
+    <Fact>
+    Public Sub Job78_ItemMasterListJson()
+        Dim j = PostJson("GetItemMasterList", "{""Type"":""SP"",""Category"":"""",""ImgID"":""1""}")
+        Assert.Contains("""ResultCode"":0", j)
+        Assert.Contains("""SKU"":""SP-00001""", j)
+        Assert.DoesNotContain("""Type"":""WN""", j)
+        j = PostJson("GetItemMasterList", "{""Type"":""NONE"",""Category"":"""",""ImgID"":""""}")
+        Assert.Contains("""ResultCode"":2", j)
+        Assert.Contains("""Rows"":[]", j)
+    End Sub
+
+    <Fact>
+    Public Sub JsonHandlerAnswersBadInputWithRetryMessage()
+        Dim j = PostJson("GenItemTabs", "{not json")
+        Assert.Contains("""ResultCode"":3", j)
+        Assert.Contains("AJAX Error-Please retry", j)
+    End Sub
+End Class
