@@ -132,7 +132,7 @@ Namespace iControls
         Public Property ItemSelectedCssClass As String
         Public Property ListItemCssClass As String
         Public Property ListItemHoverCssClass As String
-        ' Script run after the client object is created, and the script file defining iACTB.
+        ' Script run once the page is parsed (it may name elements rendered after the box), and the script file defining iACTB.
         Public Property AppendScript As String
         Public Property ScriptPath As String
         ' HTML of an extra row shown at the top or bottom of the list; choosing it clicks <JsID>.AddNewBtn.
@@ -172,6 +172,13 @@ Namespace iControls
             MyBase.OnPreRender(e)
             If Len(ScriptPath) > 0 Then Page.ClientScript.RegisterClientScriptInclude(GetType(AdvAutoCompleteTextBox), "iACTB", ResolveUrl(ScriptPath))
             CallbackRef = Page.ClientScript.GetCallbackEventReference(Me, "arg", "done", "null", "function(m){done('{""rows"":[]}');}", True)
+            ' A key set from code (e.g. a record loaded for editing) shows its display text.
+            If Len(txt.Text) = 0 AndAlso Len(hfld.Value) > 0 AndAlso Len(strKeyField) > 0 Then
+                Try
+                    txt.Text = Convert.ToString(StubDb.Scalar(connStr, "SELECT TOP 1 " & strDisplay & " FROM " & If(Len(strDirectAssignFrom) > 0, strDirectAssignFrom, strFrom) & " WHERE " & strKeyField & " = @p0", hfld.Value))
+                Catch ex As Exception
+                End Try
+            End If
         End Sub
 
         Protected Overrides Sub RenderContents(ByVal w As HtmlTextWriter)
@@ -184,7 +191,7 @@ Namespace iControls
                     IIf(AutoPostBack, pbbtn.ClientID, "") & "',max:" & ResultReturn & ",match:'" & Match.ToString() & "',css:{none:" & JsStr(NoSelectionCssClass) &
                     ",sel:" & JsStr(ItemSelectedCssClass) & ",item:" & JsStr(ListItemCssClass) & ",hover:" & JsStr(ListItemHoverCssClass) & "},extra:" &
                     JsStr(AdditionalRowDisplay) & ",extraPos:'" & AdditionalRowPosition.ToString() & "',query:function(arg,done){" & CallbackRef & ";}});" &
-                    AppendScript & "</script>")
+                    "document.addEventListener('DOMContentLoaded',function(){" & AppendScript & "});</script>")
         End Sub
     End Class
 End Namespace

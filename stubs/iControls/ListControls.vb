@@ -40,6 +40,12 @@ Namespace iControls
         Public Function Populate(Optional ByVal AddRow As Boolean = False, Optional ByVal RowDescription As String = "", Optional ByVal RowKey As String = "") As Boolean
             Return ListFill.Populate(Me, ConnectionString, SQLString, AddRow, RowDescription, RowKey)
         End Function
+        ' Rendered with the disabled attribute when not Enabled (Mono only adds a CSS class).
+        Public Overrides ReadOnly Property SupportsDisabledAttribute As Boolean
+            Get
+                Return True
+            End Get
+        End Property
     End Class
 
     Public Class iRadioButtonList
@@ -63,5 +69,15 @@ Namespace iControls
         Public Function Populate(Optional ByVal AddRow As Boolean = False, Optional ByVal RowDescription As String = "", Optional ByVal RowKey As String = "") As Boolean
             Return ListFill.Populate(Me, ConnectionString, SQLString, AddRow, RowDescription, RowKey)
         End Function
+        ' Items with Enabled = False are rendered disabled (Mono's RadioButtonList ignores ListItem.Enabled).
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            Dim sw As New IO.StringWriter, s As String
+            MyBase.Render(New HtmlTextWriter(sw))
+            s = sw.ToString()
+            For i As Integer = 0 To Items.Count - 1
+                If Not Items(i).Enabled Then s = s.Replace("<input id=""" & ClientID & "_" & i & """", "<input disabled=""disabled"" id=""" & ClientID & "_" & i & """")
+            Next
+            writer.Write(s)
+        End Sub
     End Class
 End Namespace
