@@ -3,16 +3,18 @@
 ''' into the text of a multi-line box, and a browser posts them back as part of the value; this writes the
 ''' text straight after the line break instead.
 ''' </summary>
-Public Class MultiLineTextBox
-    Inherits TextBox
+Namespace Global.MonoHost
+    Public Class MultiLineTextBox
+        Inherits TextBox
 
-    Protected Overrides Sub Render(writer As HtmlTextWriter)
-        If TextMode <> TextBoxMode.MultiLine Then
-            MyBase.Render(writer)
-        Else
-            RenderBeginTag(writer)
-            writer.InnerWriter.Write(vbCrLf & HttpUtility.HtmlEncode(Text))
-            RenderEndTag(writer)
-        End If
-    End Sub
-End Class
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            If TextMode <> TextBoxMode.MultiLine Then
+                MyBase.Render(writer)
+            Else
+                RenderBeginTag(writer)
+                writer.InnerWriter.Write(vbCrLf & HttpUtility.HtmlEncode(Text))
+                RenderEndTag(writer)
+            End If
+        End Sub
+    End Class
+End Namespace

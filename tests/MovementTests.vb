@@ -163,14 +163,14 @@ Public Class MovementTests
     Public Sub ScanBarcodeThenQuantityThenRemoveLastScan()
         Dim s As New Site, id = CreateMovement(s, "I", "P")
         s.Get("BarcodeInput.aspx?mid=" & id)
-        s.Post(Nothing, D("txtBarcode", "9300000000011"), "txtBarcode")
-        Assert.Contains("Added <b>1</b> (SKU:WN-00001)<br /> Quantity = 0 -> <b>1</b>", s.Html)
+        s.Post(Nothing, D("txtBarcode", "9300000000042"), "txtBarcode")
+        Assert.Contains("Added <b>1</b> (SKU:FD-00001)<br /> Quantity = 0 -> <b>1</b>", s.Html)
         s.Post(Nothing, D("txtBarcode", "4"), "txtBarcode")
-        Assert.Contains("Updated <b>4</b> (SKU:WN-00001)<br /> Quantity = 1 -> <b>5</b>", s.Html)
+        Assert.Contains("Updated <b>4</b> (SKU:FD-00001)<br /> Quantity = 1 -> <b>5</b>", s.Html)
         s.Post("clbtnDelete2")
         Assert.Contains("window.opener.location = window.opener.location", s.Html)
         s.Get("ItemMovementOut.aspx?MoveID=" & id)
-        Assert.DoesNotContain("WN-00001", s.Html)
+        Assert.DoesNotContain("FD-00001", s.Html)
     End Sub
 
     <Fact>
