@@ -150,15 +150,6 @@ Public Class ItemTests
         Assert.DoesNotContain("Test item " & sku, s.Html)
     End Sub
 
-    ''' <summary>Reads (value Nothing) or sets an InventorySecSetting row through the settings popup; returns its description.</summary>
-    Private Shared Function SecSetting(s As Site, key As String, Optional value As String = Nothing) As String
-        s.Get("EditiInvMgmtSetting.aspx?Cat=InventorySecSetting&Key=" & key & "&DO=1")
-        Dim old = s.Fields()("txtDesc")
-        If value Is Nothing Then Return old
-        s.Post("btnSave", New Dictionary(Of String, String) From {{"txtDesc", value}})
-        Assert.Contains("Setting Saved Successfully", s.Html)
-        Return old
-    End Function
 
     <Fact>
     Public Sub Job19_EditPermissionHidesSaveAndDelete()
@@ -167,16 +158,16 @@ Public Class ItemTests
         Assert.Contains("name=""btnSave""", s.Html)
         Assert.DoesNotContain("name=""btnDelete""", s.Html)
         Assert.Matches("readonly=""ReadOnly""[^>]*name=""txtSKU""", s.Html)
-        Dim admin = SecSetting(s, "ADMIN"), editor = SecSetting(s, "ITEMEDIT")
+        Dim admin = s.SecSetting("ADMIN"), editor = s.SecSetting("ITEMEDIT")
         Try
-            SecSetting(s, "ADMIN", "{Nobody}")
-            SecSetting(s, "ITEMEDIT", "{Nobody}")
+            s.SecSetting("ADMIN", "{Nobody}")
+            s.SecSetting("ITEMEDIT", "{Nobody}")
             s.Get("ItemMain.aspx?SKU=" & sku)
             Assert.DoesNotContain("name=""btnSave""", s.Html)
             Assert.DoesNotContain("name=""btnDelete""", s.Html)
         Finally
-            SecSetting(s, "ADMIN", admin)
-            SecSetting(s, "ITEMEDIT", editor)
+            s.SecSetting("ADMIN", admin)
+            s.SecSetting("ITEMEDIT", editor)
         End Try
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("name=""btnDelete""", s.Html)

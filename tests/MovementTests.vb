@@ -116,13 +116,22 @@ Public Class MovementTests
     End Sub
 
     <Fact>
-    Public Sub ConfirmedHeaderStaysEditableForInventoryAdmin()
+    Public Sub ConfirmedHeaderIsEditableOnlyForInventoryAdmin()
         ' The configured login (1) holds the InvAdmin role named by InventorySecSetting/ADMIN.
         Dim s As New Site, id = CreateMovement(s, "I", "C")
         s.Get("MoveMain.aspx?MoveID=" & id)
         Assert.DoesNotContain("readonly", Regex.Match(s.Html, "<input[^>]*name=""txtRefID""[^>]*>").Value)
         s.Post("btnUpdate", D("txtRefID", "A-" & id))
         Assert.Contains("Movement record updated successfully.", s.Html)
+        Dim admin = s.SecSetting("ADMIN")
+        Try
+            s.SecSetting("ADMIN", "{Nobody}")
+            s.Get("MoveMain.aspx?MoveID=" & id)
+            Assert.Contains("readonly", Regex.Match(s.Html, "<input[^>]*name=""txtRefID""[^>]*>").Value)
+            Assert.DoesNotContain("name=""btnUpdate""", s.Html)
+        Finally
+            s.SecSetting("ADMIN", admin)
+        End Try
     End Sub
 
     <Fact>

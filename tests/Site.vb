@@ -88,6 +88,16 @@ Public Class Site
         Return m.Groups(1).Value
     End Function
 
+    ''' <summary>Reads an InventorySecSetting through the settings page, and saves value when given; returns the old value.</summary>
+    Public Function SecSetting(key As String, Optional value As String = Nothing) As String
+        [Get]("EditiInvMgmtSetting.aspx?Cat=InventorySecSetting&Key=" & key & "&DO=1")
+        Dim old = Fields()("txtDesc")
+        If value Is Nothing Then Return old
+        Post("btnSave", New Dictionary(Of String, String) From {{"txtDesc", value}})
+        Assert.Contains("Setting Saved Successfully", Html)
+        Return old
+    End Function
+
     Public Function [NameOf](id As String) As String
         Return FieldName(id)
     End Function
