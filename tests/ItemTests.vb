@@ -150,7 +150,6 @@ Public Class ItemTests
         Assert.DoesNotContain("Test item " & sku, s.Html)
     End Sub
 
-
     <Fact>
     Public Sub Job19_EditPermissionHidesSaveAndDelete()
         Dim s As New Site, sku = CreateItem(s)
