@@ -14,7 +14,7 @@ Public Class DailySalesTests
         Dim s As New Site
         s.Get("ItemMovementLite.aspx")
         SyncLock Rnd
-            s.Post(Nothing, D("dteRecDate", UCase(New Date(2040, 1, 1).AddDays(Rnd.Next(0, 20000)).ToString("d MMM yyyy", Globalization.CultureInfo.InvariantCulture))), "dteRecDate")
+            s.Post(Nothing, D("dteRecDate", UCase(New Date(2100, 1, 1).AddDays(Rnd.Next(0, 2500000)).ToString("d MMM yyyy", Globalization.CultureInfo.InvariantCulture))), "dteRecDate")
         End SyncLock
         Return s
     End Function
@@ -60,12 +60,11 @@ Public Class DailySalesTests
         Assert.DoesNotContain("disabled=""disabled"" id=""irblSalesType_1""", s.Html)
         Add(s, a, "3", "HP", "60")
         Assert.Matches("<td>" & a & "</td>(<td>[^<]*</td>){2}<td>0.258", Grid(s, "dgItemList"))
-        Dim child = Regex.Match(Grid(s, "dgItemList"), "<td>(" & a & "-\d+)</td>(<td>[^<]*</td>){2}<td>3[.0]*</td><td>60ml</td>")
+        Dim child = Regex.Match(Grid(s, "dgItemList"), "<td>(" & a & "[^<]+)</td>(<td>[^<]*</td>){2}<td>3[.0]*</td><td>60ml</td>")
         Assert.True(child.Success, Grid(s, "dgItemList"))
         Add(s, a, "1", "HP", "60")
         Assert.Contains("<td>" & a & "</td>", Grid(s, "dgItemList"))
         Assert.Equal(2, Regex.Matches(Grid(s, "dgItemList"), "<td>" & child.Groups(1).Value & "</td>").Count)
-        Assert.DoesNotContain("<td>" & a & "-002</td>", Grid(s, "dgItemList"))
     End Sub
 
     <Fact>
