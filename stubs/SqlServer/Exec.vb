@@ -13,11 +13,6 @@ Namespace SqlServer
         Public Value As Object
     End Class
 
-    Friend Class BreakEx
-        Inherits Exception
-        Public Cont As Boolean
-    End Class
-
     Friend Class Exec
         Friend Shared Inv As CultureInfo = CultureInfo.InvariantCulture
         Private Shared Schema As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
@@ -25,7 +20,7 @@ Namespace SqlServer
         Friend Cn As TSqlConnection, Timeout As Integer
         Friend Results As New List(Of RS), Affected As Integer = -1
         Friend Vars As New Dictionary(Of String, V)
-        Friend RowCount As Integer, Ident As Object = DBNull.Value, NoCount As Boolean
+        Friend RowCount As Integer, Ident As Object = DBNull.Value
         Private Src As String
 
         Sub New(c As TSqlConnection, t As Integer)
@@ -92,7 +87,7 @@ Namespace SqlServer
                         Dim n = c.ExecuteNonQuery()
                         RowCount = n
                         If TypeOf s Is InsertStatement AndAlso c.LastInsertedId > 0 AndAlso n > 0 Then Ident = CDec(c.LastInsertedId)
-                        If Not NoCount Then Affected = Math.Max(Affected, 0) + n
+                        Affected = Math.Max(Affected, 0) + n
                     End Using
                 Case TypeOf s Is IfStatement
                     Dim x = CType(s, IfStatement)
@@ -101,34 +96,10 @@ Namespace SqlServer
                     ElseIf x.ElseStatement IsNot Nothing Then
                         Stmt(x.ElseStatement)
                     End If
-                Case TypeOf s Is WhileStatement
-                    Dim x = CType(s, WhileStatement)
-                    While Cond(x.Predicate)
-                        Try
-                            Stmt(x.Statement)
-                        Catch b As BreakEx
-                            If Not b.Cont Then Exit While
-                        End Try
-                    End While
-                Case TypeOf s Is BreakStatement
-                    Throw New BreakEx
-                Case TypeOf s Is ContinueStatement
-                    Throw New BreakEx With {.Cont = True}
                 Case TypeOf s Is BeginEndBlockStatement
                     For Each t In CType(s, BeginEndBlockStatement).StatementList.Statements
                         Stmt(t)
                     Next
-                Case TypeOf s Is TryCatchStatement
-                    Dim x = CType(s, TryCatchStatement)
-                    Try
-                        For Each t In x.TryStatements.Statements
-                            Stmt(t)
-                        Next
-                    Catch ex As Exception When Not TypeOf ex Is ReturnEx AndAlso Not TypeOf ex Is BreakEx
-                        For Each t In x.CatchStatements.Statements
-                            Stmt(t)
-                        Next
-                    End Try
                 Case TypeOf s Is ReturnStatement
                     Dim x = CType(s, ReturnStatement)
                     Throw New ReturnEx With {.Value = If(x.Expression Is Nothing, CObj(0), Eval(x.Expression))}
@@ -149,20 +120,6 @@ Namespace SqlServer
                         Catch ex As MySqlException
                         End Try
                     Next
-                Case TypeOf s Is PredicateSetStatement
-                    Dim x = CType(s, PredicateSetStatement)
-                    If (x.Options And SetOptions.NoCount) <> 0 Then NoCount = x.IsOn
-                Case TypeOf s Is SetCommandStatement, TypeOf s Is PrintStatement, TypeOf s Is UseStatement, TypeOf s Is SetTransactionIsolationLevelStatement
-                Case TypeOf s Is BeginTransactionStatement
-                    Raw("START TRANSACTION")
-                Case TypeOf s Is CommitTransactionStatement
-                    Raw("COMMIT")
-                Case TypeOf s Is RollbackTransactionStatement
-                    Raw("ROLLBACK")
-                Case TypeOf s Is RaiseErrorStatement
-                    Throw New Exception(CStr(Eval(CType(s, RaiseErrorStatement).FirstParameter)))
-                Case TypeOf s Is ThrowStatement
-                    Throw New Exception(CStr(Eval(CType(s, ThrowStatement).Message)))
                 Case Else
                     Dim p As New Printer(Me)
                     Raw(p.Ddl(s), p.Params)
@@ -229,18 +186,6 @@ Namespace SqlServer
         End Sub
 
         Sub ExecStmt(sp As ExecuteSpecification)
-            Dim sl = TryCast(sp.ExecutableEntity, ExecutableStringList)
-            If sl IsNot Nothing Then
-                Dim t = String.Concat(sl.Strings.Select(Function(x) CStr(Eval(x))))
-                Dim sv = Vars
-                Vars = New Dictionary(Of String, V)
-                Try
-                    Run(t)
-                Finally
-                    Vars = sv
-                End Try
-                Return
-            End If
             Dim pr = CType(sp.ExecutableEntity, ExecutableProcedureReference)
             Dim n = If(pr.ProcedureReference.ProcedureReference Is Nothing, CStr(Eval(pr.ProcedureReference.ProcedureVariable)), pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value)
             Dim rv = CallRoutine(n, pr.Parameters.Select(Function(a) Tuple.Create(If(a.Variable Is Nothing, Nothing, a.Variable.Name.ToLower()), a.ParameterValue, a.IsOutput)).ToList())
@@ -296,7 +241,7 @@ Namespace SqlServer
                 End If
                 nv(pn) = v
             Next
-            Dim sv = Vars, sn = NoCount, si = Ident, ss = Src
+            Dim sv = Vars, si = Ident, ss = Src
             Vars = nv : Ident = DBNull.Value
             Dim ret As Object = If(rt Is Nothing, CObj(0), DBNull.Value)
             Try
@@ -306,7 +251,7 @@ Namespace SqlServer
             Catch r As ReturnEx
                 ret = r.Value
             Finally
-                Vars = sv : NoCount = sn : Ident = si : Src = ss
+                Vars = sv : Ident = si : Src = ss
             End Try
             For Each o In outs
                 GetVar(o.Item2).Value = Coerce(nv(o.Item1).Value, GetVar(o.Item2))
@@ -346,7 +291,7 @@ Namespace SqlServer
         End Function
 
         Function Cmd(sql As String, ps As Dictionary(Of String, Object)) As MySqlCommand
-            Dim c As New MySqlCommand(sql, Cn.Cn, Cn.Tx) With {.CommandTimeout = Timeout}
+            Dim c As New MySqlCommand(sql, Cn.Cn) With {.CommandTimeout = Timeout}
             If ps IsNot Nothing Then
                 For Each kv In ps
                     c.Parameters.AddWithValue(kv.Key, kv.Value)

@@ -31,7 +31,7 @@ Namespace SqlServer
 
     Public Class TSqlConnection
         Inherits DbConnection
-        Friend Cn As MySqlConnection, Tx As MySqlTransaction
+        Friend Cn As MySqlConnection
         Private cs As String = ""
         Public Sub New()
         End Sub
@@ -93,7 +93,6 @@ Namespace SqlServer
         End Sub
         Public Overrides Sub Close()
             If Cn IsNot Nothing Then Cn.Close()
-            Tx = Nothing
         End Sub
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing AndAlso Cn IsNot Nothing Then Cn.Dispose() : Cn = Nothing
@@ -103,36 +102,11 @@ Namespace SqlServer
             Cn.ChangeDatabase(n)
         End Sub
         Protected Overrides Function BeginDbTransaction(il As IsolationLevel) As DbTransaction
-            Tx = Cn.BeginTransaction()
-            Return New TSqlTransaction(Me)
+            Throw New NotSupportedException()
         End Function
         Protected Overrides Function CreateDbCommand() As DbCommand
             Return New TSqlCommand With {.Connection = Me}
         End Function
-    End Class
-
-    Public Class TSqlTransaction
-        Inherits DbTransaction
-        Private c As TSqlConnection
-        Friend Sub New(cn As TSqlConnection)
-            c = cn
-        End Sub
-        Protected Overrides ReadOnly Property DbConnection As DbConnection
-            Get
-                Return c
-            End Get
-        End Property
-        Public Overrides ReadOnly Property IsolationLevel As IsolationLevel
-            Get
-                Return IsolationLevel.ReadCommitted
-            End Get
-        End Property
-        Public Overrides Sub Commit()
-            c.Tx.Commit() : c.Tx = Nothing
-        End Sub
-        Public Overrides Sub Rollback()
-            c.Tx.Rollback() : c.Tx = Nothing
-        End Sub
     End Class
 
     Public Class TSqlCommand
