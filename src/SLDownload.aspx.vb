@@ -1,4 +1,3 @@
-Imports System.Data.Common
 Imports System.IO
 
 Public Class SLDownload
@@ -25,48 +24,35 @@ Public Class SLDownload
 
     ''' <summary>The sales lists that SalesLists shows for the filters its export link passes, ordered by priority.</summary>
     Private Sub LoadData()
-        Dim strSQL As String = String.Empty
-        Try
-            Using cn As DbConnection = DbProviderFactories.GetFactory(ConfigurationManager.ConnectionStrings("iInvMgmt").ProviderName).CreateConnection(), cmd As DbCommand = cn.CreateCommand()
-                Dim sWhere As String = String.Empty, qs As NameValueCollection = Request.QueryString
-                Dim P = Function(Value As Object) As String
-                            Dim prm As DbParameter = cmd.CreateParameter()
-                            prm.ParameterName = "@p" & cmd.Parameters.Count
-                            prm.Value = Value
-                            cmd.Parameters.Add(prm)
-                            Return prm.ParameterName
-                        End Function
-                ' Description takes the match syntax of GetMatchCond (=x, >x, <x, >=x, <=x, <>x, otherwise contains x).
-                If qs("Description") <> "" Then
-                    Dim m As Match = Regex.Match(qs("Description"), "^(>=|<=|<>|[=<>])(.*)$", RegexOptions.Singleline)
-                    sWhere &= " AND SL.Description " & If(m.Success, m.Groups(1).Value & " " & P(Trim(m.Groups(2).Value)), "LIKE " & P("%" & qs("Description") & "%"))
-                End If
-                If qs("Type") <> "" Then sWhere &= " AND SL.Type = " & P(qs("Type"))
-                If qs("Location") <> "" Then sWhere &= " AND SF.LocationID = " & P(NZInt(qs("Location"), 0))
-                If qs("ContactGroup") <> "" Then sWhere &= " AND SF.ForTagName = " & P(qs("ContactGroup"))
-                If IsDate(qs("MinDate")) And IsDate(qs("MaxDate")) Then
-                    sWhere &= " AND SF.ActiveFrom <= " & P(CDate(qs("MinDate"))) & " AND ISNULL(DATEADD(d,1,SF.ActiveTo),GETDATE()) >= " & P(CDate(qs("MaxDate")))
-                ElseIf IsDate(qs("MinDate")) Then
-                    sWhere &= " AND SF.ActiveFrom >= " & P(CDate(qs("MinDate")))
-                ElseIf IsDate(qs("MaxDate")) Then
-                    sWhere &= " AND ISNULL(DATEADD(d,1,SF.ActiveTo),GETDATE()) <= " & P(CDate(qs("MaxDate")))
-                End If
-                If Len(sWhere) > 5 Then sWhere = " WHERE " & Mid(sWhere, 6)
-                strSQL = "SELECT SL.SLID, SL.Description, SLT.Description AS Type, IL.Name AS Location, SF.ForTagName AS ContactGroup, SF.ActiveFrom, SF.ActiveTo, SF.Priority" &
-                    " FROM tblINVSalesList SL INNER JOIN tblINVLookup SLT ON SL.Type = SLT.LookupKey AND SLT.LookupCat = 'SalesListType'" &
-                    " INNER JOIN tblINVSalesListFor SF ON SL.SLID = SF.SLID LEFT OUTER JOIN tblINVLocations IL ON SF.LocationID = IL.LocationID" &
-                    sWhere & " ORDER BY SF.Priority, SL.SLID"
-                cmd.CommandText = strSQL
-                cn.ConnectionString = ConnStr
-                cn.Open()
-                Dim dt As New DataTable
-                dt.Load(cmd.ExecuteReader())
-                dgSalesLists.DataSource = dt
-                dgSalesLists.DataBind()
-            End Using
-        Catch ex As Exception
-            FileLog2("SLDownload->LoadData()->ex.Message:" & ex.Message & vbCrLf & "strSQL:" & strSQL, 0)
-        End Try
+        Dim sWhere As String = String.Empty, qs As NameValueCollection = Request.QueryString, prms As New List(Of Object)
+        Dim P = Function(Value As Object) As String
+                    prms.Add(Value)
+                    Return "@p" & (prms.Count - 1)
+                End Function
+        ' Description takes the match syntax of GetMatchCond (=x, >x, <x, >=x, <=x, <>x, otherwise contains x).
+        If qs("Description") <> "" Then
+            Dim m As Match = Regex.Match(qs("Description"), "^(>=|<=|<>|[=<>])(.*)$", RegexOptions.Singleline)
+            sWhere &= " AND SL.Description " & If(m.Success, m.Groups(1).Value & " " & P(Trim(m.Groups(2).Value)), "LIKE " & P("%" & qs("Description") & "%"))
+        End If
+        If qs("Type") <> "" Then sWhere &= " AND SL.Type = " & P(qs("Type"))
+        If qs("Location") <> "" Then sWhere &= " AND SF.LocationID = " & P(NZInt(qs("Location"), 0))
+        If qs("ContactGroup") <> "" Then sWhere &= " AND SF.ForTagName = " & P(qs("ContactGroup"))
+        If IsDate(qs("MinDate")) And IsDate(qs("MaxDate")) Then
+            sWhere &= " AND SF.ActiveFrom <= " & P(CDate(qs("MinDate"))) & " AND ISNULL(DATEADD(d,1,SF.ActiveTo),GETDATE()) >= " & P(CDate(qs("MaxDate")))
+        ElseIf IsDate(qs("MinDate")) Then
+            sWhere &= " AND SF.ActiveFrom >= " & P(CDate(qs("MinDate")))
+        ElseIf IsDate(qs("MaxDate")) Then
+            sWhere &= " AND ISNULL(DATEADD(d,1,SF.ActiveTo),GETDATE()) <= " & P(CDate(qs("MaxDate")))
+        End If
+        If Len(sWhere) > 5 Then sWhere = " WHERE " & Mid(sWhere, 6)
+        Dim strSQL As String = "SELECT SL.SLID, SL.Description, SLT.Description AS Type, IL.Name AS Location, SF.ForTagName AS ContactGroup, SF.ActiveFrom, SF.ActiveTo, SF.Priority" &
+            " FROM tblINVSalesList SL INNER JOIN tblINVLookup SLT ON SL.Type = SLT.LookupKey AND SLT.LookupCat = 'SalesListType'" &
+            " INNER JOIN tblINVSalesListFor SF ON SL.SLID = SF.SLID LEFT OUTER JOIN tblINVLocations IL ON SF.LocationID = IL.LocationID" &
+            sWhere & " ORDER BY SF.Priority, SL.SLID"
+        Dim dt As DataTable = Nothing
+        ExecSQLDR(strSQL, dt, 240, False, "", prms)
+        dgSalesLists.DataSource = dt
+        dgSalesLists.DataBind()
     End Sub
 
 End Class

@@ -30,12 +30,18 @@ Public Module modData
         Return cn
     End Function
 
-    Private Function Run(Of T)(strSQL As String, CmdTimeoutSecs As Integer, EnableLogging As Boolean, ByRef strError As String, fn As Func(Of DbCommand, T), ErrValue As T) As T
+    Private Function Run(Of T)(strSQL As String, CmdTimeoutSecs As Integer, EnableLogging As Boolean, ByRef strError As String, fn As Func(Of DbCommand, T), ErrValue As T, Optional Params As IList(Of Object) = Nothing) As T
         If EnableLogging Then modLogging.Log("modData", strSQL, SeverityLvl.DebugInfo)
         Try
             Using cn As DbConnection = OpenConnection(), cmd As DbCommand = cn.CreateCommand()
                 cmd.CommandText = strSQL
                 cmd.CommandTimeout = CmdTimeoutSecs
+                For i As Integer = 0 To If(Params Is Nothing, 0, Params.Count) - 1
+                    Dim prm As DbParameter = cmd.CreateParameter()
+                    prm.ParameterName = "@p" & i
+                    prm.Value = Params(i)
+                    cmd.Parameters.Add(prm)
+                Next
                 Return fn(cmd)
             End Using
         Catch ex As Exception
@@ -45,8 +51,8 @@ Public Module modData
         End Try
     End Function
 
-    ''' <summary>Fills dt (always a new table) from the first result set; returns its row count, 0 on error.</summary>
-    Public Function ExecSQLDR(strSQL As String, ByRef dt As DataTable, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "") As Integer
+    ''' <summary>Fills dt (always a new table) from the first result set; returns its row count, 0 on error. Params are @p0, @p1, ...</summary>
+    Public Function ExecSQLDR(strSQL As String, ByRef dt As DataTable, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "", Optional Params As IList(Of Object) = Nothing) As Integer
         Dim tbl As New DataTable
         dt = tbl
         Return Run(strSQL, CmdTimeoutSecs, EnableLogging, strError,
@@ -64,7 +70,7 @@ Public Module modData
                     End While
                 End Using
                 Return tbl.Rows.Count
-            End Function, 0)
+            End Function, 0, Params)
     End Function
 
     Public Function ExecSQLScalar(strSQL As String, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "") As Object

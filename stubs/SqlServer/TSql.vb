@@ -15,18 +15,6 @@ Namespace SqlServer
         Public Overrides Function CreateParameter() As DbParameter
             Return New MySqlParameter
         End Function
-        Public Overrides Function CreateDataAdapter() As DbDataAdapter
-            Return New TSqlDataAdapter
-        End Function
-    End Class
-
-    Public Class TSqlDataAdapter
-        Inherits DbDataAdapter
-        Public Sub New()
-        End Sub
-        Public Sub New(c As DbCommand)
-            SelectCommand = c
-        End Sub
     End Class
 
     Public Class TSqlConnection
