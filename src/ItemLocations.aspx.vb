@@ -62,7 +62,7 @@ Public Class ItemLocations
         strSQL &= "LEFT OUTER JOIN tblInvItemReorder IR ON IR.LocationID = MM.LocationID AND MD.SKU = IR.SKU "
         strSQL &= "WHERE MD.SKU = " & SQLQuotes(Server.UrlDecode(Request.QueryString("SKU")), DBType.DBStringN) & strWhere
         strSQL &= " GROUP BY " & strLocationDisplayField & ", MM.LocationID, MD.SKU, IM.UOM, IM.Description, IR.ReorderQty "
-        strSQL &= "ORDER BY L.Name"
+        strSQL &= "ORDER BY " & strLocationDisplayField
 
         dt = Nothing
         If ExecSQLDR(strSQL, dt, 240, False, "") > 0 Then
