@@ -35,7 +35,7 @@ Public Class ItemTests
         s.Get("ImageUpload.aspx?" & query)
         Dim input = Regex.Match(s.Html, "<input[^>]*type=""file""[^>]*name=""([^""]+)""|<input[^>]*name=""([^""]+)""[^>]*type=""file""")
         Dim ch As New Dictionary(Of String, String)
-        If isDefault Then ch(s.NameOf("cbxDefault")) = "on"
+        If isDefault Then ch(s.FieldName("cbxDefault")) = "on"
         s.Post("btnUpload", ch, files:=New Dictionary(Of String, String) From {{input.Groups(1).Value & input.Groups(2).Value, file}})
     End Sub
 
@@ -117,7 +117,7 @@ Public Class ItemTests
     Public Sub Job16_EditUserDefinedFields()
         Dim s As New Site, sku = CreateItem(s), note = "Notes " & Guid.NewGuid().ToString("N")
         s.Get("ItemMain.aspx?SKU=" & sku)
-        s.Post("btnSave", New Dictionary(Of String, String) From {{s.NameOf("txtTextM"), note}, {s.NameOf("dpDate"), "2 Mar 2021"}})
+        s.Post("btnSave", New Dictionary(Of String, String) From {{s.FieldName("txtTextM"), note}, {s.FieldName("dpDate"), "2 Mar 2021"}})
         Assert.Contains("Item is saved successfully", s.Html)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains(note & "</textarea>", s.Html)
@@ -324,7 +324,7 @@ Public Class ItemTests
         s.Post("btnSave", New Dictionary(Of String, String) From {{"iddlBaseCurrency", "NZD"}})
         s.Get("SalesListPricing.aspx")
         s.Post("btnGenerate", New Dictionary(Of String, String) From {{"ddlSL1", "1"}, {"txtSKU", "=" & sku}})
-        s.Post("btnUpdate", New Dictionary(Of String, String) From {{s.NameOf("txtUP1"), "41"}})
+        s.Post("btnUpdate", New Dictionary(Of String, String) From {{s.FieldName("txtUP1"), "41"}})
         Assert.DoesNotContain("SKU already exists", s.Html)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("value=""$41.00""", s.Html)

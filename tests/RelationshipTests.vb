@@ -8,7 +8,7 @@ Public Class RelationshipTests
     Private Shared Function NewChild(s As Site, Parent As String, Optional UOM As String = "750ml") As String
         Dim before = s.Get("RelatedItems.aspx?SKU=" & Parent)
         s.Get(Add & Parent & "&add=chd&mode=new")
-        s.Post("sbAddChild", New Dictionary(Of String, String) From {{s.NameOf("txtQty"), "1"}, {s.NameOf("ddlChildUOM"), UOM}})
+        s.Post("sbAddChild", New Dictionary(Of String, String) From {{s.FieldName("txtQty"), "1"}, {s.FieldName("ddlChildUOM"), UOM}})
         Assert.Contains("self.close()", s.Html)
         s.Get("RelatedItems.aspx?SKU=" & Parent)
         Dim sku = Regex.Matches(s.Html, Regex.Escape(Parent) & "-\d+").Cast(Of Match).Select(Function(m) m.Value).First(Function(v) Not before.Contains(">" & v & "<"))
@@ -40,7 +40,7 @@ Public Class RelationshipTests
         For i = 1 To 2
             s.Get(Add & c & "&add=rel&mode=new")
             Assert.Contains("Add New Relationship", s.Html)
-            s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("actb$hfld"), "SP-00001"}, {s.NameOf("txtParentQty"), "1"}, {s.NameOf("txtChildQty"), "2"}, {s.NameOf("ddlRelType"), "PC"}})
+            s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("actb$hfld"), "SP-00001"}, {s.FieldName("txtParentQty"), "1"}, {s.FieldName("txtChildQty"), "2"}, {s.FieldName("ddlRelType"), "PC"}})
         Next
         Assert.Contains("Existing relationship, please double check fields", s.Html)
         s.Get("RelatedItems.aspx?SKU=" & c)
@@ -67,8 +67,8 @@ Public Class RelationshipTests
         Dim id = Regex.Match(s.Html, "AddRelatedItem\.aspx\?id=(\d+)&(?:amp;)?mode=edit").Groups(1).Value
         s.Get("../ItemRelationship/AddRelatedItem.aspx?id=" & id & "&mode=edit")
         Assert.Contains("Save Changes", s.Html)
-        Assert.Equal(c, s.Fields()(s.NameOf("actb$hfld")))
-        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("txtChildQty"), "3"}, {s.NameOf("txtParentQty"), "7"}})
+        Assert.Equal(c, s.Fields()(s.FieldName("actb$hfld")))
+        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("txtChildQty"), "3"}, {s.FieldName("txtParentQty"), "7"}})
         Assert.Contains("self.close()", s.Html)
         s.Get("RelatedItems.aspx?SKU=" & c)
         Assert.Matches(">7\.0*<[\s\S]*>3\.0*<", s.Html)
@@ -78,7 +78,7 @@ Public Class RelationshipTests
     Public Sub DeleteRelationshipReloads()
         Dim s As New Site, c = NewChild(s, "GN-00001")
         s.Get(Add & c & "&add=rel&mode=new")
-        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("actb$hfld"), "SP-00001"}})
+        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("actb$hfld"), "SP-00001"}})
         s.Get("RelatedItems.aspx?SKU=" & c)
         s.Post(eventTarget:=PostBackTarget(s, "dgChildItems\$[^'&]*\$lbnDelete"))
         Assert.Contains("window.location = window.location", s.Html)
@@ -91,7 +91,7 @@ Public Class RelationshipTests
     Public Sub RelationshipFormRequiresSkuAndNumericQuantities()
         Dim s As New Site
         s.Get(Add & "GN-00001&add=rel&mode=new")
-        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("txtChildQty"), "x"}})
+        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("txtChildQty"), "x"}})
         Assert.Contains("Please enter SKU", s.Html)
         Assert.Contains("Please enter numeric value for Child Qty", s.Html)
         Assert.DoesNotContain("self.close()", s.Html)
@@ -102,7 +102,7 @@ Public Class RelationshipTests
         Dim s As New Site, c = NewChild(s, "GN-00001")
         s.Get("ItemRelatedItems.aspx?SKU=" & c)
         Assert.Contains("GN-00001", s.Html)
-        Dim pick = Function(sku As String) s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("actb$hfld"), sku}, {s.NameOf("iddlRelType"), "PC"}})
+        Dim pick = Function(sku As String) s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("actb$hfld"), sku}, {s.FieldName("iddlRelType"), "PC"}})
         pick("GN-00001")
         Assert.Contains("Possible circular reference error!", s.Html)
         pick("SP-00001")
@@ -118,13 +118,13 @@ Public Class RelationshipTests
         Dim s As New Site
         s.Get(Add & "GN-00001&add=rel&mode=new")
         Dim f = s.Fields()
-        f("__CALLBACKID") = s.NameOf("actb$hfld").Replace("$hfld", "")
+        f("__CALLBACKID") = s.FieldName("actb$hfld").Replace("$hfld", "")
         f("__CALLBACKPARAM") = "Harbour"
         Dim reply = s.Client.PostAsync(s.Url, New FormUrlEncodedContent(f)).Result.Content.ReadAsStringAsync().Result
         Assert.Contains("""d"":""Harbour Dry Gin (SP-00001)"",""k"":""SP-00001""", reply)
-        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.NameOf("actb$hfld"), "SP-00001"}, {s.NameOf("txtChildQty"), ""}})
+        s.Post("sbtnAdd", New Dictionary(Of String, String) From {{s.FieldName("actb$hfld"), "SP-00001"}, {s.FieldName("txtChildQty"), ""}})
         Assert.Contains("Please enter Child Qty", s.Html)
-        Assert.Equal("SP-00001", s.Fields()(s.NameOf("actb$hfld")))
+        Assert.Equal("SP-00001", s.Fields()(s.FieldName("actb$hfld")))
         Assert.Contains("/iInvMgmt/Inventory/ItemViewer.htm?SKU=", s.Html)
     End Sub
 End Class

@@ -97,8 +97,4 @@ Public Class Site
         Assert.Contains("Setting Saved Successfully", Html)
         Return old
     End Function
-
-    Public Function [NameOf](id As String) As String
-        Return FieldName(id)
-    End Function
 End Class
