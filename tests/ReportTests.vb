@@ -75,7 +75,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub PrintPageRunsThePrintStandIn()
+    Public Sub PrintPageAlertsWithoutAPrintJob()
         Dim s As New Site
         s.Get("InvMovementRpt.aspx")
         Assert.Contains("<iframe id=""fmPrintPDF""", s.Html)
