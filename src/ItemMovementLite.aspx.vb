@@ -538,10 +538,10 @@ ErrHandler:
             "INNER JOIN tblINVLookup il " & _
             "ON im.Type = il.LookupKey " & _
             "WHERE md.Line_No = " & ParentLineNo & " " & _
-            "AND md.MovementID = " & SQLQuotes(ViewState("MovementID"), DBType.DBStringN) & " " & _
+            "AND md.MovementID = @p0 " & _
             "AND md.SKU = " & SQLQuotes(ParentSKU, DBType.DBStringN)
 
-        ExecSQLDR(SQL, dt)
+        ExecSQLDR(SQL, dt, 240, False, "", {ViewState("MovementID")})
 
         ViewState("SubItems") = dt
         e.DetailTableView.DataSource = ViewState("SubItems")

@@ -77,10 +77,10 @@ Public Module modData
         Return Run(Of Object)(strSQL, CmdTimeoutSecs, EnableLogging, strError, Function(cmd) cmd.ExecuteScalar(), Nothing)
     End Function
 
-    ''' <summary>Returns the rows affected, summed over the batch; 0 on error.</summary>
-    Public Function ExecSQLNonQuery(strSQL As String, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "") As Integer
+    ''' <summary>Returns the rows affected, summed over the batch; 0 on error. Params are @p0, @p1, ...</summary>
+    Public Function ExecSQLNonQuery(strSQL As String, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "", Optional Params As IList(Of Object) = Nothing) As Integer
         If Trim(strSQL) = "" Then Return 0
-        Return Run(strSQL, CmdTimeoutSecs, EnableLogging, strError, Function(cmd) cmd.ExecuteNonQuery(), 0)
+        Return Run(strSQL, CmdTimeoutSecs, EnableLogging, strError, Function(cmd) cmd.ExecuteNonQuery(), 0, Params)
     End Function
 
     ''' <summary>Renders a value as an SQL literal; Nothing, DBNull and empty numbers or dates give NULL.</summary>

@@ -2,7 +2,7 @@
 Public Module modDocument
     ''' <summary>Deletes the document record and its file; True when the record was deleted.</summary>
     Public Function DeleteDocument(DocID As Object, FileName As String, ByRef strError As String) As Boolean
-        If ExecSQLNonQuery("DELETE FROM tblComDocument WHERE DocID = " & SQLQuotes(DocID, DBType.DBNumeric) & " AND FileName = " & SQLQuotes(FileName, DBType.DBStringN), 240, False, strError) <= 0 Then
+        If ExecSQLNonQuery("DELETE FROM tblComDocument WHERE DocID = @p0 AND FileName = @p1", 240, False, strError, {NZInt(DocID), FileName}) <= 0 Then
             strError &= "Unable to delete the document."
             Return False
         End If

@@ -24,12 +24,18 @@ Public Class SettingsTests
         Return Regex.Match(row.Value, "__doPostBack\((?:'|&#39;)([^'&]*" & id & ")").Groups(1).Value
     End Function
 
-    Private Shared Function Sql(query As String) As String
-        Dim p = Process.Start(New ProcessStartInfo("mariadb", "--no-defaults -h127.0.0.1 -P33061 -uroot -N iinv") With {
-            .RedirectStandardInput = True, .RedirectStandardOutput = True, .UseShellExecute = False})
-        p.StandardInput.WriteLine(query) : p.StandardInput.Close()
-        Dim r = p.StandardOutput.ReadToEnd() : p.WaitForExit()
-        Return r.Trim()
+    ' Runs SQL through the T-SQL stand-in with the values as @p0, @p1, ...; returns the first value.
+    Private Shared Function Sql(query As String, ParamArray values As Object()) As Object
+        Using cn As New SqlServer.TSqlConnection("Data Source=127.0.0.1,33061;Initial Catalog=iinv;User ID=root;Password="), cmd = cn.CreateCommand()
+            cn.Open()
+            cmd.CommandText = query
+            For i = 0 To values.Length - 1
+                Dim p = cmd.CreateParameter()
+                p.ParameterName = "@p" & i : p.Value = values(i)
+                cmd.Parameters.Add(p)
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
     End Function
 
     Private Shared Function PostJson(action As String, data As String) As String
@@ -101,13 +107,13 @@ Public Class SettingsTests
     <Fact>
     Public Sub Job73_DeleteDocument()
         Dim s As New Site, name = "doc" & NewKey() & ".txt"
-        Dim id = Sql("INSERT INTO tblComDocument (DocName, FileName, CreatedBy) VALUES ('Test document', '" & name & "', 1); SELECT LAST_INSERT_ID();")
+        Dim id = CInt(Sql("INSERT INTO tblComDocument (DocName, FileName, CreatedBy) VALUES ('Test document', @p0, 1); SELECT SCOPE_IDENTITY()", name))
         s.Get("DeleteDocument.aspx?DocID=" & id)
         Assert.Contains(name, s.Html)
         s.Post(eventTarget:=RowLink(s, name, "ctl\d+"))
         Assert.Contains("No document record found.", s.Html)
         Assert.Contains("getElementById('hRefresh')", s.Html)
-        Assert.Equal("0", Sql("SELECT COUNT(*) FROM tblComDocument WHERE DocID = " & id))
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM tblComDocument WHERE DocID = @p0", id)))
         s.Get("DeleteDocument.aspx?DocID=999999")
         Assert.Contains("No document record found.", s.Html)
     End Sub
