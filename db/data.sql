@@ -45,7 +45,7 @@ INSERT INTO tblINVLookup (LookupCat, LookupKey, Description, DispOrder) VALUES
 GO
 -- Lookups page groups: LookupKey = category, DispOrder = the edit page's DO mode (1 = with display order).
 INSERT INTO tblINVLookup (LookupCat, LookupKey, Description, DispOrder) VALUES
-('LookupEdit', 'ItemType', 'Item types', 1), ('LookupEdit', 'ItemStatus', 'Item status', 1),
+('LookupEdit', 'LookupEdit', '- Lookup Edit Group -', 1), ('LookupEdit', 'ItemType', 'Item types', 1), ('LookupEdit', 'ItemStatus', 'Item status', 1),
 ('LookupEdit', 'UOM', 'Units of measure', 1), ('LookupEdit', 'MovementStatus', 'Movement status', 1),
 ('LookupEdit', 'LocationType', 'Location types', 1), ('LookupEdit', 'SalesListType', 'Sales list types', 1),
 ('LookupEdit', 'HousePourSize', 'House pour sizes (ml)', 1), ('LookupEdit', 'MoveCat', 'Movement categories', 1),
@@ -90,7 +90,9 @@ GO
 INSERT INTO tblSecLoginRoles (LoginID, RoleName) VALUES (1, 'InvAdmin'), (2, 'Staff')
 GO
 INSERT INTO tblPrintReports (ReportKey, ReportName, SqlText) VALUES ('BarCodeSheet', 'Barcode sheet',
-'SELECT IM.SKU, IM.Description, IM.Barcode, ISNULL(SL.Qty, 1) AS Qty FROM tblINVShortlist SL INNER JOIN tblINVItemMaster IM ON SL.SKU = IM.SKU WHERE SL.LoginID = @LoginID AND SL.SearchID = 0 ORDER BY IM.SKU')
+'SELECT IM.SKU, IM.Description, IM.Barcode, ISNULL(SL.Qty, 1) AS Qty FROM tblINVShortlist SL INNER JOIN tblINVItemMaster IM ON SL.SKU = IM.SKU WHERE SL.LoginID = @LoginID AND SL.SearchID = 0 ORDER BY IM.SKU'),
+('InvMovementRpt', 'Stock at location',
+'SELECT MD.SKU, IM.Description, SUM(MD.Qty) AS Qty FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID INNER JOIN tblINVItemMaster IM ON MD.SKU = IM.SKU WHERE MM.LocationID = CAST(@Params AS int) AND MM.Status <> ''X'' AND MM.Status <> ''P'' GROUP BY MD.SKU, IM.Description ORDER BY MD.SKU')
 GO
 INSERT INTO tblINVItemMaster (SKU, FinCenter, Description, Type, AverageCost, LowestCost, HighestCost, LastCost, RRP, UOM, SupplierRoleID, SupplierName, Status, BaseCurrency, CreatedBy, CreatedDate, Size, Barcode, UDF0, UDF1, UDF2, UDF3, UDF4, UDF5, UDF6) VALUES
 ('WN-00001', 'HQ', 'Barossa Shiraz 2019', 'WN', 12.5, 12.5, 12.5, 12.5, 29, '750ml', 1, 'Vine Imports Pty Ltd', 'A', 'AUD', 1, '20240101', '750ml', '9300000000011', '2019', 'Australia', '2020-06-01', '$15.00', 'Dark fruit, pepper', 'False', 'Cellar'),

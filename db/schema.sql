@@ -556,8 +556,17 @@ BEGIN
   UPDATE tblINVItemMaster SET SKU = @New WHERE SKU = @GUID
   IF @@ROWCOUNT = 0 RETURN
   UPDATE tblINVItemImages SET SKU = @New WHERE SKU = @GUID
+  UPDATE tblINVSalesListDetails SET SKU = @New WHERE SKU = @GUID
   SET @OUTSKU = @New
 END
+GO
+-- A new item gets its row in the default sales list (AppSettings DEFAULTSALESLISTID) at its UOM and RRP.
+CREATE TRIGGER trINV_ItemMaster_Insert ON tblINVItemMaster AFTER INSERT
+AS
+INSERT INTO tblINVSalesListDetails (SLID, SKU, UOM, UnitPrice)
+SELECT SL.SLID, i.SKU, i.UOM, ISNULL(i.RRP, 0) FROM inserted i
+INNER JOIN tblINVLookup L ON L.LookupCat = 'AppSettings' AND L.LookupKey = 'DEFAULTSALESLISTID'
+INNER JOIN tblINVSalesList SL ON SL.SLID = CAST(L.Description AS int)
 GO
 -- After an item is saved: keeps its row in the default sales list (AppSettings DEFAULTSALESLISTID)
 -- in step with the item's UOM and RRP, adding the row for a new item.

@@ -39,6 +39,7 @@ Public Class InvMovementRpt
         Dim strParam As String = String.Empty
         Dim jobid As Integer
 
+        jobid = BizCubeMain.PrintMain.RequestPrintReport("InvMovementRpt", ddlLocation.SelectedValue, ConnStr, IGWebAppSecure.Main.GetCurrentLoginID(), "", "", False, strParam, False, "")
         If jobid > 0 Then
             Dim print As String = FetchPrintJobHTML(jobid, False, 500, 500, strParam, "MyFile.pdf")
             If Len(print) > 0 Then

@@ -151,7 +151,7 @@ Public Class InvMvRpt
                 ' When a destination is given, only goods out are computed. The other columns are
                 ' constant placeholders so the repeater bindings and footer totals still find
                 ' every column.
-                PSQL.strFields = "IM.SKU, IM.Description, UOM, 0 AS CURBAL, 0 AS CURBALV, 0 AS BAL, 0 AS BALV, 0 AS ICO, 0 AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, '' AS Err, NULL AS RQty, 0 AS Reorder"
+                PSQL.strFields = "IM.SKU, IM.Description, UOM, 0 AS CURBAL, 0 AS CURBALV, 0 AS BAL, 0 AS BALV, 0 AS ICO, 0 AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, '' AS Err, 0 AS Reorder"
                 PSQL.strFrom = "tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strPPCFilter & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU"
             Else
                 ' Items with UOM 'M' and no ReorderQty use 5. For example, a balance of 3 gives

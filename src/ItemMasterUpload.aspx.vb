@@ -68,6 +68,11 @@ Partial Public Class ItemMasterUpload
                                 End If
                             Next
                         End If
+                        ' The sheet's rows go into the import table under a new ImportID, and the
+                        ' import runs on them.
+                        ViewState("ImportID") = modData.GetNextNo("ImportID", strTableName)
+                        ImportSheet(strExcelFile, strExt, strSpecImport, strTableColList, strTableName, ViewState("ImportID"))
+                        ProcessImport(lblError.Text)
                     Case Else
                         lblError.Text &= "<li>Please select an excel file (.xls, .xlsx) to upload.</li>"
                 End Select
@@ -82,6 +87,28 @@ Partial Public Class ItemMasterUpload
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' Reads the ColList columns of the sheet SheetName through OLE DB, as UploadMovement reads its
+    ''' sheet, and adds each row to TableName under ImportID with empty ImportRemarks.
+    ''' </summary>
+    Private Sub ImportSheet(FilePath As String, Extension As String, SheetName As String, ColList As String, TableName As String, ImportID As Integer)
+        Dim dt As New DataTable
+        Try
+            Dim strConnection As String = If(LCase(Extension) = ".xls", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=2""",
+                                             "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & FilePath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
+            Using da As New OleDb.OleDbDataAdapter("SELECT " & ColList & " FROM [" & SheetName & "$]", strConnection)
+                da.Fill(dt)
+            End Using
+            Dim Cols() As String = Split(ColList, ",")
+            Dim strSQL As String = "INSERT INTO " & TableName & " (ImportID, ImportRemarks, " & ColList & ") VALUES (@p0, ''" & String.Concat(Cols.Select(Function(c, i) ", @p" & (i + 1))) & ")"
+            For Each dr As DataRow In dt.Rows
+                modData.ExecSQLNonQuery(strSQL, 240, False, "", {CObj(ImportID)}.Concat(Cols.Select(Function(c) dr(Trim(c)))).ToList())
+            Next
+        Catch ex As Exception
+            FileLog2("ItemMasterUpload> ImportSheet> ex.Message> " & ex.Message, 0)
+        End Try
+    End Sub
 
     Protected Sub ProcessImport(Optional ByRef strError As String = "")
         Dim intRows As Integer = 0, iThread As System.Threading.Thread = Nothing

@@ -231,7 +231,7 @@ ErrHandler:
         ' The master is created with status 'P'. It only counts in the daily summary after
         ' btnConfirm sets it to 'C'.
         If ViewState("MovementID") Is Nothing Then
-            MovementID = iInvMgmt.CreateMovementMasterAutoGenID(dteRecDate.Text, iddlLocation.SelectedValue, "", MovementType.Outgoing, "P", , , , , iddlMoveCat.SelectedValue, , , , , iddlMoveType.SelectedValue, lblError.Text)
+            MovementID = iInvMgmt.CreateMovementMasterAutoGenID(dteRecDate.Text, iddlLocation.SelectedValue, Nothing, MovementType.Outgoing, "P", , , , , iddlMoveCat.SelectedValue, , , , , iddlMoveType.SelectedValue, lblError.Text)
             ViewState("MovementID") = MovementID
         End If
 
@@ -553,16 +553,18 @@ ErrHandler:
         Dim intParentLine As Integer
         Select Case e.CommandName
             Case "RemoveParent"
-                ' A missing argument becomes 0. Only lines of the current pending movement with
-                ' that Line_No are deleted.
+                ' A missing argument becomes 0. Lines of the current pending movement with that
+                ' Line_No are deleted, together with the line its detail table shows (a house
+                ' pour's ParentLineNo/ParentSKU).
                 intParentLine = NZInt(e.CommandArgument, 0)
+                Dim dataItem As GridDataItem = CType(e.Item, GridDataItem)
 
                 SQL = "DELETE md FROM tblINVMovementDetails md " & _
                     "INNER JOIN tblINVMovementMaster mm " & _
                     "ON md.MovementID = mm.MovementID " & _
                     "WHERE mm.MovementID = " & SQLQuotes(ViewState("MovementID"), DBType.DBStringN) & " " & _
-                    "AND md.Line_No = " & NZInt(intParentLine, 0)
-                ExecSQLNonQuery(SQL)
+                    "AND (md.Line_No = " & NZInt(intParentLine, 0) & " OR (md.Line_No = @p0 AND md.SKU = @p1))"
+                ExecSQLNonQuery(SQL, 240, False, "", {NZInt(dataItem.GetDataKeyValue("ParentLineNo"), 0), NZStr(dataItem.GetDataKeyValue("ParentSKU"), "")})
 
                 LoadItemList(CStr(ViewState("MovementID")))
         End Select

@@ -48,9 +48,9 @@ Public Class iInvMgmtSettings
                     'Make sure the new lookup group (if it is a new one) is listed b4 we reload the datagrid.
                     ddlCategory.ConnectionString = ConnStr
                     ddlCategory.Populate(False, , )
-                    ' Populate drops the hand-added group entry, so it is added back before reselecting it.
-                    If ddlCategory.Items.FindByValue("Cat=LookupEdit&DO=1") Is Nothing Then ddlCategory.Items.Add(New ListItem("- Lookup Edit Group -", "Cat=LookupEdit&DO=1"))
-                    ddlCategory.SelectedValue = "Cat=LookupEdit&DO=1"
+                    ' Reselect only if the entry exists, since setting SelectedValue to a value
+                    ' not in the list throws.
+                    If ddlCategory.Items.FindByValue("Cat=LookupEdit&DO=1") IsNot Nothing Then ddlCategory.SelectedValue = "Cat=LookupEdit&DO=1"
                 End If
                 Load_DG()
 

@@ -176,7 +176,7 @@ Public Class MoveMain
                 GetNextMovementID(ddlType.SelectedValue, sCurMovID, sCurMovIDRef)
 
                 If txtMoveID.Text <> sCurMovID Then
-                    If Right(txtMoveID.Text, 3) <> "-S" & ddlType.SelectedValue Or Right(txtMoveID.Text, 3) <> "-TO" Then
+                    If Right(txtMoveID.Text, 3) <> "-S" & ddlType.SelectedValue And Right(txtMoveID.Text, 3) <> "-TO" Then
                         Select Case ddlType.SelectedValue
                             Case "T"
                                 litMoveIDRef.Text = txtMoveID.Text & "-TI"

@@ -349,7 +349,7 @@ Public Class UploadMovement
                     End Select
 
                 NEXT
-                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Completed' WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport' IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('ImportStatus', 'ExternalMovementImport', 'Completed', 0)"
+                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Completed' WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport' IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('Completed', 'ExternalMovementImport', 'Importing', 0)"
                 ExecSQLNonQuery(StrLoad, 240, False, "")
 
             END IF

@@ -256,11 +256,12 @@ ErrHandler:
         Dim retVal As Integer = 0
 
         Try
-            ' Nothing is updated unless Priority is numeric and the shifts report rows. Otherwise
-            ' the function returns 0. Example: moving a list from 5 to 2 shifts 2, 3, 4 to 3, 4, 5
-            ' and sets the list to 2. ShiftPriorityUp finds nothing above 5 and below or at 2 to
-            ' move.
-            If IsNumeric(Priority) AndAlso ShiftPriorityDown(Priority, SLID, strError) + ShiftPriorityUp(Priority, SLID, strError) > 0 Then
+            ' Nothing is updated unless Priority is numeric and the shift reports rows. Otherwise
+            ' the function returns 0. Each shift writes the list's new priority, so only the one for
+            ' the direction of the move runs: moving a list from 5 to 2 shifts 2, 3, 4 down to 3, 4, 5;
+            ' moving it from 0 to 2 shifts 1, 2 up to 0, 1. The list then takes the new place.
+            Dim OldPriority As Integer = NZInt(ExecSQLScalar("SELECT Priority FROM tblINVSalesListFor WHERE SLID = @p0", 240, False, strError, {NZInt(SLID, 0)}), 0)
+            If IsNumeric(Priority) AndAlso If(NZInt(Priority, 0) > OldPriority, ShiftPriorityUp(Priority, SLID, strError), ShiftPriorityDown(Priority, SLID, strError)) > 0 Then
                 'update tblSalesList Fields
                 AddUpdField(strUpdFieldsHdr, Description, "Description", DBType.DBStringN, True)
                 AddUpdField(strUpdFieldsHdr, Type, "Type", DBType.DBStringN, True)

@@ -84,10 +84,10 @@ Partial Public Module iInvMgmt
         Dim strFieldValue As String
         Dim strSQL As String
 
-        ' Rows on the default list are never inserted here; they are updated in place. This path
-        ' returns 0 whatever the update does.
+        ' Rows on the default list are never inserted here; they are updated in place, and the
+        ' update's result is returned.
         If SLID = DefaultSalesListID Then
-            UpdateSalesListDetails(SLID, SKU, UOM, UnitPrice, DiscountAmt, DiscountPct, strError)
+            CreateSalesListDetails = UpdateSalesListDetails(SLID, SKU, UOM, UnitPrice, DiscountAmt, DiscountPct, strError)
             Exit Function
         End If
 
@@ -143,9 +143,9 @@ Partial Public Module iInvMgmt
 
         ' Default list rows are never deleted. Their price and discounts are set to 0 and the UOM
         ' is kept. Because bUpdateItemMaster defaults to True, the item master price also becomes
-        ' 0. This path returns 0.
+        ' 0. This path returns the update's result.
         If SLID = DefaultSalesListID Then
-            UpdateSalesListDetails(SLID, SKU, Nothing, 0, 0, 0, strError)
+            DeleteSalesListDetails = UpdateSalesListDetails(SLID, SKU, Nothing, 0, 0, 0, strError)
             Exit Function
         End If
 

@@ -360,7 +360,7 @@ Module iInvMgmt2
             If CreateUpdateMovementDetails2(SrcMovementID, LineNo, SKU, CDbl(Qty) * -1, AddRemoveRelItems, AppendQty, Depth, Remarks, Cost, strError) > 0 Then
                 intRowsAffected += 1
             End If
-            If CreateUpdateMovementDetails2(DestMovementID, LineNo, SKU, Qty, AddRemoveRelItems, AppendQty, Depth, Remarks, Cost, strError) > 0 Then
+            If intRowsAffected = 1 AndAlso CreateUpdateMovementDetails2(DestMovementID, LineNo, SKU, Qty, AddRemoveRelItems, AppendQty, Depth, Remarks, Cost, strError) > 0 Then
                 intRowsAffected += 1
             End If
 

@@ -436,7 +436,7 @@ Public Class iInvMgmtItemPickerACTB
         EnsureChildControls()
         ' The popup URLs are built in PreRender so they use the property values in force just
         ' before rendering.
-        imgAdd.URL = ResolveUrl("~/iInvMgmt/Inventory/ItemViewer.htm?" & PopUpQueryString)
+        imgAdd.URL = ResolveUrl("~/iInvMgmt/Inventory/ItemViewer.htm") & "?" & PopUpQueryString
         ' The same script string splice as the add link, so the SKU picked on the client is
         ' escaped and added when the button is used.
         imgView.URL = ResolveUrl("~/iInvMgmt/Inventory/ItemViewer.htm?SKU='+escape(" & actb.JsID & ".GetValue())+'")

@@ -73,8 +73,9 @@ Public Module modData
             End Function, 0, Params)
     End Function
 
-    Public Function ExecSQLScalar(strSQL As String, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "") As Object
-        Return Run(Of Object)(strSQL, CmdTimeoutSecs, EnableLogging, strError, Function(cmd) cmd.ExecuteScalar(), Nothing)
+    ''' <summary>The first column of the first row; Nothing when there is none or on error. Params are @p0, @p1, ...</summary>
+    Public Function ExecSQLScalar(strSQL As String, Optional CmdTimeoutSecs As Integer = 240, Optional EnableLogging As Boolean = False, Optional ByRef strError As String = "", Optional Params As IList(Of Object) = Nothing) As Object
+        Return Run(Of Object)(strSQL, CmdTimeoutSecs, EnableLogging, strError, Function(cmd) cmd.ExecuteScalar(), Nothing, Params)
     End Function
 
     ''' <summary>Returns the rows affected, summed over the batch; 0 on error. Params are @p0, @p1, ...</summary>
@@ -141,9 +142,9 @@ Public Module modData
         Return CDate(Value)
     End Function
 
-    ''' <summary>Adds a column and its literal to an INSERT's two lists; Nothing is left out.</summary>
+    ''' <summary>Adds a column and its literal to an INSERT's two lists; Nothing, and "" for a text column, are left out (the column takes its default).</summary>
     Public Sub AddInsertField(ByRef strFields As String, ByRef strValues As String, Value As Object, FieldName As String, Type As DBType)
-        If Value Is Nothing Then Exit Sub
+        If Value Is Nothing OrElse ((Type = DBType.DBStringN OrElse Type = DBType.DBString) AndAlso TypeOf Value Is String AndAlso CStr(Value) = "") Then Exit Sub
         strFields &= If(Len(strFields) > 0, ",", "") & FieldName
         strValues &= If(Len(strValues) > 0, ",", "") & SQLQuotes(Value, Type)
     End Sub

@@ -2,12 +2,14 @@
 Public Module modDocument
     ''' <summary>Deletes the document record and its file; True when the record was deleted.</summary>
     Public Function DeleteDocument(DocID As Object, FileName As String, ByRef strError As String) As Boolean
+        Dim strFilePath As String = NZStr(ExecSQLScalar("SELECT FilePath FROM tblComDocument WHERE DocID = @p0 AND FileName = @p1", 240, False, strError, {NZInt(DocID), FileName}))
         If ExecSQLNonQuery("DELETE FROM tblComDocument WHERE DocID = @p0 AND FileName = @p1", 240, False, strError, {NZInt(DocID), FileName}) <= 0 Then
             strError &= "Unable to delete the document."
             Return False
         End If
         Try
-            If IO.Path.IsPathRooted(FileName) AndAlso IO.File.Exists(FileName) Then IO.File.Delete(FileName)
+            ' The record keeps the folder in FilePath and the name in FileName.
+            If IO.File.Exists(IO.Path.Combine(strFilePath, FileName)) Then IO.File.Delete(IO.Path.Combine(strFilePath, FileName))
         Catch ex As Exception
             strError &= ex.Message
         End Try

@@ -3,12 +3,6 @@ Imports System.Text.RegularExpressions
 Public Class DailySalesTests
     Private Shared ReadOnly Rnd As New Random
 
-    Private Shared Function D(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim r As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2 : r(kv(i)) = kv(i + 1) : Next
-        Return r
-    End Function
-
     ''' <summary>Opens the page on a date of its own (so the day's summary holds only this test's sales).</summary>
     Private Shared Function Open() As Site
         Dim s As New Site
@@ -21,7 +15,7 @@ Public Class DailySalesTests
 
     ''' <summary>A new item of its own (through ItemMain), so relationships other tests add to the sample items do not matter.</summary>
     Private Shared Function NewItem(uom As String, Optional cost As String = "12.5") As String
-        Dim s As New Site, sku = "DS-" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
+        Dim s As New Site, sku = NewID("DS-")
         s.Get("ItemMain.aspx")
         s.Post("btnSave", D("txtSKU", sku, "txtDescription", "Daily " & sku, "ddlType", "SP", "ddlStatus", "A", "ddlUOM", uom, "txtLPC", cost, "txtRRP", "30"))
         Assert.Contains("Item is saved successfully.", s.Html)
@@ -75,6 +69,15 @@ Public Class DailySalesTests
         s.Post(Nothing, Nothing, Regex.Match(Row(s, "dgItemList", a), "__doPostBack\(&#39;([^&]+lbtnRemove)&#39;").Groups(1).Value)
         Assert.DoesNotContain("<td>" & a & "</td>", Grid(s, "dgItemList"))
         Assert.Contains("<td>" & b & "</td>", Grid(s, "dgItemList"))
+        ' A house pour's row goes with the pour line its detail table shows.
+        Dim p = NewItem("700ml")
+        Add(s, p, "3", "HP", "60")
+        Dim child = Regex.Match(Grid(s, "dgItemList"), "<td>(" & p & "[^<]+)</td>").Groups(1).Value
+        Assert.NotEqual("", child)
+        s.Post(Nothing, Nothing, Regex.Match(Row(s, "dgItemList", p), "__doPostBack\(&#39;([^&]+lbtnRemove)&#39;").Groups(1).Value)
+        s.Post("btnConfirm")
+        s.Get("ItemMovement.aspx?SKU=" & child & "&MinDate=2100-01-01&MaxDate=9000-12-31")
+        Assert.DoesNotContain("Mv: ", s.Html)
     End Sub
 
     <Fact>
@@ -141,5 +144,6 @@ Public Class DailySalesTests
         Assert.Equal("application/pdf", s.LastResponse.Content.Headers.ContentType.MediaType)
         Assert.StartsWith("%PDF", s.Html)
         Assert.Contains("(" & a & ") Tj", s.Html)
+        Assert.Contains("-25.00) Tj", s.Html)
     End Sub
 End Class

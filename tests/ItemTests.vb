@@ -1,12 +1,8 @@
 Imports System.Text.RegularExpressions
 
 Public Class ItemTests
-    Private Const Red As String = "iVBORw0KGgoAAAANSUhEUgAAAFoAAABGCAIAAADD3hS1AAAAbklEQVR42u3QMQ0AAAgDsCmZfynI4sMCT5MqaKblRIEOHTp06NChQ4cOHTp06NChQ4cOHTrQoUOHDh06dOjQoUOHDh06dOjQoUOHDnTo0KFDhw4dOnTo0KFDhw4dOnTo0KEDHTp06NChQ4cOHX8WBDD/2Z6gqdQAAAAASUVORK5CYII="
-    Private Const Blue As String = "iVBORw0KGgoAAAANSUhEUgAAAFAAAAAoCAIAAADmAupWAAAASklEQVR4nO3PAQkAMAzAsCmZfymXdRmHPlABzeyer5rnB8DAwMDAwMDfBFwPuB5wPeB6wPWA6wHXA64HXA+4HnA94HrA9YDrAde7QmuytddRZ5cAAAAASUVORK5CYII="
-
-    Private Shared Function NewSku(prefix As String) As String
-        Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 10).ToUpper()
-    End Function
+    Private Shared ReadOnly Red As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAFoAAABGCAIAAADD3hS1AAAAbklEQVR42u3QMQ0AAAgDsCmZfynI4sMCT5MqaKblRIEOHTp06NChQ4cOHTp06NChQ4cOHTrQoUOHDh06dOjQoUOHDh06dOjQoUOHDnTo0KFDhw4dOnTo0KFDhw4dOnTo0KEDHTp06NChQ4cOHX8WBDD/2Z6gqdQAAAAASUVORK5CYII=")
+    Private Shared ReadOnly Blue As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAFAAAAAoCAIAAADmAupWAAAASklEQVR4nO3PAQkAMAzAsCmZfymXdRmHPlABzeyer5rnB8DAwMDAwMDfBFwPuB5wPeB6wPWA6wHXA64HXA+4HnA94HrA9YDrAde7QmuytddRZ5cAAAAASUVORK5CYII=")
 
     ''' <summary>Opens ItemMain (new item) and saves it with the given fields; sku "" lets the database number it.</summary>
     Private Shared Function SaveNewItem(s As Site, sku As String, desc As String, Optional type As String = "WN", Optional cost As String = "10") As String
@@ -16,18 +12,10 @@ Public Class ItemTests
     End Function
 
     Private Shared Function CreateItem(s As Site, Optional type As String = "WN") As String
-        Dim sku = NewSku("T")
+        Dim sku = NewID("T-")
         SaveNewItem(s, sku, "Test item " & sku, type)
         Assert.Contains("Item is saved successfully.", s.Html)
         Return sku
-    End Function
-
-    Private Shared Function TempFile(name As String, base64 As String) As String
-        Dim p = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(p)
-        p = IO.Path.Combine(p, name)
-        IO.File.WriteAllBytes(p, Convert.FromBase64String(base64))
-        Return p
     End Function
 
     ''' <summary>Uploads a file through ImageUpload.aspx (query "SKU=.." or "ImgID=..").</summary>
@@ -75,9 +63,10 @@ Public Class ItemTests
 
     <Fact>
     Public Sub Job13_CreateItemWithTypedSku()
-        Dim s As New Site, sku = NewSku("T")
+        Dim s As New Site, sku = NewID("T-")
         SaveNewItem(s, sku, "Typed " & sku)
         Assert.Contains("alert('Item is saved successfully.')", s.Html)
+        Assert.DoesNotContain("Error updating sales list details", s.Html)
         Assert.Contains("ItemViewer.htm?SKU=" & sku & "&Key=2", s.Html)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("value=""Typed " & sku & """", s.Html)
@@ -86,7 +75,7 @@ Public Class ItemTests
 
     <Fact>
     Public Sub Job14_CreateItemWithBlankSkuGetsNextNumber()
-        Dim s As New Site, desc = "Auto " & Guid.NewGuid().ToString("N")
+        Dim s As New Site, desc = NewID("Auto ")
         SaveNewItem(s, "", desc, "SP")
         Assert.Contains("Item is saved successfully.", s.Html)
         Dim sku = Regex.Match(s.Html, "ItemViewer\.htm\?SKU=([^&']+)&Key=2").Groups(1).Value
@@ -98,7 +87,7 @@ Public Class ItemTests
 
     <Fact>
     Public Sub Job15_EditAndRenameItemDuplicateRefused()
-        Dim s As New Site, a = CreateItem(s), b = CreateItem(s), a2 = NewSku("R")
+        Dim s As New Site, a = CreateItem(s), b = CreateItem(s), a2 = NewID("R-")
         s.Get("ItemMain.aspx?SKU=" & a)
         s.Post("btnSave", New Dictionary(Of String, String) From {{"txtSKU", a2}, {"txtDescription", "Renamed"}, {"txtRRP", "31.5"}})
         Assert.Contains("alert('Item is saved successfully')", s.Html)
@@ -115,7 +104,7 @@ Public Class ItemTests
 
     <Fact>
     Public Sub Job16_EditUserDefinedFields()
-        Dim s As New Site, sku = CreateItem(s), note = "Notes " & Guid.NewGuid().ToString("N")
+        Dim s As New Site, sku = CreateItem(s), note = NewID("Notes ")
         s.Get("ItemMain.aspx?SKU=" & sku)
         s.Post("btnSave", New Dictionary(Of String, String) From {{s.FieldName("txtTextM"), note}, {s.FieldName("dpDate"), "2 Mar 2021"}})
         Assert.Contains("Item is saved successfully", s.Html)
@@ -129,7 +118,7 @@ Public Class ItemTests
 
     <Fact>
     Public Sub Job17_NonNumericCostRefused()
-        Dim s As New Site, sku = NewSku("T")
+        Dim s As New Site, sku = NewID("T-")
         SaveNewItem(s, sku, "Bad cost", cost:="abc")
         Assert.Contains("Please input numeric values for Last Purchase Cost", s.Html)
         Assert.DoesNotContain("Item is saved", s.Html)
@@ -239,7 +228,7 @@ Public Class ItemTests
         Assert.Contains("hRefresh", s.Html)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("DownloadImage.aspx?ImgID=" & second & "&amp;ThumbNailID=3", s.Html)
-        Assert.Equal(Convert.FromBase64String(Blue), Download(s, "sku=" & sku & "&fn=DEFAULT.JPG"))
+        Assert.Equal(Blue, Download(s, "sku=" & sku & "&fn=DEFAULT.JPG"))
     End Sub
 
     <Fact>
@@ -279,6 +268,14 @@ Public Class ItemTests
         s.Post("btnGenerate", New Dictionary(Of String, String) From {{"cbxPending", "on"}, {"cbxSubLocation", "on"}})
         Assert.Contains("Include pending, Split by sub locaton", s.Html)
         Assert.Contains("Cellar Warehouse", s.Html)
+        Dim sku = CreateItem(s)
+        s.Get("ItemMovementOut.aspx")
+        s.Post("btnAdd", D(s.FieldName("actb$hfld"), sku, "txtQty", "2"))
+        s.Post("btnUpdate", D("txtMoveID", NewID("IL"), "ddlLocation", "2", "ddlStatus", "C"))
+        s.Get("ItemLocations.aspx?SKU=" & sku)
+        s.Post("btnGenerate", D("cbxSubLocation", "on"))
+        Assert.Contains("Cellar Warehouse<", s.Html)
+        Assert.DoesNotContain("Cellar Warehouse/", s.Html)
         s.Get("ItemLocations.aspx?SKU=" & CreateItem(s))
         Assert.Contains("Item has not been added to any location via incoming movement.", s.Html)
     End Sub
@@ -341,7 +338,8 @@ Public Class ItemTests
         s.Get("ItemMasterUpload.aspx")
         s.Post("btnUpload", files:=New Dictionary(Of String, String) From {{name, TempFile("items.xlsx", Red)}})
         Assert.DoesNotContain("Please select an excel file", s.Html)
-        Dim saved = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "run", "logs", "ItemMasterImport_" & Today.ToString("yyyyMMdd") & ".xlsx")
-        Assert.Equal(Convert.FromBase64String(Red), IO.File.ReadAllBytes(saved))
+        Assert.Contains("No rows were imported!", s.Html)
+        Dim saved = IO.Path.Combine(RunDir, "logs", "ItemMasterImport_" & Today.ToString("yyyyMMdd") & ".xlsx")
+        Assert.Equal(Red, IO.File.ReadAllBytes(saved))
     End Sub
 End Class

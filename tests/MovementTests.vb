@@ -1,19 +1,9 @@
 Imports System.Text.RegularExpressions
 
 Public Class MovementTests
-    Private Shared Function D(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim r As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2 : r(kv(i)) = kv(i + 1) : Next
-        Return r
-    End Function
-
-    Private Shared Function NewID() As String
-        Return "MT" & Guid.NewGuid().ToString("N").Substring(0, 10).ToUpper()
-    End Function
-
     ''' <summary>Saves a new header through MoveMain with a typed ID; returns the stored ID (suffixed -S&lt;type&gt; or -TO).</summary>
     Private Shared Function CreateMovement(s As Site, type As String, status As String, Optional loc As String = "1", Optional extra As Dictionary(Of String, String) = Nothing) As String
-        Dim id = NewID()
+        Dim id = NewID("MT")
         s.Get("MoveMain.aspx")
         s.Post(Nothing, D("ddlType", type), "ddlType")
         Dim f = D("txtMoveID", id, "ddlLocation", loc, "ddlStatus", status)
@@ -31,14 +21,6 @@ Public Class MovementTests
 
     Private Shared Function FileField(s As Site) As String
         Return Regex.Match(s.Html, "<input[^>]*type=""file""[^>]*name=""([^""]+)""|<input[^>]*name=""([^""]+)""[^>]*type=""file""").Groups.Cast(Of Group)().Skip(1).First(Function(g) g.Success).Value
-    End Function
-
-    Private Shared Function TempFile(name As String, text As String) As String
-        Dim p = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(p)
-        p = IO.Path.Combine(p, name)
-        IO.File.WriteAllText(p, text)
-        Return p
     End Function
 
     <Fact>
@@ -66,10 +48,12 @@ Public Class MovementTests
 
     <Fact>
     Public Sub CreateHeaderOpensViewerWithItemsTab()
-        Dim s As New Site, id = NewID()
+        Dim s As New Site, id = NewID("MT")
         s.Get("MoveMain.aspx")
         s.Post(Nothing, D("ddlType", "O"), "ddlType")
-        s.Post("btnUpdate", D("txtMoveID", id, "ddlLocation", "1", "ddlStatus", "P", "txtRefID", "INV-" & id, "txtRoleID$ddl", "3"))
+        s.Post("btnUpdate", D("txtMoveID", id, "ddlLocation", "", "ddlStatus", "P", "txtRefID", "INV-" & id, "txtRoleID$ddl", "3"))
+        Assert.DoesNotContain("saved successfully", s.Html)
+        s.Post("btnUpdate", D("ddlLocation", "1"))
         Assert.Contains("alert('Movement record saved successfully.')", s.Html)
         Assert.Contains("MovementViewer.htm?MoveID=" & id & "-SO&Key=2", s.Html)
         s.Get("MoveMain.aspx?MoveID=" & id & "-SO")
@@ -89,7 +73,7 @@ Public Class MovementTests
     <Fact>
     Public Sub CreateTransferWritesLinkedRecords()
         Dim s As New Site
-        Dim id = NewID()
+        Dim id = NewID("MT")
         s.Get("MoveMain.aspx")
         s.Post(Nothing, D("ddlType", "T"), "ddlType")
         s.Post("btnUpdate", D("txtMoveID", id, "ddlLocation", "2", "ddlDestLocation", "1", "ddlStatus", "P"))
@@ -148,7 +132,7 @@ Public Class MovementTests
 
     <Fact>
     Public Sub EnterMovementWithLinesThenEditIt()
-        Dim s As New Site, id = NewID()
+        Dim s As New Site, id = NewID("MT")
         s.Get("ItemMovementOut.aspx")
         s.Post("btnAdd", D(Name(s, "actb$hfld"), "WN-00001", "txtQty", "3"))
         Assert.Contains("Barossa Shiraz 2019", s.Html)
@@ -183,6 +167,19 @@ Public Class MovementTests
     End Sub
 
     <Fact>
+    Public Sub TransferScanBeyondSourceStockLeavesBothLines()
+        Dim s As New Site, id = CreateMovement(s, "T", "P", "1", D("ddlDestLocation", "2"))
+        s.Get("BarcodeInput.aspx?mid=" & id)
+        s.Post(Nothing, D("txtBarcode", "9300000000042"), "txtBarcode")
+        s.Post(Nothing, D("txtBarcode", "99999"), "txtBarcode")
+        Assert.Contains("Not enough stock of FD-00001", s.Html)
+        For Each m In {id, id.Replace("-TO", "-TI")}
+            s.Get("ItemMovementOut.aspx?MoveID=" & m)
+            Assert.Equal(1.0, CDbl(s.Fields()(Name(s, "txtDgQty"))))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ScanWithEmptyInputAsksForBarcode()
         Dim s As New Site, id = CreateMovement(s, "I", "P")
         s.Get("BarcodeInput.aspx?mid=" & id)
@@ -194,7 +191,7 @@ Public Class MovementTests
     Public Sub UploadRefusesNonExcelFile()
         Dim s As New Site, id = CreateMovement(s, "I", "P")
         s.Get("UploadMovement.aspx?MID=" & id)
-        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.csv", "LocationID,SKU,Quantity,Remarks")))
+        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.csv", Text.Encoding.UTF8.GetBytes("LocationID,SKU,Quantity,Remarks"))))
         Assert.Contains("<li>Please select an excel file (.xls, .xlsx) to upload.</li>", s.Html)
     End Sub
 
@@ -212,7 +209,7 @@ Public Class MovementTests
     Public Sub MovementImportShowsFileNameAndExtension()
         Dim s As New Site
         s.Get("MovementImport.aspx")
-        s.Post("btnImport", files:=D(FileField(s), TempFile("stock.csv", "SKU")))
+        s.Post("btnImport", files:=D(FileField(s), TempFile("stock.csv", Text.Encoding.UTF8.GetBytes("SKU"))))
         Assert.Contains("<li>infilename: stock.csv>extension: .csv</li>", s.Html)
     End Sub
 End Class

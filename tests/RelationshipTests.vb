@@ -126,5 +126,7 @@ Public Class RelationshipTests
         Assert.Contains("Please enter Child Qty", s.Html)
         Assert.Equal("SP-00001", s.Fields()(s.FieldName("actb$hfld")))
         Assert.Contains("/iInvMgmt/Inventory/ItemViewer.htm?SKU=", s.Html)
+        s.Get("ItemMovementLite.aspx")
+        Assert.Matches("window\.open\(&#39;/iInvMgmt/Inventory/ItemViewer\.htm\?tid=\w+&amp;hid=\w+&amp;PB=y:\w+&amp;", s.Html)
     End Sub
 End Class

@@ -1,12 +1,6 @@
 Imports System.Text.RegularExpressions
 
 Public Class ReportTests
-    Private Shared Function D(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim r As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2 : r(kv(i)) = kv(i + 1) : Next
-        Return r
-    End Function
-
     ''' <summary>Follows the page's export link (a redirect link button) and checks the download's file name.</summary>
     Friend Shared Function Export(s As Site, page As String, fileStart As String) As String
         Dim m = Regex.Match(System.Web.HttpUtility.HtmlDecode(Regex.Match(s.Html, "<a id=""rlbExport""[^>]*>").Value), "href='([^']+)'")
@@ -75,11 +69,20 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub PrintPageAlertsWithoutAPrintJob()
+    Public Sub PrintShowsStockAtTheLocation()
         Dim s As New Site
+        s.Get("LocationEntry.aspx")
+        s.Post("btnSave", D("ddlType", "WH", "txtName", NewID("Print "), "txtAddress", "1 Test St"))
+        Dim loc = Regex.Match(s.Html, "name=""txtID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*name=""txtID""").Groups.Cast(Of Group).Skip(1).First(Function(g) g.Success).Value
+        s.Get("ItemMovementOut.aspx")
+        s.Post("btnAdd", D(s.FieldName("actb$hfld"), "WN-00001", "txtQty", "3"))
+        s.Post("btnAdd", D(s.FieldName("actb$hfld"), "SP-00001", "txtQty", "2"))
+        s.Post("btnUpdate", D("txtMoveID", NewID("PR"), "ddlLocation", loc, "ddlStatus", "C"))
         s.Get("InvMovementRpt.aspx")
-        Assert.Contains("<iframe id=""fmPrintPDF""", s.Html)
-        s.Post("btnGenerate", D("ddlLocation", "1"))
-        Assert.Contains("<script>alert('');</script>", s.Html)
+        s.Post("btnGenerate", D("ddlLocation", loc))
+        Dim src = Regex.Match(s.Html, "<iframe id=""fmPrintPDF""[^>]*src=""data:text/html;base64,([^""]+)""", RegexOptions.IgnoreCase).Groups(1).Value
+        Dim page = Text.Encoding.UTF8.GetString(Convert.FromBase64String(src))
+        Assert.Contains("<td>WN-00001</td><td>Barossa Shiraz 2019</td><td>3.0000</td>", page)
+        Assert.Contains("<td>SP-00001</td><td>Harbour Dry Gin</td><td>2.0000</td>", page)
     End Sub
 End Class

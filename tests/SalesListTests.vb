@@ -1,16 +1,6 @@
 Imports System.Text.RegularExpressions
 
 Public Class SalesListTests
-    Private Shared Function D(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim r As New Dictionary(Of String, String)
-        For i As Integer = 0 To kv.Length - 1 Step 2 : r(kv(i)) = kv(i + 1) : Next
-        Return r
-    End Function
-
-    Private Shared Function Unique(prefix As String) As String
-        Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>Saves a new sales list through SalesListEntry and returns its SLID, found through SalesLists.</summary>
     Private Shared Function CreateList(s As Site, desc As String, Optional priority As String = "1") As String
         s.Get("SalesListEntry.aspx")
@@ -33,7 +23,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub ListSalesListsByPriority()
-        Dim s As New Site, n = Unique("T61")
+        Dim s As New Site, n = NewID("T61-")
         CreateList(s, n & " A")
         CreateList(s, n & " B")
         ListSearch(s, n)
@@ -43,7 +33,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub ShiftChangesPriorityOrder()
-        Dim s As New Site, n = Unique("T62")
+        Dim s As New Site, n = NewID("T62-")
         CreateList(s, n & " A")
         CreateList(s, n & " B")
         ListSearch(s, n)
@@ -56,7 +46,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub ExportSalesLists()
-        Dim s As New Site, n = Unique("T63")
+        Dim s As New Site, n = NewID("T63-")
         CreateList(s, n & " A")
         CreateList(s, n & " B")
         ListSearch(s, n)
@@ -67,7 +57,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub CreateAndEditSalesList()
-        Dim s As New Site, n = Unique("T64")
+        Dim s As New Site, n = NewID("T64-")
         Dim slid = CreateList(s, n, "")
         s.Get("SalesListEntry.aspx?SLID=" & slid)
         Assert.Contains("value=""" & n & """", s.Html)
@@ -76,6 +66,15 @@ Public Class SalesListTests
         Assert.Contains("getElementById('hRefresh')", s.Html)
         ListSearch(s, n)
         Assert.Matches(n & " edited</a></td><td>Wholesale</td>.*31 Dec 2030", Regex.Replace(s.Html, "\s+", " "))
+        ' A at 0 and then B at 0 leaves B at 0 and A at 1; moving B to 1 and back swaps them.
+        Dim a = CreateList(s, n & " A", "0"), b = CreateList(s, n & " B", "0")
+        For Each p In {"1", "0"}
+            s.Get("SalesListEntry.aspx?SLID=" & b)
+            s.Post("btnSave", D("txtPriority", p))
+            Assert.Contains("alert('Sales List saved successfully.')", s.Html)
+            s.Get("SalesListEntry.aspx?SLID=" & a)
+            Assert.Equal(If(p = "1", "0", "1"), s.Fields()("txtPriority"))
+        Next
     End Sub
 
     <Fact>
@@ -92,7 +91,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub ComparePricesAndEdit()
-        Dim s As New Site, slid = CreateList(s, Unique("T65"))
+        Dim s As New Site, slid = CreateList(s, NewID("T65-"))
         s.Get("SalesListPricing.aspx")
         Assert.Contains("Please select at least 1 sales list", s.Html)
         s.Post("btnGenerate", D("ddlSL1", slid, "ddlSL2", "1", "txtSKU", "=WN-00001"))
@@ -103,11 +102,15 @@ Public Class SalesListTests
         Assert.Matches("txtUP1"" type=""text"" value=""33.00""|value=""33.00""[^>]*txtUP1", s.Html)
         s.Post("btnUpdate", D(Field(s, "txtDP1"), "150"))
         Assert.Contains("must be between 0 and 100.", s.Html)
+        ' Clearing a default-list price zeroes the row (GN-00001's price is 0 already).
+        s.Post("btnGenerate", D("ddlSL1", slid, "ddlSL2", "1", "txtSKU", "=GN-00001"))
+        s.Post("btnUpdate", D(Field(s, "txtUP2"), ""))
+        Assert.Contains("alert('Sales List Pricing update successfully (1 records updated).')", s.Html)
     End Sub
 
     <Fact>
     Public Sub BulkMarkupOnAList()
-        Dim s As New Site, slid = CreateList(s, Unique("T66"))
+        Dim s As New Site, slid = CreateList(s, NewID("T66-"))
         s.Get("SalesListPricing.aspx")
         s.Post("btnGenerate", D("ddlSL1", slid, "txtSKU", "=SP-00001"))
         Dim cost = CDec(Regex.Match(s.Html, ">SP-00001</span>.*?<td class=""n"">([\d.]+)</td>", RegexOptions.Singleline).Groups(1).Value)
@@ -120,7 +123,7 @@ Public Class SalesListTests
 
     <Fact>
     Public Sub ExportItemMasterWithPrices()
-        Dim s As New Site, sku = "T67-" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
+        Dim s As New Site, sku = NewID("T67-")
         s.Get("ItemMain.aspx")
         s.Post("btnSave", D("txtSKU", sku, "txtDescription", "Côtes du Rhône Rosé", "ddlType", "WN", "ddlStatus", "A", "ddlUOM", "750ml", "txtLPC", "10", "txtRRP", "25"))
         s.Get("SalesListPricing.aspx")

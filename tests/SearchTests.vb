@@ -156,7 +156,7 @@ Public Class SearchTests
 
     <Fact>
     Public Sub Job11_PageThroughResults()
-        Dim s As New Site, key = "Pg" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim s As New Site, key = NewID("Pg")
         For i = 1 To 11
             s.Get("ItemMain.aspx")
             s.Post("btnSave", New Dictionary(Of String, String) From {{"txtSKU", key & "-" & i.ToString("00")}, {"txtDescription", key & " item"}, {"ddlType", "GN"},

@@ -2,10 +2,6 @@ Imports System.Net.Http
 Imports System.Text.RegularExpressions
 
 Public Class SettingsTests
-    Private Shared Function NewKey() As String
-        Return "T" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
-    End Function
-
     ''' <summary>Adds a Storage setting through the edit popup, as the Lookups page's Add link opens it.</summary>
     Private Shared Sub AddSetting(s As Site, key As String, desc As String)
         s.Get("EditiInvMgmtSetting.aspx?Cat=Storage&DO=1")
@@ -47,7 +43,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Job68_LookupsListCategoryAndDeleteRow()
-        Dim s As New Site, key = NewKey()
+        Dim s As New Site, key = NewID("T")
         AddSetting(s, key, "Shelf " & key)
         ShowCategory(s, "Cat=Storage&DO=1")
         Assert.Contains(">Cellar<", s.Html)
@@ -60,7 +56,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Job69_AddEditSettingAndRefuseDuplicate()
-        Dim s As New Site, key = NewKey()
+        Dim s As New Site, key = NewID("T")
         AddSetting(s, key, "Bin " & key)
         Assert.Contains("alert('Setting Saved Successfully')", s.Html)
         Assert.Contains("getElementById('hRefresh').value = '1'", s.Html)
@@ -88,7 +84,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Job70_CreateAndEditLocation()
-        Dim s As New Site, name = "Store " & NewKey()
+        Dim s As New Site, name = "Store " & NewID("T")
         s.Get("LocationEntry.aspx")
         s.Post("btnSave", New Dictionary(Of String, String) From {{"ddlType", "WH"}, {"txtName", name}, {"txtAddress", "1 Test St"}})
         Assert.Contains("alert('Location saved successfully')", s.Html)
@@ -106,14 +102,18 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Job73_DeleteDocument()
-        Dim s As New Site, name = "doc" & NewKey() & ".txt"
-        Dim id = CInt(Sql("INSERT INTO tblComDocument (DocName, FileName, CreatedBy) VALUES ('Test document', @p0, 1); SELECT SCOPE_IDENTITY()", name))
+        Dim s As New Site, name = "doc" & NewID("T") & ".txt"
+        Dim dir = IO.Path.Combine(RunDir, "docs"), file = IO.Path.Combine(dir, name)
+        IO.Directory.CreateDirectory(dir)
+        IO.File.WriteAllText(file, "document")
+        Dim id = CInt(Sql("INSERT INTO tblComDocument (DocName, FileName, FilePath, CreatedBy) VALUES ('Test document', @p0, @p1, 1); SELECT SCOPE_IDENTITY()", name, dir))
         s.Get("DeleteDocument.aspx?DocID=" & id)
         Assert.Contains(name, s.Html)
         s.Post(eventTarget:=RowLink(s, name, "ctl\d+"))
         Assert.Contains("No document record found.", s.Html)
         Assert.Contains("getElementById('hRefresh')", s.Html)
         Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM tblComDocument WHERE DocID = @p0", id)))
+        Assert.False(IO.File.Exists(file))
         s.Get("DeleteDocument.aspx?DocID=999999")
         Assert.Contains("No document record found.", s.Html)
     End Sub

@@ -98,3 +98,30 @@ Public Class Site
         Return old
     End Function
 End Class
+
+''' <summary>Helpers shared by the test classes.</summary>
+Public Module Helpers
+    ''' <summary>The project's run folder (database, images, logs), beside the tests' build output.</summary>
+    Public ReadOnly RunDir As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "run"))
+
+    ''' <summary>A dictionary of form fields from name, value pairs.</summary>
+    Public Function D(ParamArray kv() As String) As Dictionary(Of String, String)
+        Dim r As New Dictionary(Of String, String)
+        For i As Integer = 0 To kv.Length - 1 Step 2 : r(kv(i)) = kv(i + 1) : Next
+        Return r
+    End Function
+
+    ''' <summary>A name no other test run uses: prefix and ten letters and digits, without E (a child SKU is its parent's SKU used as a number format, where E-0 would be an exponent).</summary>
+    Public Function NewID(prefix As String) As String
+        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10).ToUpper().Replace("E", "X")
+    End Function
+
+    ''' <summary>Writes content to a file of that name in a new temporary folder; returns its path.</summary>
+    Public Function TempFile(name As String, content As Byte()) As String
+        Dim p = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(p)
+        p = IO.Path.Combine(p, name)
+        IO.File.WriteAllBytes(p, content)
+        Return p
+    End Function
+End Module

@@ -12,6 +12,7 @@ Namespace SqlServer
         Friend UserVars As List(Of String)
         Private Scopes As New List(Of List(Of Src))
         Private LastCols As Dictionary(Of String, String)
+        Private Inserted As String
 
         Sub New(e As Exec)
             Ex = e
@@ -70,6 +71,11 @@ Namespace SqlServer
                     Return "ALTER TABLE " & TName(x.SchemaObjectName) & " " & Lst(x.Definition.ColumnDefinitions, Function(c) "ADD COLUMN " & ColDef(c))
                 Case TypeOf s Is TruncateTableStatement
                     Return "TRUNCATE TABLE " & TName(CType(s, TruncateTableStatement).TableName)
+                Case TypeOf s Is CreateTriggerStatement
+                    ' A trigger of one statement becomes a row trigger; its "inserted" table is the new row.
+                    Dim x = CType(s, CreateTriggerStatement)
+                    Inserted = x.TriggerObject.Name.BaseIdentifier.Value
+                    Return "CREATE TRIGGER " & TName(x.Name) & " AFTER " & x.TriggerActions(0).TriggerActionType.ToString().ToUpper() & " ON " & TName(x.TriggerObject.Name) & " FOR EACH ROW " & Statement(x.StatementList.Statements.Single())
             End Select
             Throw New NotSupportedException("T-SQL statement not supported: " & s.GetType().Name)
         End Function
@@ -260,6 +266,10 @@ Namespace SqlServer
                 Case TypeOf t Is NamedTableReference
                     Dim n = CType(t, NamedTableReference), tn = n.SchemaObject.BaseIdentifier.Value
                     Dim al = If(n.Alias Is Nothing, tn, n.Alias.Value)
+                    If Inserted IsNot Nothing AndAlso tn.ToLower() = "inserted" Then
+                        Scopes.Last().Add(New Src With {.Name = al, .Table = Inserted, .Cols = Ex.TableCols(Inserted)})
+                        Return "(SELECT " & Lst(Ex.TableCols(Inserted).Keys, Function(c) "NEW." & BQ(c) & " AS " & BQ(c)) & ") " & BQ(al)
+                    End If
                     Scopes.Last().Add(New Src With {.Name = al, .Table = tn, .Cols = Ex.TableCols(tn)})
                     Return TName(n.SchemaObject) & If(n.Alias Is Nothing, "", " " & BQ(al))
                 Case TypeOf t Is QueryDerivedTable

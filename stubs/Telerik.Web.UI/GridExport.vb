@@ -36,16 +36,21 @@ Namespace Telerik.Web.UI
         End Function
 
         ' Plain stand-in for a PDF export, written by hand: landscape A4 pages of Helvetica 8pt text in equal
-        ' columns (text cut to fit), the header row repeated on each page. Characters outside Latin-1 become '?'.
+        ' columns (a longer text wraps onto further lines), the header row repeated on each page. Characters
+        ' outside Latin-1 become '?'.
         Function Pdf(ByVal Title As String, ByVal Data As List(Of String())) As Byte()
             Const PW As Integer = 842, PH As Integer = 595, M As Integer = 30, LH As Integer = 12
             Dim nCols As Integer = Math.Max(1, Data.Max(Function(r) r.Length)), ColW As Double = (PW - 2 * M) / nCols
-            Dim MaxCh As Integer = Math.Max(1, CInt(ColW / 4.4)), PerPage As Integer = (PH - 2 * M) \ LH - 3
-            Dim Esc = Function(t As String) Regex.Replace(If(t.Length > MaxCh, t.Substring(0, MaxCh), t), "[\\()]", "\$0")
-            Dim Pages As New List(Of String), Body As List(Of String()) = Data.Skip(1).ToList()
+            Dim MaxCh As Integer = Math.Max(1, CInt(ColW / 4.4))
+            Dim Esc = Function(t As String) Regex.Replace(t, "[\\()]", "\$0")
+            ' A row becomes as many lines as its longest cell needs, each cell's text cut into MaxCh pieces.
+            Dim Wrap = Function(r As String()) Enumerable.Range(0, Math.Max(1, r.Select(Function(t) (t.Length + MaxCh - 1) \ MaxCh).DefaultIfEmpty(0).Max())).Select(
+                Function(k) r.Select(Function(t) If(t.Length > k * MaxCh, t.Substring(k * MaxCh, Math.Min(MaxCh, t.Length - k * MaxCh)), "")).ToArray())
+            Dim Head As List(Of String()) = Wrap(Data(0)).ToList(), Body As List(Of String()) = Data.Skip(1).SelectMany(Wrap).ToList()
+            Dim Pages As New List(Of String), PerPage As Integer = Math.Max(1, (PH - 2 * M) \ LH - 2 - Head.Count)
             For p As Integer = 0 To Math.Max(0, (Body.Count - 1) \ PerPage)
                 Dim sb As New StringBuilder("BT /F1 12 Tf 1 0 0 1 " & M & " " & (PH - M) & " Tm (" & Esc(Title) & ") Tj /F1 8 Tf" & vbLf)
-                Dim Lines = {Data(0)}.Concat(Body.Skip(p * PerPage).Take(PerPage)).ToList()
+                Dim Lines = Head.Concat(Body.Skip(p * PerPage).Take(PerPage)).ToList()
                 For l As Integer = 0 To Lines.Count - 1
                     For c As Integer = 0 To Lines(l).Length - 1
                         sb.Append("1 0 0 1 " & CInt(M + c * ColW) & " " & (PH - M - 2 * LH - l * LH) & " Tm (" & Esc(Lines(l)(c)) & ") Tj" & vbLf)

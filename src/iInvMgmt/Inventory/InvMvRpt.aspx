@@ -26,19 +26,19 @@
 </asp:Panel>
 <asp:Panel ID="pnInventory" runat="server">
 <asp:Repeater ID="rptInventory" runat="server">
- <HeaderTemplate><table border="1" cellspacing="0" cellpadding="3"><tr><th>SKU</th><th>Description</th><th>UOM</th><th>Current Bal</th><th>Value</th><th>Period Bal</th><th>Value</th><th>In</th><th>Value</th><th>Out</th><th>Value</th><th>Reorder Qty</th><th>Stock</th></tr></HeaderTemplate>
+ <HeaderTemplate><table border="1" cellspacing="0" cellpadding="3"><tr><th>SKU</th><th>Description</th><th>UOM</th><th>Current Bal</th><th>Value</th><th>Period Bal</th><th>Value</th><th>In</th><th>Value</th><th>Out</th><th>Value</th><th>Stock</th></tr></HeaderTemplate>
  <ItemTemplate><tr class='<%# Eval("Err") %>'><td><%# Eval("SKU") %></td><td><%# Eval("Description") %></td><td><%# Eval("UOM") %></td>
   <td class="n"><%# Eval("CURBAL", "{0:#,##0.##}") %></td><td class="n"><%# Eval("CURBALV", "{0:#,##0.00}") %></td>
   <td class="n"><%# Eval("BAL", "{0:#,##0.##}") %></td><td class="n"><%# Eval("BALV", "{0:#,##0.00}") %></td>
   <td class="n"><%# Eval("ICO", "{0:#,##0.##}") %></td><td class="n"><%# Eval("ICOV", "{0:#,##0.00}") %></td>
   <td class="n"><%# Eval("OGO", "{0:#,##0.##}") %></td><td class="n"><%# Eval("OGOV", "{0:#,##0.00}") %></td>
-  <td class="n"><%# Eval("RQty") %></td><td><%# Eval("Reorder") %></td></tr></ItemTemplate>
+  <td><%# Eval("Reorder") %></td></tr></ItemTemplate>
  <FooterTemplate><tr><th colspan="3">Total</th>
   <th class="n"><asp:Literal ID="litCURBAL" runat="server" /></th><th class="n"><asp:Literal ID="litCURBALV" runat="server" /></th>
   <th class="n"><asp:Literal ID="litBAL" runat="server" /></th><th class="n"><asp:Literal ID="litBALV" runat="server" /></th>
   <th class="n"><asp:Literal ID="litICO" runat="server" /></th><th class="n"><asp:Literal ID="litICOV" runat="server" /></th>
   <th class="n"><asp:Literal ID="litOGO" runat="server" /></th><th class="n"><asp:Literal ID="litOGOV" runat="server" /></th>
-  <th colspan="2"></th></tr></table></FooterTemplate>
+  <th></th></tr></table></FooterTemplate>
 </asp:Repeater>
 </asp:Panel>
 </form>
