@@ -85,8 +85,6 @@ INSERT INTO tblCtcPRoles (RoleType, DisplayName, FirstName, LastName, Organisati
 GO
 INSERT INTO tblFinCenters (FinCenter, Description, DispOrder, IsDefault) VALUES ('HQ', 'Head office', 1, 1), ('BAR', 'Bar operations', 2, 0)
 GO
-INSERT INTO tblSecLogins (LoginID, LoginName, DisplayName) VALUES (1, 'admin', 'Inventory Administrator'), (2, 'staff', 'Bar Staff')
-GO
 INSERT INTO tblSecLoginRoles (LoginID, RoleName) VALUES (1, 'InvAdmin'), (2, 'Staff')
 GO
 INSERT INTO tblPrintReports (ReportKey, ReportName, SqlText) VALUES ('BarCodeSheet', 'Barcode sheet',

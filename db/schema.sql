@@ -243,12 +243,6 @@ CREATE TABLE tblFinCenters (
   IsDefault bit NOT NULL DEFAULT 0
 )
 GO
-CREATE TABLE tblSecLogins (
-  LoginID int NOT NULL PRIMARY KEY,
-  LoginName nvarchar(50) NOT NULL,
-  DisplayName nvarchar(100) NULL
-)
-GO
 CREATE TABLE tblSecLoginRoles (
   LoginID int NOT NULL,
   RoleName nvarchar(50) NOT NULL,

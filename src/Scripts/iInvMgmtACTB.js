@@ -1,5 +1,5 @@
 // Client side of iControls.AdvAutoCompleteTextBox: a suggestion list under the text box; the chosen row's key
-// goes to the hidden field. o: {tb, hf, pb, max, match, css:{none, sel, item, hover}, extra, extraPos, query}.
+// goes to the hidden field. o: {tb, hf, pb, css:{none, sel, item, hover}, extra, query}.
 // o.query(arg, done) asks the server (arg = typed text, or "=" + text for an exact match) and calls
 // done('{"rows":[{"d":display,"k":key}]}').
 function iACTB(o) {
@@ -29,7 +29,7 @@ function iACTB(o) {
     }
     function show(json) {
         try { rows = JSON.parse(json).rows || []; } catch (e) { rows = []; }
-        if (o.extra) { var x = { d: o.extra, extra: true }; if (o.extraPos == 'Top') rows.unshift(x); else rows.push(x); }
+        if (o.extra) rows.push({ d: o.extra, extra: true });
         if (!list) {
             list = document.createElement('div');
             list.style.cssText = 'position:absolute;z-index:1000;background:#fff;border:1px solid #999;cursor:pointer';

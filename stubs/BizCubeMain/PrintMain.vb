@@ -67,9 +67,3 @@ Namespace BizCubeMain
         End Function
     End Module
 End Namespace
-
-' A namespace the application imports without using a member.
-Namespace BizCube.Main
-    Friend Class NamespaceMarker
-    End Class
-End Namespace

@@ -31,29 +31,3 @@ Namespace IGWebAppSecure
         End Function
     End Module
 End Namespace
-
-' Namespaces the application imports without using a member.
-Namespace iCtrlPanel.modLogging
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iCtrlPanel.modData
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iCtrlPanel.modMain
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iCtrlPanel.modTranslate.iLabels
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iCtrlPanel.modTranslate.iMessages
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace clsEncryptDecrypt
-    Friend Class NamespaceMarker
-    End Class
-End Namespace

@@ -42,11 +42,12 @@ Namespace PeterBlum.PetersDatePackage
         End Property
     End Class
 
-    ' Valid when either box is empty or ControlToValidate's date compares to ControlToCompare's by Operator.
+    ' Valid when either box is empty or ControlToValidate's date is on or after ControlToCompare's (Operator
+    ' GreaterThanEqual, the one the application sets).
     Public Class DateTextBoxCompareValidator
         Inherits BaseValidator
         Public Property ControlToCompare As String
-        Public Property [Operator] As ValidationCompareOperator = ValidationCompareOperator.Equal
+        Public Property [Operator] As ValidationCompareOperator
         Public Sub New()
             EnableClientScript = False
         End Sub
@@ -54,26 +55,7 @@ Namespace PeterBlum.PetersDatePackage
             Dim a As DateTextBox = TryCast(NamingContainer.FindControl(ControlToValidate), DateTextBox)
             Dim b As DateTextBox = TryCast(NamingContainer.FindControl(ControlToCompare), DateTextBox)
             If a Is Nothing OrElse b Is Nothing OrElse a.xIsEmpty OrElse b.xIsEmpty Then Return True
-            Dim c As Integer = Date.Compare(a.xDate, b.xDate)
-            Select Case [Operator]
-                Case ValidationCompareOperator.Equal : Return c = 0
-                Case ValidationCompareOperator.NotEqual : Return c <> 0
-                Case ValidationCompareOperator.GreaterThan : Return c > 0
-                Case ValidationCompareOperator.GreaterThanEqual : Return c >= 0
-                Case ValidationCompareOperator.LessThan : Return c < 0
-                Case ValidationCompareOperator.LessThanEqual : Return c <= 0
-            End Select
-            Return True
+            Return Date.Compare(a.xDate, b.xDate) >= 0
         End Function
-    End Class
-End Namespace
-
-' Namespaces the application imports without using a member.
-Namespace PetersDatePackage
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace PetersDatePicker
-    Friend Class NamespaceMarker
     End Class
 End Namespace

@@ -60,7 +60,7 @@ Namespace SqlServer
             Dim v As New V With {.T = TypClass(dt), .NT = NetType(dt)}
             Dim sd = TryCast(dt, SqlDataTypeReference)
             If v.T = "s" AndAlso sd IsNot Nothing AndAlso sd.Parameters.Count > 0 AndAlso TypeOf sd.Parameters(0) Is IntegerLiteral Then v.Len = CInt(sd.Parameters(0).Value)
-            If v.T = "s" AndAlso sd IsNot Nothing AndAlso sd.Parameters.Count = 0 AndAlso sd.SqlDataTypeOption <> SqlDataTypeOption.Text AndAlso sd.SqlDataTypeOption <> SqlDataTypeOption.NText Then v.Len = 1
+            If v.T = "s" AndAlso sd IsNot Nothing AndAlso sd.Parameters.Count = 0 Then v.Len = 1
             Return v
         End Function
 
@@ -75,9 +75,7 @@ Namespace SqlServer
                 Case TypeOf s Is SetVariableStatement
                     Dim x = CType(s, SetVariableStatement)
                     Dim v = GetVar(x.Variable.Name)
-                    Dim e = x.Expression
-                    If x.AssignmentKind <> AssignmentKind.Equals Then e = New BinaryExpression With {.FirstExpression = x.Variable, .SecondExpression = e, .BinaryExpressionType = If(x.AssignmentKind = AssignmentKind.AddEquals, BinaryExpressionType.Add, BinaryExpressionType.Subtract)}
-                    v.Value = Coerce(Eval(e), v)
+                    v.Value = Coerce(Eval(x.Expression), v)
                 Case TypeOf s Is SelectStatement
                     SelectStmt(CType(s, SelectStatement))
                 Case TypeOf s Is InsertStatement, TypeOf s Is UpdateStatement, TypeOf s Is DeleteStatement
@@ -111,15 +109,6 @@ Namespace SqlServer
                     Using c = Cmd("REPLACE INTO `__tsql_routines` VALUES (@n, @b)", New Dictionary(Of String, Object) From {{"@n", n.ToLower()}, {"@b", Src.Substring(s.StartOffset, s.FragmentLength)}})
                         c.ExecuteNonQuery()
                     End Using
-                Case TypeOf s Is DropProcedureStatement, TypeOf s Is DropFunctionStatement
-                    For Each o In CType(s, DropObjectsStatement).Objects
-                        Try
-                            Using c = Cmd("DELETE FROM `__tsql_routines` WHERE name = @n", New Dictionary(Of String, Object) From {{"@n", o.BaseIdentifier.Value.ToLower()}})
-                                c.ExecuteNonQuery()
-                            End Using
-                        Catch ex As MySqlException
-                        End Try
-                    Next
                 Case Else
                     Dim p As New Printer(Me)
                     Raw(p.Ddl(s), p.Params)
@@ -187,9 +176,7 @@ Namespace SqlServer
 
         Sub ExecStmt(sp As ExecuteSpecification)
             Dim pr = CType(sp.ExecutableEntity, ExecutableProcedureReference)
-            Dim n = If(pr.ProcedureReference.ProcedureReference Is Nothing, CStr(Eval(pr.ProcedureReference.ProcedureVariable)), pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value)
-            Dim rv = CallRoutine(n, pr.Parameters.Select(Function(a) Tuple.Create(If(a.Variable Is Nothing, Nothing, a.Variable.Name.ToLower()), a.ParameterValue, a.IsOutput)).ToList())
-            If sp.Variable IsNot Nothing Then GetVar(sp.Variable.Name).Value = Coerce(rv, GetVar(sp.Variable.Name))
+            CallRoutine(pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value, pr.Parameters.Select(Function(a) Tuple.Create(If(a.Variable Is Nothing, Nothing, a.Variable.Name.ToLower()), a.ParameterValue, a.IsOutput)).ToList())
         End Sub
 
         Function CallFunc(f As FunctionCall) As Object
@@ -233,7 +220,7 @@ Namespace SqlServer
                 Dim pp = pars(i), pn = pp.VariableName.Value.ToLower()
                 Dim v = NewVar(pp.DataType)
                 Dim a = If(i < args.Count AndAlso args(i).Item1 Is Nothing, args(i), args.FirstOrDefault(Function(z) z.Item1 = pn))
-                If a IsNot Nothing AndAlso Not TypeOf a.Item2 Is DefaultLiteral Then
+                If a IsNot Nothing Then
                     v.Value = Coerce(Eval(a.Item2), v)
                     If a.Item3 AndAlso TypeOf a.Item2 Is VariableReference Then outs.Add(Tuple.Create(pn, CType(a.Item2, VariableReference).Name.ToLower()))
                 ElseIf pp.Value IsNot Nothing Then
@@ -258,18 +245,6 @@ Namespace SqlServer
             Next
             If rt IsNot Nothing Then Return Coerce(ret, NewVar(rt))
             Return ret
-        End Function
-
-        Function ObjectId(n As Object) As Object
-            Dim s = CStr(n).Split("."c).Last().Trim("["c, "]"c)
-            Dim c = Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = DATABASE() AND table_name = @n", New Dictionary(Of String, Object) From {{"@n", s}})
-            If Convert.ToInt32(c) > 0 Then Return 1
-            Try
-                c = Scalar("SELECT COUNT(*) FROM `__tsql_routines` WHERE name = @n", New Dictionary(Of String, Object) From {{"@n", s.ToLower()}})
-                If Convert.ToInt32(c) > 0 Then Return 1
-            Catch ex As MySqlException
-            End Try
-            Return DBNull.Value
         End Function
 
         Function Eval(e As ScalarExpression) As Object
@@ -365,10 +340,10 @@ Namespace SqlServer
 
         Shared Function TypClass(dt As DataTypeReference) As String
             Select Case TypeName(dt)
-                Case "int", "integer", "bigint", "smallint", "tinyint" : Return "i"
-                Case "decimal", "numeric", "money", "smallmoney", "float", "real" : Return "n"
+                Case "int", "integer", "smallint" : Return "i"
+                Case "decimal", "money" : Return "n"
                 Case "bit" : Return "b"
-                Case "datetime", "smalldatetime", "datetime2", "date", "time", "datetimeoffset" : Return "d"
+                Case "datetime" : Return "d"
                 Case "" : Return ""
             End Select
             Return "s"
@@ -385,13 +360,10 @@ Namespace SqlServer
         Shared Function NetType(dt As DataTypeReference) As Type
             Select Case TypeName(dt)
                 Case "int", "integer" : Return GetType(Integer)
-                Case "bigint" : Return GetType(Long)
                 Case "smallint" : Return GetType(Short)
-                Case "tinyint" : Return GetType(Byte)
-                Case "decimal", "numeric", "money", "smallmoney" : Return GetType(Decimal)
-                Case "float", "real" : Return GetType(Double)
+                Case "decimal", "money" : Return GetType(Decimal)
                 Case "bit" : Return GetType(Boolean)
-                Case "datetime", "smalldatetime", "datetime2", "date" : Return GetType(DateTime)
+                Case "datetime" : Return GetType(DateTime)
             End Select
             Return GetType(String)
         End Function

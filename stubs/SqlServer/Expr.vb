@@ -3,7 +3,7 @@ Imports Microsoft.SqlServer.TransactSql.ScriptDom
 
 Namespace SqlServer
     Partial Friend Class Printer
-        Private Shared DateFmt As New Dictionary(Of Integer, String) From {{0, "%b %e %Y %l:%i%p"}, {100, "%b %e %Y %l:%i%p"}, {1, "%m/%d/%y"}, {101, "%m/%d/%Y"}, {3, "%d/%m/%y"}, {103, "%d/%m/%Y"}, {104, "%d.%m.%Y"}, {105, "%d-%m-%Y"}, {106, "%d %b %Y"}, {107, "%b %d, %Y"}, {108, "%H:%i:%s"}, {111, "%Y/%m/%d"}, {112, "%Y%m%d"}, {120, "%Y-%m-%d %H:%i:%s"}, {121, "%Y-%m-%d %H:%i:%s.%f"}, {23, "%Y-%m-%d"}, {126, "%Y-%m-%dT%H:%i:%s"}}
+        Private Shared DateFmt As New Dictionary(Of Integer, String) From {{112, "%Y%m%d"}}
 
         Function Var(n As String) As String
             n = n.ToLower()
@@ -29,27 +29,22 @@ Namespace SqlServer
                 Case TypeOf e Is StringLiteral
                     Dim s = CType(e, StringLiteral).Value
                     If ctx = "d" Then Return DateLit(s)
-                    If ctx = "b" AndAlso (s.ToLower() = "true" OrElse s.ToLower() = "false") Then Return If(Exec.ToBool(s), "1", "0")
                     Return Lit(s)
-                Case TypeOf e Is MoneyLiteral
-                    Return CType(e, Literal).Value.TrimStart("$"c)
-                Case TypeOf e Is IntegerLiteral, TypeOf e Is NumericLiteral, TypeOf e Is RealLiteral
+                Case TypeOf e Is IntegerLiteral, TypeOf e Is NumericLiteral
                     Return CType(e, Literal).Value
                 Case TypeOf e Is NullLiteral
                     Return "NULL"
                 Case TypeOf e Is VariableReference
                     Return Var(CType(e, VariableReference).Name)
                 Case TypeOf e Is GlobalVariableExpression
-                    Select Case CType(e, GlobalVariableExpression).Name.ToUpper()
-                        Case "@@ROWCOUNT" : Return P(Ex.RowCount)
-                        Case "@@IDENTITY" : Return P(Ex.Ident)
-                    End Select
-                    Return "0"
+                    Dim n = CType(e, GlobalVariableExpression).Name.ToUpper()
+                    If n = "@@ROWCOUNT" Then Return P(Ex.RowCount)
+                    Throw New NotSupportedException("T-SQL global variable not supported: " & n)
                 Case TypeOf e Is ParenthesisExpression
                     Return "(" & Expr(CType(e, ParenthesisExpression).Expression, ctx) & ")"
                 Case TypeOf e Is UnaryExpression
                     Dim u = CType(e, UnaryExpression)
-                    Return If(u.UnaryExpressionType = UnaryExpressionType.Negative, "-", If(u.UnaryExpressionType = UnaryExpressionType.BitwiseNot, "~", "")) & Expr(u.Expression)
+                    Return If(u.UnaryExpressionType = UnaryExpressionType.Negative, "-", "") & Expr(u.Expression)
                 Case TypeOf e Is BinaryExpression
                     Return Bin(CType(e, BinaryExpression))
                 Case TypeOf e Is FunctionCall
@@ -63,11 +58,6 @@ Namespace SqlServer
                 Case TypeOf e Is ConvertCall
                     Dim c = CType(e, ConvertCall)
                     Return Conv(c.Parameter, c.DataType, c.Style)
-                Case TypeOf e Is TryCastCall
-                    Return Conv(CType(e, TryCastCall).Parameter, CType(e, TryCastCall).DataType, Nothing)
-                Case TypeOf e Is TryConvertCall
-                    Dim c = CType(e, TryConvertCall)
-                    Return Conv(c.Parameter, c.DataType, c.Style)
                 Case TypeOf e Is SearchedCaseExpression
                     Dim c = CType(e, SearchedCaseExpression)
                     Return "CASE" & String.Concat(c.WhenClauses.Select(Function(w) " WHEN " & Bool(w.WhenExpression) & " THEN " & Expr(w.ThenExpression))) & If(c.ElseExpression Is Nothing, "", " ELSE " & Expr(c.ElseExpression)) & " END"
@@ -76,16 +66,8 @@ Namespace SqlServer
                     Return "CASE " & Expr(c.InputExpression) & String.Concat(c.WhenClauses.Select(Function(w) " WHEN " & Expr(w.WhenExpression, ti) & " THEN " & Expr(w.ThenExpression))) & If(c.ElseExpression Is Nothing, "", " ELSE " & Expr(c.ElseExpression)) & " END"
                 Case TypeOf e Is CoalesceExpression
                     Return "COALESCE(" & Lst(CType(e, CoalesceExpression).Expressions, Function(z) Expr(z)) & ")"
-                Case TypeOf e Is NullIfExpression
-                    Dim c = CType(e, NullIfExpression)
-                    Return "NULLIF(" & Expr(c.FirstExpression) & ", " & Expr(c.SecondExpression) & ")"
-                Case TypeOf e Is IIfCall
-                    Dim c = CType(e, IIfCall)
-                    Return "IF(" & Bool(c.Predicate) & ", " & Expr(c.ThenExpression) & ", " & Expr(c.ElseExpression) & ")"
                 Case TypeOf e Is ScalarSubquery
                     Return "(" & Query(CType(e, ScalarSubquery).QueryExpression) & ")"
-                Case TypeOf e Is ParameterlessCall
-                    Return If(CType(e, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp, "NOW()", "'dbo'")
             End Select
             Throw New NotSupportedException("T-SQL expression not supported: " & e.GetType().Name)
         End Function
@@ -103,30 +85,18 @@ Namespace SqlServer
             Select Case b.BinaryExpressionType
                 Case BinaryExpressionType.Add
                     If IsConcat(ta, tz) Then Return "CONCAT(" & Expr(a) & ", " & Expr(z) & ")"
-                    If ta = "d" AndAlso tz <> "d" Then Return "(" & Expr(a) & " + INTERVAL " & Expr(z) & " DAY)"
                     Return Expr(a) & " + " & Expr(z)
                 Case BinaryExpressionType.Subtract : Return Expr(a) & " - " & Expr(z)
                 Case BinaryExpressionType.Multiply : Return Expr(a) & " * " & Expr(z)
                 Case BinaryExpressionType.Divide : Return If(ta = "i" AndAlso tz = "i", "(" & Expr(a) & " DIV " & Expr(z) & ")", Expr(a) & " / " & Expr(z))
-                Case BinaryExpressionType.Modulo : Return Expr(a) & " % " & Expr(z)
-                Case BinaryExpressionType.BitwiseAnd : Return Expr(a) & " & " & Expr(z)
-                Case BinaryExpressionType.BitwiseOr : Return Expr(a) & " | " & Expr(z)
             End Select
-            Return Expr(a) & " ^ " & Expr(z)
+            Throw New NotSupportedException("T-SQL operator not supported: " & b.BinaryExpressionType.ToString())
         End Function
 
         Shared Function Unit(e As ScalarExpression) As String
             Dim n = If(TypeOf e Is ColumnReferenceExpression, Last(CType(e, ColumnReferenceExpression)), CType(e, Literal).Value).ToLower()
-            Select Case n
-                Case "year", "yy", "yyyy" : Return "YEAR"
-                Case "quarter", "qq", "q" : Return "QUARTER"
-                Case "month", "mm", "m" : Return "MONTH"
-                Case "week", "wk", "ww" : Return "WEEK"
-                Case "hour", "hh" : Return "HOUR"
-                Case "minute", "mi", "n" : Return "MINUTE"
-                Case "second", "ss", "s" : Return "SECOND"
-            End Select
-            Return "DAY"
+            If n = "day" OrElse n = "dd" OrElse n = "d" Then Return "DAY"
+            Throw New NotSupportedException("T-SQL date part not supported: " & n)
         End Function
 
         Function Func(f As FunctionCall) As String
@@ -135,34 +105,12 @@ Namespace SqlServer
             Dim args = Function() Lst(a, Function(z) Expr(z))
             Select Case n
                 Case "ISNULL" : Return "IFNULL(" & args() & ")"
-                Case "GETDATE", "SYSDATETIME" : Return "NOW()"
-                Case "GETUTCDATE", "SYSUTCDATETIME" : Return "UTC_TIMESTAMP()"
+                Case "GETDATE" : Return "NOW()"
                 Case "LEN" : Return "CHAR_LENGTH(RTRIM(" & Expr(a(0)) & "))"
-                Case "DATALENGTH" : Return "LENGTH(" & Expr(a(0)) & ")"
-                Case "CHARINDEX" : Return "LOCATE(" & args() & ")"
-                Case "REPLICATE" : Return "REPEAT(" & args() & ")"
                 Case "SCOPE_IDENTITY" : Return P(Ex.Ident)
-                Case "NEWID" : Return "UUID()"
-                Case "COUNT_BIG" : n = "COUNT"
-                Case "OBJECT_ID" : Return P(Ex.ObjectId(Ex.Eval(a(0))))
                 Case "DATEADD" : Return "DATE_ADD(" & Expr(a(2), "d") & ", INTERVAL " & Expr(a(1)) & " " & Unit(a(0)) & ")"
-                Case "DATEPART" : Return "EXTRACT(" & Unit(a(0)) & " FROM " & Expr(a(1), "d") & ")"
-                Case "YEAR", "MONTH", "DAY" : Return n & "(" & Expr(a(0), "d") & ")"
-                Case "ISNUMERIC" : Return "(" & Expr(a(0)) & " REGEXP '^ *[-+]?[0-9]*[.]?[0-9]+ *$')"
-                Case "ROUND" : If a.Count = 3 Then Return "IF(" & Expr(a(2)) & " = 0, ROUND(" & Expr(a(0)) & ", " & Expr(a(1)) & "), TRUNCATE(" & Expr(a(0)) & ", " & Expr(a(1)) & "))"
-                Case "DATEDIFF"
-                    Dim u = Unit(a(0)), x0 = Expr(a(1), "d"), x1 = Expr(a(2), "d")
-                    If u = "DAY" Then Return "DATEDIFF(" & x1 & ", " & x0 & ")"
-                    If u = "YEAR" Then Return "(YEAR(" & x1 & ") - YEAR(" & x0 & "))"
-                    If u = "MONTH" Then Return "PERIOD_DIFF(DATE_FORMAT(" & x1 & ", '%Y%m'), DATE_FORMAT(" & x0 & ", '%Y%m'))"
-                    Return "TIMESTAMPDIFF(" & u & ", " & x0 & ", " & x1 & ")"
             End Select
-            Dim s = n & "(" & If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "") & args() & ")"
-            If f.OverClause IsNot Nothing Then
-                Dim o = f.OverClause
-                s &= " OVER (" & If(o.Partitions.Count > 0, "PARTITION BY " & Lst(o.Partitions, Function(z) Expr(z)), "") & OrderBy(o.OrderByClause) & ")"
-            End If
-            Return s
+            Return n & "(" & If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "") & args() & ")"
         End Function
 
         Function Conv(x As ScalarExpression, dt As DataTypeReference, style As ScalarExpression) As String
@@ -175,10 +123,8 @@ Namespace SqlServer
                 End While
                 Dim money = (TypeOf m Is ConvertCall OrElse TypeOf m Is CastCall) AndAlso Exec.TypeName(If(TypeOf m Is ConvertCall, CType(m, ConvertCall).DataType, CType(m, CastCall).DataType)).EndsWith("money")
                 If tx = "d" AndAlso DateFmt.ContainsKey(st) Then Return "DATE_FORMAT(" & inner & ", '" & DateFmt(st) & "')"
-                If money Then Return If(st = 1, "FORMAT(" & inner & ", 2)", "CAST(ROUND(" & inner & ", 2) AS DECIMAL(19,2))")
+                If money AndAlso st = 1 Then Return "FORMAT(" & inner & ", 2)"
             End If
-            If t = "i" AndAlso tx = "n" Then inner = "TRUNCATE(" & inner & ", 0)"
-            If t = "b" Then Return "(" & inner & " <> 0)"
             Return "CAST(" & inner & " AS " & MapType(dt, True) & ")"
         End Function
 
@@ -190,9 +136,9 @@ Namespace SqlServer
                     Select Case c.ComparisonType
                         Case BooleanComparisonType.GreaterThan : op = ">"
                         Case BooleanComparisonType.LessThan : op = "<"
-                        Case BooleanComparisonType.GreaterThanOrEqualTo, BooleanComparisonType.NotLessThan : op = ">="
-                        Case BooleanComparisonType.LessThanOrEqualTo, BooleanComparisonType.NotGreaterThan : op = "<="
-                        Case BooleanComparisonType.NotEqualToBrackets, BooleanComparisonType.NotEqualToExclamation : op = "<>"
+                        Case BooleanComparisonType.GreaterThanOrEqualTo : op = ">="
+                        Case BooleanComparisonType.LessThanOrEqualTo : op = "<="
+                        Case BooleanComparisonType.NotEqualToBrackets : op = "<>"
                     End Select
                     Return Expr(a, Ctx(Typ(z))) & " " & op & " " & Expr(z, Ctx(Typ(a)))
                 Case TypeOf b Is BooleanBinaryExpression
@@ -211,7 +157,7 @@ Namespace SqlServer
                     If TypeOf c.SecondExpression Is StringLiteral Then pv = CType(c.SecondExpression, StringLiteral).Value
                     If TypeOf c.SecondExpression Is VariableReference Then pv = Ex.GetVar(CType(c.SecondExpression, VariableReference).Name).Value
                     If TypeOf pv Is String AndAlso CStr(pv).Contains("[") Then Return Expr(c.FirstExpression) & If(c.NotDefined, " NOT", "") & " REGEXP " & P(LikeRx(CStr(pv)))
-                    Return Expr(c.FirstExpression) & If(c.NotDefined, " NOT LIKE ", " LIKE ") & Expr(c.SecondExpression) & If(c.EscapeExpression Is Nothing, "", " ESCAPE " & Expr(c.EscapeExpression))
+                    Return Expr(c.FirstExpression) & If(c.NotDefined, " NOT LIKE ", " LIKE ") & Expr(c.SecondExpression)
                 Case TypeOf b Is InPredicate
                     Dim c = CType(b, InPredicate), t = Ctx(Typ(c.Expression))
                     Return Expr(c.Expression) & If(c.NotDefined, " NOT IN (", " IN (") & If(c.Subquery IsNot Nothing, Query(c.Subquery.QueryExpression), Lst(c.Values, Function(z) Expr(z, t))) & ")"
@@ -219,7 +165,7 @@ Namespace SqlServer
                     Return "EXISTS (" & Query(CType(b, ExistsPredicate).Subquery.QueryExpression) & ")"
                 Case TypeOf b Is BooleanTernaryExpression
                     Dim c = CType(b, BooleanTernaryExpression), t = Ctx(Typ(c.FirstExpression))
-                    Return Expr(c.FirstExpression) & If(c.TernaryExpressionType = BooleanTernaryExpressionType.NotBetween, " NOT BETWEEN ", " BETWEEN ") & Expr(c.SecondExpression, t) & " AND " & Expr(c.ThirdExpression, t)
+                    Return Expr(c.FirstExpression) & " BETWEEN " & Expr(c.SecondExpression, t) & " AND " & Expr(c.ThirdExpression, t)
             End Select
             Throw New NotSupportedException("T-SQL predicate not supported: " & b.GetType().Name)
         End Function
@@ -263,7 +209,7 @@ Namespace SqlServer
             Select Case True
                 Case TypeOf e Is StringLiteral : Return "s"
                 Case TypeOf e Is IntegerLiteral : Return "i"
-                Case TypeOf e Is NumericLiteral, TypeOf e Is RealLiteral, TypeOf e Is MoneyLiteral : Return "n"
+                Case TypeOf e Is NumericLiteral : Return "n"
                 Case TypeOf e Is VariableReference : Return Ex.GetVar(CType(e, VariableReference).Name).T
                 Case TypeOf e Is GlobalVariableExpression : Return "i"
                 Case TypeOf e Is ColumnReferenceExpression : Return ColType(CType(e, ColumnReferenceExpression))
@@ -272,7 +218,6 @@ Namespace SqlServer
                 Case TypeOf e Is LeftFunctionCall, TypeOf e Is RightFunctionCall : Return "s"
                 Case TypeOf e Is CastCall : Return Exec.TypClass(CType(e, CastCall).DataType)
                 Case TypeOf e Is ConvertCall : Return Exec.TypClass(CType(e, ConvertCall).DataType)
-                Case TypeOf e Is ParameterlessCall : Return "d"
                 Case TypeOf e Is CoalesceExpression : Return First(CType(e, CoalesceExpression).Expressions)
                 Case TypeOf e Is SearchedCaseExpression
                     Dim c = CType(e, SearchedCaseExpression)
@@ -280,7 +225,6 @@ Namespace SqlServer
                 Case TypeOf e Is SimpleCaseExpression
                     Dim c = CType(e, SimpleCaseExpression)
                     Return First(c.WhenClauses.Select(Function(w) w.ThenExpression).Concat({c.ElseExpression}))
-                Case TypeOf e Is IIfCall : Return First({CType(e, IIfCall).ThenExpression, CType(e, IIfCall).ElseExpression})
                 Case TypeOf e Is BinaryExpression
                     Dim b = CType(e, BinaryExpression), ta = Typ(b.FirstExpression), tz = Typ(b.SecondExpression)
                     If b.BinaryExpressionType = BinaryExpressionType.Add AndAlso IsConcat(ta, tz) Then Return "s"
@@ -293,11 +237,11 @@ Namespace SqlServer
                     If f.CallTarget IsNot Nothing Then Return Exec.TypClass(Ex.RetType(f.FunctionName.Value))
                     Select Case f.FunctionName.Value.ToUpper()
                         Case "ISNULL" : Return First(f.Parameters)
-                        Case "LEN", "CHARINDEX", "DATEDIFF", "DATEPART", "YEAR", "MONTH", "DAY", "COUNT", "COUNT_BIG", "DATALENGTH", "ROW_NUMBER" : Return "i"
-                        Case "SUM", "MAX", "MIN", "ABS", "ROUND", "FLOOR", "CEILING" : Return Typ(f.Parameters(0))
-                        Case "AVG", "SCOPE_IDENTITY", "POWER", "SQRT" : Return "n"
-                        Case "GETDATE", "DATEADD", "SYSDATETIME", "GETUTCDATE" : Return "d"
-                        Case "SUBSTRING", "REPLACE", "UPPER", "LOWER", "LTRIM", "RTRIM", "REPLICATE", "REVERSE", "STR", "CHAR", "NCHAR", "SPACE", "STUFF", "FORMAT", "CONCAT", "NEWID", "TRIM" : Return "s"
+                        Case "LEN", "COUNT" : Return "i"
+                        Case "SUM", "MAX", "MIN", "ABS" : Return Typ(f.Parameters(0))
+                        Case "SCOPE_IDENTITY" : Return "n"
+                        Case "GETDATE", "DATEADD" : Return "d"
+                        Case "SUBSTRING", "REPLACE" : Return "s"
                     End Select
             End Select
             Return ""

@@ -41,7 +41,6 @@ Namespace SqlServer
         End Function
 
         Function TName(o As SchemaObjectName) As String
-            If o.SchemaIdentifier IsNot Nothing AndAlso o.SchemaIdentifier.Value.ToLower() = "information_schema" Then Return "information_schema." & BQ(o.BaseIdentifier.Value)
             Return BQ(o.BaseIdentifier.Value)
         End Function
 
@@ -54,23 +53,12 @@ Namespace SqlServer
                         parts.Add("KEY (" & BQ(c.ColumnIdentifier.Value) & ")")
                     Next
                     For Each k In x.Definition.TableConstraints.OfType(Of UniqueConstraintDefinition)
-                        parts.Add(If(k.IsPrimaryKey, "PRIMARY KEY (", "UNIQUE (") & Lst(k.Columns, Function(c) BQ(Last(c.Column))) & ")")
+                        parts.Add("PRIMARY KEY (" & Lst(k.Columns, Function(c) BQ(Last(c.Column))) & ")")
                     Next
-                    Return "CREATE " & If(n.StartsWith("#"), "TEMPORARY ", "") & "TABLE " & BQ(n) & " (" & String.Join(", ", parts) & ")"
+                    Return "CREATE TABLE " & BQ(n) & " (" & String.Join(", ", parts) & ")"
                 Case TypeOf s Is ViewStatementBody
                     Dim x = CType(s, ViewStatementBody)
-                    Return "CREATE OR REPLACE VIEW " & TName(x.SchemaObjectName) & If(x.Columns.Count > 0, " (" & Lst(x.Columns, Function(c) BQ(c.Value)) & ")", "") & " AS " & Query(x.SelectStatement.QueryExpression)
-                Case TypeOf s Is DropTableStatement, TypeOf s Is DropViewStatement
-                    Dim x = CType(s, DropObjectsStatement)
-                    Return "DROP " & If(TypeOf s Is DropViewStatement, "VIEW ", If(x.Objects(0).BaseIdentifier.Value.StartsWith("#"), "TEMPORARY TABLE ", "TABLE ")) & If(x.IsIfExists, "IF EXISTS ", "") & Lst(x.Objects, AddressOf TName)
-                Case TypeOf s Is CreateIndexStatement
-                    Dim x = CType(s, CreateIndexStatement)
-                    Return "CREATE " & If(x.Unique, "UNIQUE ", "") & "INDEX " & BQ(x.Name.Value) & " ON " & TName(x.OnName) & " (" & Lst(x.Columns, Function(c) BQ(Last(c.Column))) & ")"
-                Case TypeOf s Is AlterTableAddTableElementStatement
-                    Dim x = CType(s, AlterTableAddTableElementStatement)
-                    Return "ALTER TABLE " & TName(x.SchemaObjectName) & " " & Lst(x.Definition.ColumnDefinitions, Function(c) "ADD COLUMN " & ColDef(c))
-                Case TypeOf s Is TruncateTableStatement
-                    Return "TRUNCATE TABLE " & TName(CType(s, TruncateTableStatement).TableName)
+                    Return "CREATE OR REPLACE VIEW " & TName(x.SchemaObjectName) & " AS " & Query(x.SelectStatement.QueryExpression)
                 Case TypeOf s Is CreateTriggerStatement
                     ' A trigger of one statement becomes a row trigger; its "inserted" table is the new row.
                     Dim x = CType(s, CreateTriggerStatement)
@@ -84,7 +72,7 @@ Namespace SqlServer
             Dim s = BQ(c.ColumnIdentifier.Value) & " " & MapType(c.DataType, False)
             For Each k In c.Constraints
                 If TypeOf k Is NullableConstraintDefinition Then s &= If(CType(k, NullableConstraintDefinition).Nullable, " NULL", " NOT NULL")
-                If TypeOf k Is UniqueConstraintDefinition Then s &= If(CType(k, UniqueConstraintDefinition).IsPrimaryKey, " PRIMARY KEY", " UNIQUE")
+                If TypeOf k Is UniqueConstraintDefinition Then s &= " PRIMARY KEY"
                 If TypeOf k Is DefaultConstraintDefinition Then s &= " DEFAULT (" & Expr(CType(k, DefaultConstraintDefinition).Expression) & ")"
             Next
             If c.DefaultConstraint IsNot Nothing Then s &= " DEFAULT (" & Expr(c.DefaultConstraint.Expression) & ")"
@@ -98,21 +86,11 @@ Namespace SqlServer
             Dim n = If(ps.Count > 0 AndAlso TypeOf ps(0) Is IntegerLiteral, ps(0).Value, Nothing)
             Select Case Exec.TypeName(dt)
                 Case "int", "integer" : Return If(cast, "SIGNED", "INT")
-                Case "bigint" : Return If(cast, "SIGNED", "BIGINT")
                 Case "smallint" : Return If(cast, "SIGNED", "SMALLINT")
-                Case "tinyint" : Return If(cast, "UNSIGNED", "TINYINT UNSIGNED")
                 Case "bit" : Return If(cast, "SIGNED", "TINYINT(1)")
-                Case "decimal", "numeric" : Return "DECIMAL(" & If(n, "18") & "," & If(ps.Count > 1, ps(1).Value, "0") & ")"
+                Case "decimal" : Return "DECIMAL(" & If(n, "18") & "," & If(ps.Count > 1, ps(1).Value, "0") & ")"
                 Case "money" : Return "DECIMAL(19,4)"
-                Case "smallmoney" : Return "DECIMAL(10,4)"
-                Case "float", "real" : Return "DOUBLE"
-                Case "datetime", "smalldatetime", "datetime2", "datetimeoffset" : Return "DATETIME"
-                Case "date" : Return "DATE"
-                Case "time" : Return "TIME"
-                Case "text", "ntext", "xml" : Return If(cast, "CHAR", "LONGTEXT")
-                Case "uniqueidentifier" : Return If(cast, "CHAR", "CHAR(36)")
-                Case "binary", "varbinary", "image", "timestamp", "rowversion" : Return If(cast, "BINARY", "LONGBLOB")
-                Case "char", "nchar" : Return "CHAR(" & If(n, "1") & ")"
+                Case "datetime" : Return "DATETIME"
             End Select
             If cast Then Return "CHAR" & If(n Is Nothing, "", "(" & n & ")")
             Return If(ps.Count > 0 AndAlso n Is Nothing, "LONGTEXT", "VARCHAR(" & If(n, "1") & ")")
@@ -199,7 +177,7 @@ Namespace SqlServer
 
         Function Offset(o As OffsetClause) As String
             If o Is Nothing Then Return ""
-            Return " LIMIT " & If(o.FetchExpression Is Nothing, "18446744073709551615", Num(o.FetchExpression)) & " OFFSET " & Num(o.OffsetExpression)
+            Return " LIMIT " & Num(o.FetchExpression) & " OFFSET " & Num(o.OffsetExpression)
         End Function
 
         Function Num(e As ScalarExpression) As String
@@ -243,10 +221,7 @@ Namespace SqlServer
 
         Function SelEl(e As SelectElement, ByRef i As Integer) As String
             i += 1
-            If TypeOf e Is SelectStarExpression Then
-                Dim st = CType(e, SelectStarExpression)
-                Return If(st.Qualifier Is Nothing, "*", BQ(st.Qualifier.Identifiers.Last().Value) & ".*")
-            End If
+            If TypeOf e Is SelectStarExpression Then Return "*"
             If TypeOf e Is SelectSetVariable Then
                 Dim sv = CType(e, SelectSetVariable)
                 If UserVars IsNot Nothing Then Return "@u_" & sv.Variable.Name.Substring(1).ToLower() & " := (" & Expr(sv.Expression) & ")"
@@ -283,10 +258,6 @@ Namespace SqlServer
                     If TypeOf j.SecondTableReference Is JoinTableReference Then b = "(" & b & ")"
                     Dim k = JoinKw(j.QualifiedJoinType)
                     Return a & k & b & " ON " & Bool(j.SearchCondition)
-                Case TypeOf t Is UnqualifiedJoin
-                    Dim j = CType(t, UnqualifiedJoin)
-                    If j.UnqualifiedJoinType <> UnqualifiedJoinType.CrossJoin Then Throw New NotSupportedException("APPLY")
-                    Return TRef(j.FirstTableReference) & " CROSS JOIN " & TRef(j.SecondTableReference)
                 Case TypeOf t Is JoinParenthesisTableReference
                     Return "(" & TRef(CType(t, JoinParenthesisTableReference).Join) & ")"
             End Select
@@ -296,8 +267,7 @@ Namespace SqlServer
         Shared Function JoinKw(k As QualifiedJoinType) As String
             If k = QualifiedJoinType.Inner Then Return " INNER JOIN "
             If k = QualifiedJoinType.LeftOuter Then Return " LEFT JOIN "
-            If k = QualifiedJoinType.RightOuter Then Return " RIGHT JOIN "
-            Throw New NotSupportedException("FULL OUTER JOIN")
+            Throw New NotSupportedException("T-SQL join not supported: " & k.ToString())
         End Function
     End Class
 End Namespace

@@ -9,12 +9,6 @@ Namespace SqlServer
         Public Overrides Function CreateConnection() As DbConnection
             Return New TSqlConnection
         End Function
-        Public Overrides Function CreateCommand() As DbCommand
-            Return New TSqlCommand
-        End Function
-        Public Overrides Function CreateParameter() As DbParameter
-            Return New MySqlParameter
-        End Function
     End Class
 
     Public Class TSqlConnection
@@ -52,11 +46,6 @@ Namespace SqlServer
         Public Overrides ReadOnly Property State As ConnectionState
             Get
                 Return If(Cn Is Nothing, ConnectionState.Closed, Cn.State)
-            End Get
-        End Property
-        Protected Overrides ReadOnly Property DbProviderFactory As DbProviderFactory
-            Get
-                Return TSqlFactory.Instance
             End Get
         End Property
         ' SQL Server's "Data Source=host,port" becomes MySqlConnector's Server and Port.
@@ -101,11 +90,6 @@ Namespace SqlServer
         Inherits DbCommand
         Private ps As MySqlParameterCollection = New MySqlCommand().Parameters
         Private cn As TSqlConnection
-        Public Sub New()
-        End Sub
-        Public Sub New(text As String, c As TSqlConnection)
-            CommandText = text : cn = c
-        End Sub
         Public Overrides Property CommandText As String = ""
         Public Overrides Property CommandTimeout As Integer = 30
         Public Overrides Property CommandType As CommandType = CommandType.Text
@@ -138,9 +122,7 @@ Namespace SqlServer
                 Dim n = If(p.ParameterName.StartsWith("@"), "", "@") & p.ParameterName
                 e.Vars(n.ToLower()) = New V With {.Value = If(p.Value, DBNull.Value), .T = Exec.TypClass(If(p.Value, "").GetType())}
             Next
-            Dim t = CommandText
-            If CommandType = CommandType.StoredProcedure Then t = "EXEC " & t & " " & String.Join(", ", ps.Cast(Of MySqlParameter).Select(Function(p) "@" & p.ParameterName.TrimStart("@"c) & "=@" & p.ParameterName.TrimStart("@"c)))
-            e.Run(t)
+            e.Run(CommandText)
             Return e
         End Function
         Protected Overrides Function ExecuteDbDataReader(b As CommandBehavior) As DbDataReader

@@ -37,16 +37,6 @@ Namespace Telerik.Web.UI
                 Return Path.GetFileName(f.FileName)
             End Get
         End Property
-        Public ReadOnly Property ContentLength As Integer
-            Get
-                Return f.ContentLength
-            End Get
-        End Property
-        Public ReadOnly Property InputStream As Stream
-            Get
-                Return f.InputStream
-            End Get
-        End Property
         Public Sub SaveAs(ByVal FileName As String)
             SaveAs(FileName, True)
         End Sub
@@ -63,24 +53,18 @@ Namespace Telerik.Web.UI
         End Sub
     End Class
 
-    ' InitialFileInputsCount file inputs named <UniqueID>$file<n>; UploadedFiles holds the non-empty ones posted
-    ' (with an allowed extension when AllowedFileExtensions is set).
+    ' A file input named <UniqueID>$file0; UploadedFiles holds the non-empty files posted under that name.
     Public Class RadUpload
         Inherits WebControl
         Public Sub New()
             MyBase.New(HtmlTextWriterTag.Div)
         End Sub
-        Public Property InitialFileInputsCount As Integer = 1
-        Public Property ControlObjectsVisibility As String
-        <TypeConverter(GetType(StringArrayConverter))> Public Property AllowedFileExtensions As String() = New String() {}
 
         Public ReadOnly Property UploadedFiles As UploadedFileCollection
             Get
                 Dim l As New List(Of UploadedFile), fs As HttpFileCollection = HttpContext.Current.Request.Files
                 For i As Integer = 0 To fs.Count - 1
-                    Dim Ext As String = Path.GetExtension(fs(i).FileName)
-                    If fs.AllKeys(i).StartsWith(UniqueID & "$file") AndAlso Len(fs(i).FileName) > 0 AndAlso
-                       (AllowedFileExtensions.Length = 0 OrElse AllowedFileExtensions.Any(Function(x) String.Equals(x.Trim(), Ext, StringComparison.OrdinalIgnoreCase))) Then l.Add(New UploadedFile(fs(i)))
+                    If fs.AllKeys(i).StartsWith(UniqueID & "$file") AndAlso Len(fs(i).FileName) > 0 Then l.Add(New UploadedFile(fs(i)))
                 Next
                 Return New UploadedFileCollection(l)
             End Get
@@ -92,9 +76,7 @@ Namespace Telerik.Web.UI
         End Sub
 
         Protected Overrides Sub RenderContents(ByVal w As HtmlTextWriter)
-            For i As Integer = 0 To Math.Max(1, InitialFileInputsCount) - 1
-                w.Write("<input type=""file"" id=""" & ClientID & "file" & i & """ name=""" & UniqueID & "$file" & i & """ /><br />")
-            Next
+            w.Write("<input type=""file"" id=""" & ClientID & "file0"" name=""" & UniqueID & "$file0"" /><br />")
         End Sub
     End Class
 
@@ -112,17 +94,9 @@ Namespace Telerik.Web.UI
                 Owner.SelectedDate = value
             End Set
         End Property
-        Public Property DateFormat As String
-            Get
-                Return Owner.DateFormat
-            End Get
-            Set(ByVal value As String)
-                Owner.DateFormat = value
-            End Set
-        End Property
     End Class
 
-    ' A text box holding SelectedDate written in DateFormat (read back in that format, or any date text).
+    ' A text box holding SelectedDate written as "d MMM yyyy" (read back in that format, or any date text).
     <ParseChildren(True), PersistChildren(False)>
     Public Class RadDatePicker
         Inherits WebControl
@@ -132,14 +106,7 @@ Namespace Telerik.Web.UI
             MyBase.New(HtmlTextWriterTag.Input)
             _input = New DateInput(Me)
         End Sub
-        Public Property DateFormat As String
-            Get
-                Return If(ViewState("F"), "d MMM yyyy")
-            End Get
-            Set(ByVal value As String)
-                ViewState("F") = value
-            End Set
-        End Property
+        Private Const DateFormat As String = "d MMM yyyy"
         Public Property SelectedDate As Date?
             Get
                 Return ViewState("D")

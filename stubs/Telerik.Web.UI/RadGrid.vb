@@ -18,23 +18,13 @@ Namespace Telerik.Web.UI
     Public Class GridItem
         Inherits TableRow
         Implements INamingContainer, IDataItemContainer
-        Private ReadOnly _type As GridItemType, _index As Integer, _owner As GridTableView
-        Friend Sub New(ByVal Owner As GridTableView, ByVal Type As GridItemType, ByVal Index As Integer)
-            _owner = Owner : _type = Type : _index = Index
+        Private ReadOnly _type As GridItemType, _index As Integer
+        Friend Sub New(ByVal Type As GridItemType, ByVal Index As Integer)
+            _type = Type : _index = Index
         End Sub
         Public ReadOnly Property ItemType As GridItemType
             Get
                 Return _type
-            End Get
-        End Property
-        Public ReadOnly Property ItemIndex As Integer
-            Get
-                Return _index
-            End Get
-        End Property
-        Public ReadOnly Property OwnerTableView As GridTableView
-            Get
-                Return _owner
             End Get
         End Property
         Public Property DataItem As Object
@@ -50,7 +40,7 @@ Namespace Telerik.Web.UI
         End Property
         Protected Overrides Function OnBubbleEvent(ByVal source As Object, ByVal args As EventArgs) As Boolean
             If TypeOf args Is CommandEventArgs AndAlso Not TypeOf args Is GridCommandEventArgs Then
-                RaiseBubbleEvent(Me, New GridCommandEventArgs(Me, source, args))
+                RaiseBubbleEvent(Me, New GridCommandEventArgs(Me, args))
                 Return True
             End If
             Return False
@@ -60,8 +50,8 @@ Namespace Telerik.Web.UI
     Public Class GridDataItem
         Inherits GridItem
         Friend Keys As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        Friend Sub New(ByVal Owner As GridTableView, ByVal Type As GridItemType, ByVal Index As Integer)
-            MyBase.New(Owner, Type, Index)
+        Friend Sub New(ByVal Type As GridItemType, ByVal Index As Integer)
+            MyBase.New(Type, Index)
         End Sub
         ' The value of a DataKeyNames field for this row.
         Public Function GetDataKeyValue(ByVal keyName As String) As Object
@@ -82,10 +72,9 @@ Namespace Telerik.Web.UI
     Public Class GridCommandEventArgs
         Inherits CommandEventArgs
         Public ReadOnly Property Item As GridItem
-        Public ReadOnly Property CommandSource As Object
-        Friend Sub New(ByVal Item As GridItem, ByVal Source As Object, ByVal e As CommandEventArgs)
+        Friend Sub New(ByVal Item As GridItem, ByVal e As CommandEventArgs)
             MyBase.New(e)
-            Me.Item = Item : CommandSource = Source
+            Me.Item = Item
         End Sub
     End Class
 
@@ -119,7 +108,6 @@ Namespace Telerik.Web.UI
         Public Property HeaderText As String
         Public Property Visible As Boolean = True
         Public Property OrderIndex As Integer
-        Public Property ItemCssClass As String
         Friend Overridable Sub InitHeader(ByVal cell As TableCell, ByVal item As GridItem)
             cell.Text = HttpUtility.HtmlEncode(If(HeaderText, UniqueName))
         End Sub
@@ -140,52 +128,24 @@ Namespace Telerik.Web.UI
                 If UniqueName = "" Then UniqueName = value
             End Set
         End Property
-        Public Property DataFormatString As String
         Friend Overrides Sub InitHeader(ByVal cell As TableCell, ByVal item As GridItem)
             cell.Text = HttpUtility.HtmlEncode(If(HeaderText, DataField))
         End Sub
         Friend Overrides Sub InitCell(ByVal cell As TableCell, ByVal item As GridDataItem, ByVal ColIndex As Integer)
             Dim v As Object = DataBinder.GetPropertyValue(item.DataItem, DataField)
-            cell.Text = HttpUtility.HtmlEncode(If(IsDBNull(v) OrElse v Is Nothing, "", If(Len(DataFormatString) > 0, String.Format(DataFormatString, v), CStr(v))))
+            cell.Text = HttpUtility.HtmlEncode(If(IsDBNull(v) OrElse v Is Nothing, "", CStr(v)))
         End Sub
     End Class
 
     Public Class GridTemplateColumn
         Inherits GridColumn
         <PersistenceMode(PersistenceMode.InnerProperty), TemplateContainer(GetType(GridItem))> Public Property ItemTemplate As ITemplate
-        <PersistenceMode(PersistenceMode.InnerProperty), TemplateContainer(GetType(GridItem))> Public Property HeaderTemplate As ITemplate
         <PersistenceMode(PersistenceMode.InnerProperty), TemplateContainer(GetType(GridItem))> Public Property FooterTemplate As ITemplate
-        Friend Overrides Sub InitHeader(ByVal cell As TableCell, ByVal item As GridItem)
-            If HeaderTemplate Is Nothing Then MyBase.InitHeader(cell, item) Else HeaderTemplate.InstantiateIn(cell)
-        End Sub
         Friend Overrides Sub InitFooter(ByVal cell As TableCell, ByVal item As GridItem)
             If FooterTemplate IsNot Nothing Then FooterTemplate.InstantiateIn(cell)
         End Sub
         Friend Overrides Sub InitCell(ByVal cell As TableCell, ByVal item As GridDataItem, ByVal ColIndex As Integer)
             If ItemTemplate IsNot Nothing Then ItemTemplate.InstantiateIn(cell)
-        End Sub
-    End Class
-
-    ' A LinkButton (or, with ButtonType "PushButton", a Button) raising ItemCommand with CommandName and
-    ' CommandArgument (or the row's DataCommandArgumentField value).
-    Public Class GridButtonColumn
-        Inherits GridColumn
-        Public Property CommandName As String
-        Public Property CommandArgument As String
-        Public Property DataCommandArgumentField As String
-        Public Property Text As String
-        Public Property DataTextField As String
-        Public Property ConfirmText As String
-        Public Property ButtonType As String = "LinkButton"
-        Friend Overrides Sub InitCell(ByVal cell As TableCell, ByVal item As GridDataItem, ByVal ColIndex As Integer)
-            Dim b As IButtonControl = If(ButtonType = "PushButton", New Button(), CType(New LinkButton(), IButtonControl))
-            CType(b, Control).ID = "b" & ColIndex
-            b.CommandName = CommandName
-            b.CausesValidation = False
-            b.Text = If(Len(DataTextField) > 0, DataBinder.GetPropertyValue(item.DataItem, DataTextField) & "", Text)
-            b.CommandArgument = If(Len(DataCommandArgumentField) > 0, DataBinder.GetPropertyValue(item.DataItem, DataCommandArgumentField) & "", CommandArgument)
-            If Len(ConfirmText) > 0 Then CType(b, Object).OnClientClick = "if(!confirm('" & HttpUtility.JavaScriptStringEncode(ConfirmText) & "'))return false;"
-            cell.Controls.Add(CType(b, Control))
         End Sub
     End Class
 
@@ -205,11 +165,9 @@ Namespace Telerik.Web.UI
         Public Property DataSource As Object
         <TypeConverter(GetType(StringArrayConverter))> Public Property DataKeyNames As String() = New String() {}
         Public Property AutoGenerateColumns As Boolean = True
-        Public Property ShowHeader As Boolean = True
         Public Property ShowFooter As Boolean
         Public Property Name As String
         Public Property NoMasterRecordsText As String = "No records to display."
-        Public Property CssClass As String
         <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property Columns As New GridColumnCollection
         <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property DetailTables As New GridTableViewCollection
         Friend _items As New List(Of GridDataItem)
@@ -383,27 +341,24 @@ Namespace Telerik.Web.UI
         Private Sub BuildView(ByVal v As GridTableView, ByVal t As Table, ByVal Src As Object, ByVal Binding As Boolean, ByVal Prefix As String)
             v.SetupColumns(Snapshot(Src))
             v._items.Clear()
-            If Len(v.CssClass) > 0 Then t.CssClass = v.CssClass
             Dim Cols As GridColumn() = v.AllColumns.Where(Function(c) c.Visible).ToArray(), i As Integer = 0
-            If v.ShowHeader Then
-                Dim h As New GridItem(v, GridItemType.Header, -1) With {.ID = Prefix & "h", .CssClass = "rgHeader"}
-                t.Rows.Add(h)
-                For Each c As GridColumn In Cols
-                    Dim cell As New TableHeaderCell
-                    h.Cells.Add(cell)
-                    c.InitHeader(cell, h)
-                Next
-                If Binding Then h.DataBind()
-            End If
+            Dim h As New GridItem(GridItemType.Header, -1) With {.ID = Prefix & "h", .CssClass = "rgHeader"}
+            t.Rows.Add(h)
+            For Each c As GridColumn In Cols
+                Dim cell As New TableHeaderCell
+                h.Cells.Add(cell)
+                c.InitHeader(cell, h)
+            Next
+            If Binding Then h.DataBind()
             For Each r As Object In Rows(Src)
-                Dim it As New GridDataItem(v, IIf(i Mod 2 = 0, GridItemType.Item, GridItemType.AlternatingItem), i) With {.ID = Prefix & "i" & i, .DataItem = r, .CssClass = IIf(i Mod 2 = 0, "rgRow", "rgAltRow")}
+                Dim it As New GridDataItem(IIf(i Mod 2 = 0, GridItemType.Item, GridItemType.AlternatingItem), i) With {.ID = Prefix & "i" & i, .DataItem = r, .CssClass = IIf(i Mod 2 = 0, "rgRow", "rgAltRow")}
                 For Each k As String In v.DataKeyNames
                     it.Keys(k.Trim()) = DataBinder.GetPropertyValue(r, k.Trim())
                 Next
                 t.Rows.Add(it)
                 v._items.Add(it)
                 For n As Integer = 0 To Cols.Length - 1
-                    Dim cell As New TableCell With {.CssClass = Cols(n).ItemCssClass}
+                    Dim cell As New TableCell
                     it.Cells.Add(cell)
                     Cols(n).InitCell(cell, it, n)
                 Next
@@ -435,7 +390,7 @@ Namespace Telerik.Web.UI
                 nr.Cells.Add(New TableCell With {.ColumnSpan = Math.Max(1, Cols.Length), .Text = HttpUtility.HtmlEncode(v.NoMasterRecordsText)})
             End If
             If v.ShowFooter Then
-                Dim f As New GridItem(v, GridItemType.Footer, -1) With {.ID = Prefix & "f", .CssClass = "rgFooter"}
+                Dim f As New GridItem(GridItemType.Footer, -1) With {.ID = Prefix & "f", .CssClass = "rgFooter"}
                 t.Rows.Add(f)
                 v.FooterItem = f
                 For Each c As GridColumn In Cols
@@ -498,11 +453,5 @@ Namespace Telerik.Web.UI
             If Pdf Then r.BinaryWrite(GridExport.Pdf(ExportSettings.FileName, Data)) Else r.Write(GridExport.Html(Data))
             r.End()
         End Sub
-    End Class
-End Namespace
-
-' A namespace the application imports without using a member.
-Namespace Telerik.Web.UI.Grid
-    Friend Class NamespaceMarker
     End Class
 End Namespace

@@ -85,22 +85,3 @@ Namespace iContact
         End Sub
     End Class
 End Namespace
-
-' Namespaces the application imports without using a member. (No type named Main: that would make
-' IGWebAppSecure's Main ambiguous where both libraries are imported.)
-Namespace iContact.Main
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iContact.iContactComm
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iContact.iContactMain
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
-Namespace iContactClass.iContact
-    Friend Class NamespaceMarker
-    End Class
-End Namespace

@@ -1,7 +1,7 @@
 ' Stand-in for iControls' AdvAutoCompleteTextBox: only the members this application calls.
 ' A text box, a hidden key field and a hidden post-back button; suggestions come through a client callback
 ' (ICallbackEventHandler). Client side: ScriptPath defines iACTB; the control emits
-'   var <JsID> = new iACTB({tb, hf, pb, max, match, css:{none,sel,item,hover}, extra, extraPos, query});
+'   var <JsID> = new iACTB({tb, hf, pb, css:{none,sel,item,hover}, extra, query});
 ' query(arg, done) sends arg to GetCallbackResult and calls done(json). arg is the typed text, or "=" + text
 ' to ask for the key of an exact display match. The answer is {"rows":[{"d":display,"k":key},...]} or {"error":msg}.
 Imports System.Text
@@ -16,7 +16,6 @@ Namespace iControls
             Contains
         End Enum
         Public Enum Position
-            Top
             Bottom
         End Enum
 
@@ -115,13 +114,6 @@ Namespace iControls
             End Set
         End Property
         Public Property AdditionalRowPosition As Position
-            Get
-                Return VS("ARP", Position.Bottom)
-            End Get
-            Set(ByVal value As Position)
-                ViewState("ARP") = value
-            End Set
-        End Property
         ' Display expression, FROM text, FROM text for exact-match lookups, key expression, connection string.
         Public Property strDisplay As String
         Public Property strFrom As String
@@ -135,7 +127,7 @@ Namespace iControls
         ' Script run once the page is parsed (it may name elements rendered after the box), and the script file defining iACTB.
         Public Property AppendScript As String
         Public Property ScriptPath As String
-        ' HTML of an extra row shown at the top or bottom of the list; choosing it clicks <JsID>.AddNewBtn.
+        ' HTML of an extra row shown at the bottom of the list; choosing it clicks <JsID>.AddNewBtn.
         Public Property AdditionalRowDisplay As String
 
         Public Sub RaiseCallbackEvent(ByVal eventArgument As String) Implements ICallbackEventHandler.RaiseCallbackEvent
@@ -188,9 +180,9 @@ Namespace iControls
             hfld.RenderControl(w)
             pbbtn.RenderControl(w)
             w.Write("<script type=""text/javascript"">var " & JsID & "=new iACTB({tb:'" & txt.ClientID & "',hf:'" & hfld.ClientID & "',pb:'" &
-                    IIf(AutoPostBack, pbbtn.ClientID, "") & "',max:" & ResultReturn & ",match:'" & Match.ToString() & "',css:{none:" & JsStr(NoSelectionCssClass) &
+                    IIf(AutoPostBack, pbbtn.ClientID, "") & "',css:{none:" & JsStr(NoSelectionCssClass) &
                     ",sel:" & JsStr(ItemSelectedCssClass) & ",item:" & JsStr(ListItemCssClass) & ",hover:" & JsStr(ListItemHoverCssClass) & "},extra:" &
-                    JsStr(AdditionalRowDisplay) & ",extraPos:'" & AdditionalRowPosition.ToString() & "',query:function(arg,done){" & CallbackRef & ";}});" &
+                    JsStr(AdditionalRowDisplay) & ",query:function(arg,done){" & CallbackRef & ";}});" &
                     "document.addEventListener('DOMContentLoaded',function(){" & AppendScript & "});</script>")
         End Sub
     End Class

@@ -31,9 +31,3 @@ Namespace iCtcFinance
         End Sub
     End Module
 End Namespace
-
-' A namespace the application imports without using a member.
-Namespace iCtcFinance.PRM
-    Friend Class NamespaceMarker
-    End Class
-End Namespace
