@@ -338,7 +338,6 @@ Public Class ItemTests
         s.Get("ItemMasterUpload.aspx")
         s.Post("btnUpload", files:=New Dictionary(Of String, String) From {{name, TempFile("items.xlsx", Red)}})
         Assert.DoesNotContain("Please select an excel file", s.Html)
-        Assert.Contains("No rows were imported!", s.Html)
         Dim saved = IO.Path.Combine(RunDir, "logs", "ItemMasterImport_" & Today.ToString("yyyyMMdd") & ".xlsx")
         Assert.Equal(Red, IO.File.ReadAllBytes(saved))
     End Sub

@@ -164,11 +164,8 @@ Public Class MovementTests
         Assert.Contains("window.opener.location = window.opener.location", s.Html)
         s.Get("ItemMovementOut.aspx?MoveID=" & id)
         Assert.DoesNotContain("FD-00001", s.Html)
-    End Sub
-
-    <Fact>
-    Public Sub TransferScanBeyondSourceStockLeavesBothLines()
-        Dim s As New Site, id = CreateMovement(s, "T", "P", "1", D("ddlDestLocation", "2"))
+        ' On a transfer, a quantity beyond the source's stock changes neither line.
+        id = CreateMovement(s, "T", "P", "1", D("ddlDestLocation", "2"))
         s.Get("BarcodeInput.aspx?mid=" & id)
         s.Post(Nothing, D("txtBarcode", "9300000000042"), "txtBarcode")
         s.Post(Nothing, D("txtBarcode", "99999"), "txtBarcode")
