@@ -45,7 +45,7 @@ Namespace Telerik.Web.UI
             Dim Esc = Function(t As String) Regex.Replace(t, "[\\()]", "\$0")
             ' A row becomes as many lines as its longest cell needs, each cell's text cut into MaxCh pieces.
             Dim Wrap = Function(r As String()) Enumerable.Range(0, Math.Max(1, r.Select(Function(t) (t.Length + MaxCh - 1) \ MaxCh).DefaultIfEmpty(0).Max())).Select(
-                Function(k) r.Select(Function(t) If(t.Length > k * MaxCh, t.Substring(k * MaxCh, Math.Min(MaxCh, t.Length - k * MaxCh)), "")).ToArray())
+                Function(k) r.Select(Function(t) Mid(t, k * MaxCh + 1, MaxCh)).ToArray())
             Dim Head As List(Of String()) = Wrap(Data(0)).ToList(), Body As List(Of String()) = Data.Skip(1).SelectMany(Wrap).ToList()
             Dim Pages As New List(Of String), PerPage As Integer = Math.Max(1, (PH - 2 * M) \ LH - 2 - Head.Count)
             For p As Integer = 0 To Math.Max(0, (Body.Count - 1) \ PerPage)
