@@ -34,10 +34,7 @@ start() {
   # the blank image shown for items without one
   [ -f "$RUN/images/NoImage.gif" ] || printf 'GIF89a\x01\x00\x01\x00\x80\x00\x00\xff\xff\xff\x00\x00\x00!\xf9\x04\x01\x00\x00\x00\x00,\x00\x00\x00\x00\x01\x00\x01\x00\x00\x02\x02D\x01\x00;' >"$RUN/images/NoImage.gif"
   if ! [ -f "$RUN/fastcgi.pid" ] || ! kill -0 "$(cat "$RUN/fastcgi.pid")" 2>/dev/null; then
-    # the host's own copy, configured so that an exception in a finalizer (e.g. Mono's unimplemented OleDb) doesn't end it
-    cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe "$RUN/"
-    printf '<configuration><dllmap dll="fpm_helper" target="libfpm_helper.so"/><runtime><legacyUnhandledExceptionPolicy enabled="1"/></runtime></configuration>' >"$RUN/fastcgi-mono-server4.exe.config"
-    MONO_IOMAP=all setsid mono "$RUN/fastcgi-mono-server4.exe" --applications="/:$ROOT/src" --socket=tcp:127.0.0.1:9001 \
+    MONO_IOMAP=all setsid mono /usr/lib/mono/4.5/fastcgi-mono-server4.exe --applications="/:$ROOT/src" --socket=tcp:127.0.0.1:9001 \
       >"$RUN/logs/fastcgi.log" 2>&1 & echo $! >"$RUN/fastcgi.pid"
   fi
   if ! [ -f "$RUN/nginx.pid" ] || ! kill -0 "$(cat "$RUN/nginx.pid")" 2>/dev/null; then

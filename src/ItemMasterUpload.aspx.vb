@@ -97,7 +97,7 @@ Partial Public Class ItemMasterUpload
         Try
             Dim strConnection As String = If(LCase(Extension) = ".xls", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=2""",
                                              "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & FilePath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
-            Using da As New OleDb.OleDbDataAdapter("SELECT " & ColList & " FROM [" & SheetName & "$]", strConnection)
+            Using da As New OleDbDataAdapter("SELECT " & ColList & " FROM [" & SheetName & "$]", strConnection)
                 da.Fill(dt)
             End Using
             Dim Cols() As String = Split(ColList, ",")

@@ -329,16 +329,27 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job71_ItemMasterUploadSavesExcelAndRefusesOtherFiles()
-        Dim s As New Site
+    Public Sub Job71_ItemMasterUploadImportsSheetAndRefusesOtherFiles()
+        Dim s As New Site, a = NewID("IU"), b = NewID("IU"), c = NewID("IU")
         s.Get("ItemMasterUpload.aspx")
         Dim name = Regex.Match(s.Html, "<input[^>]*type=""file""[^>]*name=""([^""]+)""").Groups(1).Value
         s.Post("btnUpload", files:=New Dictionary(Of String, String) From {{name, TempFile("items.txt", Blue)}})
         Assert.Contains("Please select an excel file (.xls, .xlsx) to upload.", s.Html)
-        s.Get("ItemMasterUpload.aspx")
-        s.Post("btnUpload", files:=New Dictionary(Of String, String) From {{name, TempFile("items.xlsx", Red)}})
-        Assert.DoesNotContain("Please select an excel file", s.Html)
-        Dim saved = IO.Path.Combine(RunDir, "logs", "ItemMasterImport_" & Today.ToString("yyyyMMdd") & ".xlsx")
-        Assert.Equal(Red, IO.File.ReadAllBytes(saved))
+        Dim sheet = TempFile("items.xlsx", Workbook("ItemMaster", {"SKU", "Description", "Type", "UOM", "Status", "LastCost", "RRP", "SupplierName", "Barcode"},
+            {a, "Sheet wine " & a, "WN", "750ml", "A", 7.5, 15, "Vine Imports Pty Ltd", "93" & a},
+            {b, "Sheet beer " & b, "BR", "375ml", "A", 2, 4, "Vine Imports Pty Ltd", "94" & b},
+            {c, "No type", Nothing, "each", "A", 1, 2, "", ""}))
+        For Each expected In {"Imported:2/3 records", "Imported:0/3 records"}
+            s.Get("ItemMasterUpload.aspx")
+            s.Post("btnUpload", files:=New Dictionary(Of String, String) From {{name, sheet}})
+            Assert.Contains(expected, s.Html)
+        Next
+        s.Get("ItemMain.aspx?SKU=" & a)
+        Assert.Contains("Sheet wine " & a, s.Html)
+        Assert.Contains("value=""93" & a & """", s.Html)
+        s.Get("ItemMain.aspx?SKU=" & b)
+        Assert.Contains("Sheet beer " & b, s.Html)
+        s.Get("ItemMain.aspx?SKU=" & c)
+        Assert.DoesNotContain("No type", s.Html)
     End Sub
 End Class

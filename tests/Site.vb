@@ -124,4 +124,13 @@ Public Module Helpers
         IO.File.WriteAllBytes(p, content)
         Return p
     End Function
+
+    ''' <summary>An .xlsx workbook of one sheet holding these rows, the column names first.</summary>
+    Public Function Workbook(sheet As String, ParamArray rows As Object()()) As Byte()
+        Using wb As New ClosedXML.Excel.XLWorkbook, ms As New IO.MemoryStream
+            wb.AddWorksheet(sheet).Cell(1, 1).InsertData(rows)
+            wb.SaveAs(ms)
+            Return ms.ToArray()
+        End Using
+    End Function
 End Module
