@@ -27,6 +27,12 @@ Public Class MovementTests
         Next
     End Sub
 
+    ''' <summary>Posts a file to the movement's upload page.</summary>
+    Private Shared Sub Upload(s As Site, id As String, file As String)
+        s.Get("UploadMovement.aspx?MID=" & id)
+        s.Post("btnUpload", files:=D(FileField(s), file))
+    End Sub
+
     Private Shared Function FileField(s As Site) As String
         Return Regex.Match(s.Html, "<input[^>]*type=""file""[^>]*name=""([^""]+)""|<input[^>]*name=""([^""]+)""[^>]*type=""file""").Groups.Cast(Of Group)().Skip(1).First(Function(g) g.Success).Value
     End Function
@@ -190,29 +196,20 @@ Public Class MovementTests
     End Sub
 
     <Fact>
-    Public Sub UploadRefusesNonExcelFile()
-        Dim s As New Site, id = CreateMovement(s, "I", "P")
-        s.Get("UploadMovement.aspx?MID=" & id)
-        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.csv", Text.Encoding.UTF8.GetBytes("LocationID,SKU,Quantity,Remarks"))))
-        Assert.Contains("<li>Please select an excel file (.xls, .xlsx) to upload.</li>", s.Html)
-    End Sub
-
-    <Fact>
     Public Sub UploadSheetAddsItsLinesToTheMovement()
         Dim s As New Site, id = CreateMovement(s, "I", "P")
         Dim columns = {"LocationID", "SKU", "Quantity", "Remarks"}
-        s.Get("UploadMovement.aspx?MID=" & id)
-        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.xlsx", Workbook("Sheet1", columns.Take(3).ToArray(), {1, "WN-00001", 3}))))
+        Upload(s, id, TempFile("lines.csv", Text.Encoding.UTF8.GetBytes(String.Join(",", columns))))
+        Assert.Contains("<li>Please select an excel file (.xls, .xlsx) to upload.</li>", s.Html)
+        Upload(s, id, TempFile("lines.xlsx", Workbook("Sheet1", columns.Take(3).ToArray(), {1, "WN-00001", 3})))
         Assert.Contains("Import file is missing the 'Remarks' column in [Sheet1$], please check!", s.Html)
-        s.Get("UploadMovement.aspx?MID=" & id)
-        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 3, "a"}, {1, "BR-00001", 2, "b"}, {1, Nothing, 5, "c"}))))
+        Upload(s, id, TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 3, "a"}, {1, "BR-00001", 2, "b"}, {1, Nothing, 5, "c"})))
         Assert.Contains("Imported 2/2 records.", s.Html)
         s.Get("ItemMovementOut.aspx?MoveID=" & id)
         Assert.Equal({3.0, 2.0}, s.Fields().Where(Function(f) f.Key.EndsWith("txtDgQty")).Select(Function(f) CDbl(f.Value)))
         ' A transfer gets both of its sides, as a scan does.
         id = CreateMovement(s, "T", "P", "1", D("ddlDestLocation", "2"))
-        s.Get("UploadMovement.aspx?MID=" & id)
-        s.Post("btnUpload", files:=D(FileField(s), TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 4, "t"}))))
+        Upload(s, id, TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 4, "t"})))
         Assert.Contains("Imported 1/1 records.", s.Html)
         AssertBothSides(s, id, 4.0)
     End Sub
