@@ -371,7 +371,7 @@ Partial Public Class AddRelatedItem
                 If ExecSQLNonQuery(strSQL) > 0 Then
                     'Add new relationship
                     strSQL = "INSERT INTO tblINVItemRelationship(ParentSKU, ParentQty, ChildSKU, ChildQty, Type, ActiveBit)" &
-                        " VALUES(" & SQLQuotes(SKU, DBType.DBStringN) & ", " & SQLQuotes(dbQty * CInt(txtQty.Text), DBType.DBNumeric) & ", " & _
+                        " VALUES(" & SQLQuotes(SKU, DBType.DBStringN) & ", " & SQLQuotes(dbQty * CDbl(txtQty.Text), DBType.DBNumeric) & ", " & _
                         SQLQuotes(sNextChildSKU, DBType.DBStringN) & ", " & SQLQuotes(txtQty.Text, DBType.DBNumeric) & ", " & _
                         SQLQuotes(ddlRelType.SelectedValue, DBType.DBStringN) & ", " & SQLQuotes(iddlRelStatus.SelectedValue, DBType.DBNumeric) & ")"
 

@@ -126,9 +126,9 @@ err_cUpload:
                 End Select
                 System.Web.HttpContext.Current.Response.ContentType = [ctype]
                 If inline Then
-                    System.Web.HttpContext.Current.Response.AddHeader("Content-Disposition", "inline; filename*=UTF-8''" & Web.HttpUtility.UrlEncode(FileName, System.Text.Encoding.UTF8))
+                    System.Web.HttpContext.Current.Response.AddHeader("Content-Disposition", "inline; filename*=UTF-8''" & Uri.EscapeDataString(FileName))
                 Else
-                    System.Web.HttpContext.Current.Response.AddHeader("Content-Disposition", "attachment; filename*=UTF-8''" & Web.HttpUtility.UrlEncode(FileName, System.Text.Encoding.UTF8))
+                    System.Web.HttpContext.Current.Response.AddHeader("Content-Disposition", "attachment; filename*=UTF-8''" & Uri.EscapeDataString(FileName))
                 End If
                 Dim fi As New System.IO.FileInfo(FilePathNName)
                 System.Web.HttpContext.Current.Response.AddHeader("Content-Length", fi.Length)
@@ -148,7 +148,7 @@ err_cUpload:
                     DownloadFile = BitTransmit(FilePathNName, ErrMsg)
                 End If
 
-            Catch ex As Exception
+            Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
                 ErrMsg &= "<LI>Unable to download file. Please try again and contact your system administrator if this problem persists."
                 ModuleLog("Exception in WriteFile DL file: " & ex.Message, SeverityLvl.ErrorNotifyUrgent, False, False)
             End Try
@@ -175,7 +175,7 @@ err_cUpload:
 
             BitTransmit = True
             System.Web.HttpContext.Current.Response.End()
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
             ErrMsg &= "<LI>Unable to download file. Please try again and contact your system administrator if this problem persists."
             ModuleLog("Exception in BitTransmit DL file: " & ex.Message, SeverityLvl.ErrorNotifyUrgent, False, False)
         Finally

@@ -63,6 +63,7 @@ Public Class ILDownload
             System.Web.HttpContext.Current.Response.AddHeader("Content-Length", CStr(Encoding.UTF8.GetByteCount(stringWrite.ToString())))
 
             System.Web.HttpContext.Current.Response.Write(stringWrite.ToString())
+            System.Web.HttpContext.Current.Response.End()
 
         End If
     End Sub

@@ -39,6 +39,7 @@ Public Class IMLDownload
             dgItemMaster.RenderControl(htmlTextWriter)
             HttpContext.Current.Response.AddHeader("Content-Length", CStr(HttpContext.Current.Response.ContentEncoding.GetByteCount(stringWriter.ToString())))
             HttpContext.Current.Response.Write(stringWriter.ToString())
+            HttpContext.Current.Response.End()
         End If
     End Sub
 

@@ -50,6 +50,7 @@ Public Class IMRDownload
         rptInventory.RenderControl(HtmlWrite)
         HttpContext.Current.Response.AddHeader("Content-Length", CStr(HttpContext.Current.Response.ContentEncoding.GetByteCount(StringWrite.ToString)))
         HttpContext.Current.Response.Write(StringWrite.ToString)
+        HttpContext.Current.Response.End()
 
     End Sub
 
@@ -65,7 +66,7 @@ Public Class IMRDownload
         Dim CriteriaOGO As String = ""
         Dim Location As String = ""
 
-        Dim iLocID As Integer = CInt(Request.QueryString("Location"))
+        Dim iLocID As Integer = NZInt(Request.QueryString("Location"), 0)
         Call GetLocationDetails(iLocID, Nothing, Location, Nothing)
 
         ViewState("Criteria") = "(Location:" & Location & IIf(Len(Trim(Request.QueryString("Destination"))) > 0, ", Destination:" & Trim(Request.QueryString("Destination")), "") & IIf(Len(Trim(Request.QueryString("Type"))) > 0, ", Type:" & Trim(Request.QueryString("Type")), "") & IIf(IsDate(Request.QueryString("MinDate")), ", Date From:" & Format(NZDate(Request.QueryString("MinDate"), Nothing), "d MMM yyyy"), "") & IIf(IsDate(Request.QueryString("MaxDate")), ", Date To:" & Format(NZDate(Request.QueryString("MaxDate"), Nothing), "d MMM yyyy"), "") & ")"

@@ -149,8 +149,9 @@ Public Class InventoryList
             ' Every non-aggregated SELECT expression must appear here, including
             ' ISNULL(IR.ReorderQty,0) from the CASE.
             pg.strGroupBy = strName & ", MM.LocationID, MD.SKU, IM.UOM, IM.Description, ISNULL(IR.ReorderQty,0)" & strGroupBy
-            ' The key joins location ID and SKU, matching the grouping by location and SKU.
-            pg.strKeyField = "CAST(MM.LocationID AS NVARCHAR)+MD.SKU"
+            ' The key joins location ID and SKU with a separator, matching the grouping by location
+            ' and SKU.
+            pg.strKeyField = "CAST(MM.LocationID AS NVARCHAR)+'|'+MD.SKU"
             pg.strOrderBy = "MM.LocationID, MD.SKU"
             pg.GenGrid(PagingOpt, False, -1)
 

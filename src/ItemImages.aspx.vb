@@ -56,7 +56,7 @@ Public Class ItemImages
             dgImages.Visible = True
         Else
             dgImages.Visible = False
-            lblError.Text = "No image record found."
+            lblError.Text = IIf(Len(sError) > 0, sError, "No image record found.")
         End If
     End Sub
 

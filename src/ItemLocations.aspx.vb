@@ -48,6 +48,7 @@ Public Class ItemLocations
         Dim strWhere As String = ""
 
         'filters
+        strWhere &= " AND MM.Status <> 'X'"
         If Not ViewState("Pending") Then strWhere &= " AND MM.Status <> 'P'"
         ' A null sub-location leaves just the location name; "Main" with "Bin3" shows as
         ' "Main/Bin3". GROUP BY uses the same expression, so each sub-location gets its own row.

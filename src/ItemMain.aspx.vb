@@ -304,7 +304,7 @@ Public Class ItemMain
                             lblFieldNameMask.Visible = True
                             If dt.Rows.Count > 0 Then
                                 strValue = NZStr(dt.Rows(0)(lblFieldNameMask.Text), "")
-                                cbCheck.Checked = CBool(strValue)
+                                cbCheck.Checked = strValue <> "" AndAlso CBool(strValue)
                             End If
                         End If
                     End If
@@ -413,7 +413,7 @@ Public Class ItemMain
                 tempSKU = iInvMgmt.PreCreateItemMaster(ddlFC.SelectedValue, txtDescription.Text, ddlType.SelectedValue, Nothing, Nothing, Nothing, strLPC, strRRP, ddlUOM.SelectedValue, ddlStatus.SelectedValue, "-1", "", "-1", lblError.Text)
                 txtSKU.Text = iInvMgmt.UpdateGUID_SKU(tempSKU)
             End If
-            If Len(txtSKU.Text) > 0 Then
+            If Len(tempSKU) > 0 Then
                 If iInvMgmt.UpdateUserDefineFields(txtSKU.Text, Me.dgUDF, lblError.Text) = 0 Then
                     If txtSKU.Text <> "" Then
                         txtSKU.ReadOnly = True
@@ -456,7 +456,7 @@ Public Class ItemMain
 
         txtLPC.Text = IIf(Len(txtLPC.Text) > 0, txtLPC.Text, "0.0000")
         txtRRP.Text = IIf(Len(txtRRP.Text) > 0, txtRRP.Text, "0.0000")
-        If ddlType.SelectedIndex = -1 Then
+        If ddlType.SelectedIndex <= 0 Then
             intCount += 1
             strError = strError & "<li>Please select Item Type</li>"
         End If
@@ -465,7 +465,7 @@ Public Class ItemMain
             strError = strError & "<li>Please select Item Status</li>"
 
         End If
-        If ddlUOM.SelectedIndex = -1 Then
+        If ddlUOM.SelectedIndex <= 0 Then
             intCount += 1
             strError = strError & "<li>Please select Item UOM</li>"
         End If

@@ -62,9 +62,9 @@ Partial Public Class ItemMasterUpload
                                     strTableName = modData.NZStr(drR("Description"), "")
                                     ViewState("TableName") = strTableName
                                 Else
-                                    ' The first row with any other key ends the scan, so settings
-                                    ' that come after it are not read. The query has no ORDER BY.
-                                    Exit For
+                                    ' Rows with any other key are skipped, so the settings are read
+                                    ' whatever order the query returns them in.
+                                    Continue For
                                 End If
                             Next
                         End If

@@ -91,7 +91,7 @@ Public Class ItemMovement
                     ' A reversed range would otherwise match no rows.
                     SwapDt(txtMinDate.xDate, txtMaxDate.xDate)
                 End If
-                lblFilters.Text &= " Dated: between " & Format(txtMinDate.xDate, "d MMM yyyy") & " and " & Format(txtMaxDate.xDate.AddDays(1), "d MMM yyyy")
+                lblFilters.Text &= " Dated: between " & Format(txtMinDate.xDate, "d MMM yyyy") & " and " & Format(txtMaxDate.xDate, "d MMM yyyy")
                 ' The upper bound is the day after the maximum with a strict "<", so movements at
                 ' any time on the maximum date are kept. For example, a maximum of 5 Mar gives
                 ' RecDate < 6 Mar.

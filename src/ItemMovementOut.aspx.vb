@@ -64,8 +64,8 @@ Partial Class ItemMovementOut
             With ddlType
                 .ConnectionString = ConnStr
                 .Populate(False, "", "")
-                If .Items.Count = 2 Then
-                    .SelectedIndex = 1
+                If .Items.Count = 1 Then
+                    .SelectedIndex = 0
                 End If
             End With
 

@@ -222,7 +222,7 @@ ErrorHandler:
         iddlIsActive.DataTextField = "Description"
         iddlIsActive.Populate(False, "", "")
 
-        iddlIsActive.SelectedItem.Text = "Active"
+        iddlIsActive.SelectedValue = iddlIsActive.Items.FindByText("Active").Value
 
         iddlRelType.ConnectionString = modData.ConnStr
         iddlRelType.SQLString = "SELECT LookupKey, Description FROM tblINVLookup WHERE LookupCat = 'ItemRelType' ORDER BY DispOrder ASC"

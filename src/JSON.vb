@@ -86,9 +86,9 @@ ErrorHandler:
                     ' The separator depends on whether the URL already has a query. For example,
                     ' "Detail.aspx?x=1" gives "Detail.aspx?x=1&SKU=A1", and "Detail.aspx" gives
                     ' "Detail.aspx?SKU=A1".
-                    drRow("FullPath") = VirtualPathUtility.ToAbsolute(drRow("Url").ToString) & IIf(InStr(drRow("Url"), "?") > 0, "&SKU=", "?SKU=") & NZStr(SKU)
+                    drRow("FullPath") = VirtualPathUtility.ToAbsolute(drRow("Url").ToString) & IIf(InStr(drRow("Url"), "?") > 0, "&SKU=", "?SKU=") & HttpUtility.UrlEncode(NZStr(SKU))
                 Else
-                    drRow("FullPath") = drRow("Url").ToString & IIf(InStr(drRow("Url"), "?") > 0, "&SKU=", "?SKU=") & NZStr(SKU)
+                    drRow("FullPath") = drRow("Url").ToString & IIf(InStr(drRow("Url"), "?") > 0, "&SKU=", "?SKU=") & HttpUtility.UrlEncode(NZStr(SKU))
                 End If
             Next
 
@@ -159,7 +159,7 @@ ErrorHandler:
     Private Sub GetItemMasterList(Optional Type As String = "", Optional Category As String = "", Optional ImgID As String = "")
         Dim Msg As String = ""
         Dim SQL As String = "EXEC dbo.spINV_GetItemMasterList " & SQLQuotes(Type, DBType.DBStringN) & "," & SQLQuotes(Category, DBType.DBStringN) & "," & SQLQuotes(ImgID, DBType.DBStringN)
-        ModuleLog(SQL, SeverityLvl.ErrorNotify, False, False)
+        ModuleLog(SQL, SeverityLvl.DebugInfo, False, False)
 
         'Get data
         Dim Data As DataTable = New DataTable

@@ -62,7 +62,7 @@ Public Class LocationEntry
         If DataOk() Then
             ' After a create, txtID holds the new ID, so a later save on this page updates instead
             ' of creating again.
-            If txtID.Text = "" Then
+            If NZInt(txtID.Text, 0) <= 0 Then
                 txtID.Text = CStr(CreateLocation(ddlType.SelectedValue, txtName.Text, txtAddress.Text, lblError.Text))
                 ' An ID of 0 or less counts as a failed create, and no success message is shown.
                 If NZInt(txtID.Text, 0) > 0 Then
@@ -90,7 +90,7 @@ Public Class LocationEntry
 
         If ddlType.SelectedValue = "" Then
             DataOk = False
-            lblError.Text = "Location type is required.<br>"
+            lblError.Text &= "Location type is required.<br>"
         End If
     End Function
 End Class

@@ -37,6 +37,7 @@ Partial Public Class MLDownload
         dgMovementMaster.RenderControl(tw)
         HttpContext.Current.Response.AddHeader("Content-Length", CStr(HttpContext.Current.Response.ContentEncoding.GetByteCount(sw.ToString)))
         HttpContext.Current.Response.Write(sw.ToString)
+        HttpContext.Current.Response.End()
     End Sub
     Private Sub LoadData()
         Dim strWhere As String = String.Empty

@@ -19,6 +19,7 @@ Public Class SLDownload
             dgSalesLists.RenderControl(New HtmlTextWriter(stringWriter))
             HttpContext.Current.Response.AddHeader("Content-Length", CStr(Encoding.UTF8.GetByteCount(stringWriter.ToString())))
             HttpContext.Current.Response.Write(stringWriter.ToString())
+            HttpContext.Current.Response.End()
         End If
     End Sub
 
@@ -42,7 +43,7 @@ Public Class SLDownload
         ElseIf IsDate(qs("MinDate")) Then
             sWhere &= " AND SF.ActiveFrom >= " & P(CDate(qs("MinDate")))
         ElseIf IsDate(qs("MaxDate")) Then
-            sWhere &= " AND ISNULL(DATEADD(d,1,SF.ActiveTo),GETDATE()) <= " & P(CDate(qs("MaxDate")))
+            sWhere &= " AND ISNULL(SF.ActiveTo,GETDATE()) <= " & P(CDate(qs("MaxDate")))
         End If
         If Len(sWhere) > 5 Then sWhere = " WHERE " & Mid(sWhere, 6)
         Dim strSQL As String = "SELECT SL.SLID, SL.Description, SLT.Description AS Type, IL.Name AS Location, SF.ForTagName AS ContactGroup, SF.ActiveFrom, SF.ActiveTo, SF.Priority" &

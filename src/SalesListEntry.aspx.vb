@@ -133,10 +133,10 @@ Public Class SalesListEntry
 
             If IsNumeric(ViewState("SLID")) Then
 
-                UpdateSalesListMaster(ViewState("SLID"), Trim(txtDesc.Text), ddlType.SelectedValue, ddlLocation.SelectedValue, ddlTags.SelectedValue, dtFrom, dtTO, Trim(txtPriority.Text), "", lblError.Text)
+                UpdateSalesListMaster(ViewState("SLID"), Trim(txtDesc.Text), ddlType.SelectedValue, ddlLocation.SelectedValue, ddlTags.SelectedValue, dtFrom, dtTO, Trim(txtPriority.Text), Trim(txtTarget.Text), lblError.Text)
 
             Else
-                SLID = CreateSalesListMaster(Trim(txtDesc.Text), ddlType.SelectedValue, ddlLocation.SelectedValue, ddlTags.SelectedValue, dtFrom, dtTO, Trim(txtPriority.Text), "", lblError.Text)
+                SLID = CreateSalesListMaster(Trim(txtDesc.Text), ddlType.SelectedValue, ddlLocation.SelectedValue, ddlTags.SelectedValue, dtFrom, dtTO, Trim(txtPriority.Text), Trim(txtTarget.Text), lblError.Text)
                 ' Keeping the new ID means a later save updates this list instead of creating
                 ' another.
                 ViewState("SLID") = SLID

@@ -182,7 +182,7 @@ Partial Public Class SalesListPricing
 
             FileLog2("SalesListPricing>LoadData()>paging.GetPagingSQL():" & paging.GetPagingSQL(), 0)
         Catch ex As Exception
-            FileLog2("SalesListPricing>LoadData()>ex.Message:" & ex.Message & vbCrLf & "paging.GetPagingSQL():" & paging.GetPagingSQL(), 0)
+            FileLog2("SalesListPricing>LoadData()>ex.Message:" & ex.Message & vbCrLf & "paging.GetPagingSQL():" & paging?.GetPagingSQL(), 0)
         End Try
     End Sub
 
@@ -376,8 +376,8 @@ Partial Public Class SalesListPricing
                     strOldUP = CType(ri.FindControl("hUP" & i), HtmlInputHidden).Value
                     strOldDA = CType(ri.FindControl("hDA" & i), HtmlInputHidden).Value
                     strOldDP = CType(ri.FindControl("hDP" & i), HtmlInputHidden).Value
-                    ' A row that fails validation is skipped. It does not count as an attempt and
-                    ' does not clear blnAllSaved.
+                    ' A row that fails validation is skipped. It does not count as an attempt, but it
+                    ' clears blnAllSaved so the page is not left with the edit unsaved.
                     If DataOk(strSKU, intID, NZDbl(strUP, 0), NZDbl(strDA, 0), NZDbl(strDP, 0)) Then
                         ' An emptied price deletes the row and a price typed into an empty cell
                         ' creates one. Otherwise the text is compared with the hidden originals,
@@ -408,6 +408,8 @@ Partial Public Class SalesListPricing
                                 intUpdateCount += 1
                             End If
                         End If
+                    Else
+                        blnAllSaved = False
                     End If
                 End If
             Next

@@ -110,7 +110,7 @@ Public Class SalesLists
                     strParam &= "&MinDate=" & Server.UrlEncode(Format(Me.txtMinDate.xDate, "d MMM yyyy"))
                 Else  		' only max date is entered
                     lblFilters.Text &= " Active: earlier than or equals to " & Format(Me.txtMaxDate.xDate, "d MMM yyyy")
-                    strWhere &= " AND ISNULL(DATEADD(d,1,SF.[ActiveTo]),GETDATE())<=" & SQLQuotes(Me.txtMaxDate.xDate, DBType.DBDate)
+                    strWhere &= " AND ISNULL(SF.[ActiveTo],GETDATE())<=" & SQLQuotes(Me.txtMaxDate.xDate, DBType.DBDate)
                     strParam &= "&MaxDate=" & Server.UrlEncode(Format(Me.txtMaxDate.xDate, "d MMM yyyy"))
                 End If
             End If
@@ -139,7 +139,7 @@ Public Class SalesLists
             Me.pnSalesLists.Visible = Me.pnlPaging.Visible
         Catch ex As Exception
             ' Errors are only logged, not rethrown, so the page still renders.
-            FileLog2("SalesList->LoadData()->paging.GetPagingSQL:" & paging.GetPagingSQL, 0)
+            FileLog2("SalesList->LoadData()->paging.GetPagingSQL:" & paging?.GetPagingSQL, 0)
             FileLog2("SalesList->LoadData()->ex.Message:" & ex.Message, 0)
         End Try
     End Sub

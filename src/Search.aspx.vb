@@ -56,9 +56,9 @@ Public Class Search
         bp = frmBottom.Attributes("src")
 
         'Interrogate each frame
-        frmTop.Attributes("src") += "&bp=" + bp
+        frmTop.Attributes("src") += "&bp=" + Server.UrlEncode(bp)
 
-        frmBottom.Attributes("src") += "&tp=" + tp
+        frmBottom.Attributes("src") += "&tp=" + Server.UrlEncode(tp)
 
         'For next variables only
         For Each myVar In Request.QueryString.Keys
@@ -75,10 +75,11 @@ Public Class Search
             End Select
         Next myVar
 
-        ' Every parameter was added with a leading "&", so the first one becomes "?". For example,
-        ' "Top.aspx&bp=B.aspx&x=1" becomes "Top.aspx?bp=B.aspx&x=1".
-        frmTop.Attributes("src") = Replace(frmTop.Attributes("src"), "&", "?", 1, 1)
-        frmBottom.Attributes("src") = Replace(frmBottom.Attributes("src"), "&", "?", 1, 1)
+        ' Every parameter was added with a leading "&", so the first one becomes "?" unless the
+        ' address has its own query. For example, "Top.aspx&bp=B.aspx&x=1" becomes
+        ' "Top.aspx?bp=B.aspx&x=1".
+        If InStr(frmTop.Attributes("src"), "?") = 0 Then frmTop.Attributes("src") = Replace(frmTop.Attributes("src"), "&", "?", 1, 1)
+        If InStr(frmBottom.Attributes("src"), "?") = 0 Then frmBottom.Attributes("src") = Replace(frmBottom.Attributes("src"), "&", "?", 1, 1)
     End Sub
 
     Private Shared Function IsLocalUrl(ByVal url As String) As Boolean

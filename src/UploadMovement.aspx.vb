@@ -62,6 +62,8 @@ Public Class UploadMovement
                 End If
             End If
 
+            CheckPageIsProcessing()
+
         END IF
 
     END SUB
@@ -87,7 +89,7 @@ Public Class UploadMovement
             If (RadUploadMovement.UploadedFiles.Count > 0) Then
 
                 FExt = Path.GetExtension(RadUploadMovement.UploadedFiles(0).FileName)
-                FilePath = LogDir & "\" & "UploadMovement" & FExt
+                FilePath = LogDir & "\" & "UploadMovement_" & Session.SessionID & FExt
                 RadUploadMovement.UploadedFiles(0).SaveAs(FilePath, True)
 
             End If
@@ -103,7 +105,7 @@ Public Class UploadMovement
                         'Copy file into temp excel table first
                         If ImportIntoTempTable(FilePath, FExt, lblError.Text) Then
 
-                            Call DoImportMovement()
+                            Call DoImportMovement(lblError.Text)
 
                         End If
 
@@ -142,12 +144,12 @@ Public Class UploadMovement
 
             IF File.Exists(FilePath) Then
 
-                SqlStat = "DELETE FROM tblINVTempMovementImport"
-                ExecSQLNonQuery(SqlStat, 240, False, "")
+                SqlStat = "DELETE FROM tblINVTempMovementImport WHERE RefID = @p0"
+                ExecSQLNonQuery(SqlStat, 240, False, "", {MovementID})
 
                 SSCommon = "INSERT INTO tblINVTempMovementImport(RowNo, SKU, RefID, Qty, Remarks)"
 
-                Select Case Extension
+                Select Case LCase(Extension)
                     Case ".xls"
                         strConnection = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=2"""
                     Case ".xlsx"
@@ -205,7 +207,7 @@ Public Class UploadMovement
                                         If Len(NZStr(AdRow("SKU"), "")) > 0 And NZInt(AdRow("Quantity"), 0) > 0 Then
 
                                             curRow += 1
-                                            SqlInsert = " VALUES (" & SQLQuotes(curRow, DBType.DBNumeric) & ", " & SQLQuotes(NZStr(AdRow("SKU"), ""), DBType.DBStringN) & ", " & SQLQuotes("", DBType.DBStringN) & ", " & SQLQuotes(NZInt(AdRow("Quantity"), 0), DBType.DBNumeric) & ", " & SQLQuotes(NZStr(AdRow("Remarks"), ""), DBType.DBStringN) & ");"
+                                            SqlInsert = " VALUES (" & SQLQuotes(curRow, DBType.DBNumeric) & ", " & SQLQuotes(NZStr(AdRow("SKU"), ""), DBType.DBStringN) & ", " & SQLQuotes(MovementID, DBType.DBStringN) & ", " & SQLQuotes(NZInt(AdRow("Quantity"), 0), DBType.DBNumeric) & ", " & SQLQuotes(NZStr(AdRow("Remarks"), ""), DBType.DBStringN) & ");"
                                             SqlStat = SSCommon & SqlInsert
 
                                             If ExecSQLNonQuery(SqlStat, 240, False, "") = 1 Then
@@ -254,7 +256,7 @@ Public Class UploadMovement
             FileLog2("UploadMovement", "ImportIntoTempTable", "ex: " & ex.Message, 0)
             'do not exit, do cleanup before exit 
         Finally
-            If Cnxn.State = ConnectionState.Open Then
+            If Cnxn IsNot Nothing AndAlso Cnxn.State = ConnectionState.Open Then
                 Cnxn.Close()
                 Cnxn.Dispose()
             End If
@@ -273,16 +275,16 @@ Public Class UploadMovement
 
         Try
 
-            SqlCount = "SELECT COUNT(RowNo) RowsInTemp FROM tblINVTempMovementImport"
+            SqlCount = "SELECT COUNT(RowNo) RowsInTemp FROM tblINVTempMovementImport WHERE RefID = @p0"
 
-            RowsInTemp = NZInt(ExecSQLScalar(SqlCount, 240, False, ""), 0)
+            RowsInTemp = NZInt(ExecSQLScalar(SqlCount, 240, False, "", {MovementID}), 0)
 
             IF RowsInTemp > 0 Then
 
                 'Mark header as begin import (so we can block the screen or whatever)
-                SqlStat = "INSERT INTO tblINVLookup(LookupCat, LookupKey, Description) SELECT 'ImportStatus', 'ExternalMovementImport', 'Begin Import' WHERE NOT EXISTS (SELECT 1 FROM tblINVLookup WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport'); IF @@ROWCOUNT = 0 BEGIN UPDATE tblINVLookup SET Description = 'Begin Import' WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport' END"
+                SqlStat = "INSERT INTO tblINVLookup(LookupCat, LookupKey, Description) SELECT 'ImportStatus', @p0, 'Begin Import' WHERE NOT EXISTS (SELECT 1 FROM tblINVLookup WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0); IF @@ROWCOUNT = 0 BEGIN UPDATE tblINVLookup SET Description = 'Begin Import' WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0 END"
 
-                IF ExecSQLNonQuery(SqlStat, 240, False, "") <= 0 Then
+                IF ExecSQLNonQuery(SqlStat, 240, False, "", {MovementID}) <= 0 Then
                     FileLog2("UploadMovement", "DoImportMovement", "SqlStat: " & SqlStat, 0)
                 End If
 
@@ -319,14 +321,14 @@ Public Class UploadMovement
 
         Try
 
-            StrLoad = "SELECT RowNo, SKU, RefID, Qty, Remarks, ImportRemarks FROM tblINVTempMovementImport WHERE LEN(ISNULL(ImportRemarks, '')) = 0"
+            StrLoad = "SELECT RowNo, SKU, RefID, Qty, Remarks, ImportRemarks FROM tblINVTempMovementImport WHERE LEN(ISNULL(ImportRemarks, '')) = 0 AND RefID = @p0"
 
 
-            IF ExecSQLDR(StrLoad, drImport, 240, False, "") > 0 Then
+            IF ExecSQLDR(StrLoad, drImport, 240, False, "", {MovementID}) > 0 Then
 
-                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Importing' WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport' IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('ImportStatus', 'ExternalMovementImport', 'Importing', 0)"
+                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Importing' WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0 IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('ImportStatus', @p0, 'Importing', 0)"
 
-                ExecSQLNonQuery(StrLoad, 240, False, "")
+                ExecSQLNonQuery(StrLoad, 240, False, "", {MovementID})
 
                 FOR EACH DR IN drImport.Rows
 
@@ -337,20 +339,20 @@ Public Class UploadMovement
 
                         Case "T"
                             IF CreateUpdateMovementDetailsDoubleEntry2(hMoveID.Value, hMoveIDRef.Value, 0, NZStr(DR("SKU"), ""), NZStr(DR("Qty"), ""), True, True, 0, NZStr(DR("Remarks"), ""), "", lblError.Text) <= 0 Then
-                                StrLoad = "UPDATE tblINVTempMovementImport SET ImportRemarks = 'Insert Failed' WHERE RowNo = " & SQLQuotes(NZInt(DR("RowNo"), 0), DBType.DBNumeric)
-                                ExecSQLNonQuery(StrLoad, 240, False, "")
+                                StrLoad = "UPDATE tblINVTempMovementImport SET ImportRemarks = 'Insert Failed' WHERE RowNo = " & SQLQuotes(NZInt(DR("RowNo"), 0), DBType.DBNumeric) & " AND RefID = @p0"
+                                ExecSQLNonQuery(StrLoad, 240, False, "", {MovementID})
                             End If
 
                         Case Else
                             IF iInvMgmt2.CreateUpdateMovementDetails2(MovementID, 0, NZStr(DR("SKU"), ""), NZStr(DR("Qty"), ""), True, True, 0, NZStr(DR("Remarks"), ""), "", lblError.Text) <= 0 Then
-                                StrLoad = "UPDATE tblINVTempMovementImport SET ImportRemarks = 'Insert Failed' WHERE RowNo = " & SQLQuotes(NZInt(DR("RowNo"), 0), DBType.DBNumeric)
-                                ExecSQLNonQuery(StrLoad, 240, False, "")
+                                StrLoad = "UPDATE tblINVTempMovementImport SET ImportRemarks = 'Insert Failed' WHERE RowNo = " & SQLQuotes(NZInt(DR("RowNo"), 0), DBType.DBNumeric) & " AND RefID = @p0"
+                                ExecSQLNonQuery(StrLoad, 240, False, "", {MovementID})
                             End If
                     End Select
 
                 NEXT
-                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Completed' WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport' IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('Completed', 'ExternalMovementImport', 'Importing', 0)"
-                ExecSQLNonQuery(StrLoad, 240, False, "")
+                StrLoad = "UPDATE tblINVLookup SET [Description] = 'Completed' WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0 IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('Completed', @p0, 'Importing', 0)"
+                ExecSQLNonQuery(StrLoad, 240, False, "", {MovementID})
 
             END IF
 
@@ -372,19 +374,19 @@ Public Class UploadMovement
 
         Try
 
-            SqlStat = "SELECT Description FROM tblINVLookup WHERE LookupCat = 'ImportStatus' AND LookupKey = 'ExternalMovementImport'"
+            SqlStat = "SELECT Description FROM tblINVLookup WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0"
 
-            LatestStatus = NZStr(ExecSQLScalar(SqlStat, 240, False, ""), "")
+            LatestStatus = NZStr(ExecSQLScalar(SqlStat, 240, False, "", {MovementID}), "")
 
             If Len(LatestStatus) > 0 Then
 
                 IF InStr(LatestStatus, "Completed", CompareMethod.Text) > 0 Then
                     'Run the query to show what was passed, failed
-                    SqlTotal = "SELECT COUNT(RowNo) FROM tblINVTempMovementImport"
-                    SqlFail = "SELECT COUNT(RowNo) FROM tblINVTempMovementImport WHERE LEN(ISNULL(ImportRemarks, '')) > 0"
+                    SqlTotal = "SELECT COUNT(RowNo) FROM tblINVTempMovementImport WHERE RefID = @p0"
+                    SqlFail = "SELECT COUNT(RowNo) FROM tblINVTempMovementImport WHERE LEN(ISNULL(ImportRemarks, '')) > 0 AND RefID = @p0"
 
-                    MovementTotal = NZInt(ExecSQLScalar(SqlTotal, 240, False, ""), 0)
-                    MovementFail = NZInt(ExecSQLScalar(SqlFail, 240, False, ""), 0)
+                    MovementTotal = NZInt(ExecSQLScalar(SqlTotal, 240, False, "", {MovementID}), 0)
+                    MovementFail = NZInt(ExecSQLScalar(SqlFail, 240, False, "", {MovementID}), 0)
 
                     lblStatus.Text = "Imported " & (MovementTotal - MovementFail) & "/" & MovementTotal & " records."
                     lblStatus.Visible = True
@@ -392,7 +394,7 @@ Public Class UploadMovement
                     Page.ClientScript.RegisterStartupScript(Page.GetType(), "Imported", "<script type='text/javascript'>window.opener.location = window.opener.location;</script>")
                 Else
                     'V1.3 Fix date and time with correct formatting provided .NET version slightly more recent than VB6 version
-                    litInfo.Text = "<li>" & Format(Now(), "d MMM yyyy HH:mm:ss") & " Please wait - importing movement data.</li>" & "Current status is: " & LatestStatus & "</li>" & "<li><a href='UploadMovement.aspx'>Click here</a> to reload this page and check on progress.</li>"
+                    litInfo.Text = "<li>" & Format(Now(), "d MMM yyyy HH:mm:ss") & " Please wait - importing movement data.</li>" & "Current status is: " & LatestStatus & "</li>" & "<li><a href='UploadMovement.aspx?MID=" & Server.UrlEncode(MovementID) & "'>Click here</a> to reload this page and check on progress.</li>"
 
                     litInfo.Visible = True
                     divUpload.Visible = False

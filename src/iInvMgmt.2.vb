@@ -166,7 +166,7 @@ ErrHandler:
                      " SupplierRoleID, SupplierName, Status, ISNULL(Qty,0) AS Qty FROM tblINVItemMaster IM " &
                      IIf(ShowZeroQty, "LEFT OUTER", "INNER") & " JOIN " &
                      "(SELECT SKU, SUM(Qty) AS Qty FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID" &
-                     " WHERE Status <> 'P'" & IIf(LocationID > 0, " AND LocationID = " & LocationID, "") & " GROUP BY SKU) IQ" &
+                     " WHERE Status <> 'X' AND Status <> 'P'" & IIf(LocationID > 0, " AND LocationID = " & LocationID, "") & " GROUP BY SKU) IQ" &
                      " ON IM.SKU = IQ.SKU" &
                      " WHERE Type = " & SQLQuotes(Type, DBType.DBStringN)
 

@@ -39,11 +39,13 @@ Partial Public Module iInvMgmt
 
         ' The cache entry keyed by directory and upload filename acts as the lock. Its value 1 is
         ' only a marker and its presence is what counts. Being in the ASP.NET cache, it holds only
-        ' between requests served by this application instance. Every exit below goes through
-        ' processEnd, which removes the key.
+        ' between requests served by this application instance. A busy file returns at once and
+        ' leaves the other request's lock; every other exit below goes through processEnd, which
+        ' removes the key.
         If HttpContext.Current.Cache(strDir & "\" & uplFilename) IsNot Nothing Then
             'error, simultaneous processing detected
             strError = strError & "Unable to upload file at this time. Please try again awhile later.<br>"
+            Return ImgID
         Else
             'first put a lock on it so that simultaneous process aren't allowed
             HttpContext.Current.Cache(strDir & "\" & uplFilename) = 1
@@ -141,6 +143,7 @@ processEnd:
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected
                 strError = strError & "Unable to overwrite file at this time. Please try again awhile later.<br>"
+                Return False
             Else
                 'first put a lock on it so that simultaneous process aren't allowed
                 HttpContext.Current.Cache(strDir & "\" & FileName) = 1
@@ -206,6 +209,7 @@ processEnd:
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected
                 strError = strError & "Unable to overwrite file at this time. Please try again awhile later.<br>"
+                Return False
             Else
                 'first put a lock on it so that simultaneous process aren't allowed
                 HttpContext.Current.Cache(strDir & "\" & FileName) = 1
@@ -281,6 +285,7 @@ processEnd:
         If HttpContext.Current.Cache(strDir & "\" & uplFilename) IsNot Nothing Then
             'error, simultaneous processing detected
             strError = strError & "Unable to upload file at this time. Please try again awhile later.<br>"
+            Return ImgID
         Else
             'first put a lock on it so that simultaneous process aren't allowed
             HttpContext.Current.Cache(strDir & "\" & uplFilename) = 1
@@ -365,6 +370,7 @@ processEnd:
             If HttpContext.Current.Cache(strDir & "\" & FileName) IsNot Nothing Then
                 'error, simultaneous processing detected
                 strError = strError & "Unable to delete file at this time. Please try again awhile later.<br>"
+                Return False
             Else
                 'first put a lock on it so that simultaneous process aren't allowed
                 HttpContext.Current.Cache(strDir & "\" & FileName) = 1

@@ -48,7 +48,7 @@ Partial Public Module iInvMgmt
                              "LowestCost = CASE WHEN LowestCost <> 0 THEN CASE WHEN LowestCost > " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE LowestCost END ELSE " & SQLQuotes(Cost, DBType.DBNumeric) & " END, " & _
                              "HighestCost = CASE WHEN HighestCost < " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE HighestCost END, " & _
                              "LastCost = " & SQLQuotes(Cost, DBType.DBNumeric) & " " & _
-                             "FROM (SELECT SKU, SUM(Qty) QIH FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " GROUP BY SKU) TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
+                             "FROM (SELECT " & SQLQuotes(SKU, DBType.DBStringN) & " AS SKU, ISNULL(SUM(Qty),0) QIH FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & ") TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
                 If ExecSQLNonQuery(sSQL) = 0 Then
                     strError &= "Error updating Item Master record cost.<br>"
                 End If
@@ -81,7 +81,7 @@ Partial Public Module iInvMgmt
             ' Adds the size of Qty to the stored line and keeps the stored sign. For example,
             ' stored -5 with Qty 3 gives (5 + 3) × -1 = -8, so a negative source line of a double
             ' entry stays negative.
-            AddUpdField(sAllUpd, "(ABS(Qty) + " & Abs(NZDbl(Qty)) & ") * (Qty / ABS(Qty))", "Qty", DBType.DBFunction, False)
+            AddUpdField(sAllUpd, "(ABS(Qty) + " & Abs(NZDbl(Qty)) & ") * CASE WHEN Qty < 0 THEN -1 ELSE 1 END", "Qty", DBType.DBFunction, False)
         Else
             AddUpdField(sAllUpd, Qty, "Qty", DBType.DBNumeric, False)
         End If
@@ -102,7 +102,7 @@ Partial Public Module iInvMgmt
                              "LowestCost = CASE WHEN LowestCost <> 0 THEN CASE WHEN LowestCost > " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE LowestCost END ELSE " & SQLQuotes(Cost, DBType.DBNumeric) & " END, " & _
                              "HighestCost = CASE WHEN HighestCost < " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE HighestCost END, " & _
                              "LastCost = " & SQLQuotes(Cost, DBType.DBNumeric) & " " & _
-                             "FROM (SELECT SKU, SUM(Qty) QIH FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " GROUP BY SKU) TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
+                             "FROM (SELECT " & SQLQuotes(SKU, DBType.DBStringN) & " AS SKU, ISNULL(SUM(Qty),0) QIH FROM tblINVMovementMaster MM INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & ") TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
                 If ExecSQLNonQuery(sSQL) = 0 Then
                     strError &= "Error updating Item Master record cost.<br>"
                 End If

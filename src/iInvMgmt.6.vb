@@ -45,7 +45,7 @@ Partial Public Module iInvMgmt
             ' Adds the new magnitude and keeps the sign of the stored Qty, so an issue line stays
             ' negative. Example: stored -5 with Qty 3 gives (5 + 3) * -1 = -8. The sign of the
             ' incoming Qty is ignored here.
-            AddUpdField(strUpdFields, "(ABS(Qty) + " & Math.Abs(NZDbl(Qty, 0)) & ") * (Qty / ABS(Qty))", "Qty", DBType.DBFunction, False)
+            AddUpdField(strUpdFields, "(ABS(Qty) + " & Math.Abs(NZDbl(Qty, 0)) & ") * CASE WHEN Qty < 0 THEN -1 ELSE 1 END", "Qty", DBType.DBFunction, False)
         Else
             AddUpdField(strUpdFields, Qty, "Qty", DBType.DBNumeric, False)
         End If
@@ -81,10 +81,10 @@ Partial Public Module iInvMgmt
                          "LowestCost = CASE WHEN LowestCost <> 0 THEN CASE WHEN LowestCost > " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE LowestCost END ELSE " & SQLQuotes(Cost, DBType.DBNumeric) & " END, " &
                          "HighestCost = CASE WHEN HighestCost < " & SQLQuotes(Cost, DBType.DBNumeric) & " THEN " & SQLQuotes(Cost, DBType.DBNumeric) & " ELSE HighestCost END, " &
                          "LastCost = " & SQLQuotes(Cost, DBType.DBNumeric) & " " &
-                         "FROM (SELECT SKU, SUM(Qty) QIH FROM tblINVMovementMaster MM " &
+                         "FROM (SELECT " & SQLQuotes(SKU, DBType.DBStringN) & " AS SKU, ISNULL(SUM(Qty),0) QIH FROM tblINVMovementMaster MM " &
                          "INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " " &
                          "INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & SQLQuotes(MovementID, DBType.DBStringN) & " " &
-                         "GROUP BY SKU) TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
+                         ") TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
 
                 ' intStatus is overwritten here, so when a numeric Cost is given the function
                 ' returns this update's row count, not the detail upsert's.
@@ -103,14 +103,16 @@ Partial Public Module iInvMgmt
 
         strSQL = "SELECT ParentSKU, ParentQty, ChildSKU, ChildQty " &
                                               "FROM tblINVItemRelationship " &
-                                              "WHERE [Type] = 'PC' AND ActiveBit = 1 AND ParentSKU = " & SQLQuotes(strChildSKU, DBType.DBStringN)
+                                              "WHERE [Type] = 'PC' AND ActiveBit = 1 AND ParentSKU = " & SQLQuotes(strChildSKU, DBType.DBStringN) & " AND ChildSKU <> " & SQLQuotes(ParentSKU, DBType.DBStringN)
         FileLog2("iInvMgmt.CreateMovementDetails2.SqlPC: " & strSQL, 5)
 
         Dim strSqlCP As String = "SELECT ParentSKU, ParentQty, ChildSKU, ChildQty " &
                                         "FROM tblINVItemRelationship " &
-                                        "WHERE [Type] = 'CP' AND ActiveBit = 1 AND ChildSKU = " & SQLQuotes(strChildSKU, DBType.DBStringN)
+                                        "WHERE [Type] = 'CP' AND ActiveBit = 1 AND ChildSKU = " & SQLQuotes(strChildSKU, DBType.DBStringN) & " AND ParentSKU <> " & SQLQuotes(ParentSKU, DBType.DBStringN)
         FileLog2("iInvMgmt.CreateMovementDetails2.SqlCP: " & strSqlCP, 5)
 
+        ' The SKU whose line led here (ParentSKU) is left out of both lists, so a pair stored as
+        ' both 'PC' and 'CP' does not create each other's lines again.
         ' 'PC' rows list this SKU as a parent. Each child gets Qty scaled by ChildQty / ParentQty.
         ' Example: Qty 4 with ParentQty 2 and ChildQty 6 gives a child line of 12. The parent's
         ' own line number is looked up because its upsert has already run.
@@ -155,7 +157,7 @@ ErrHandler:
 
     ''' <summary>
     ''' Only the ByRef arguments passed as non-Nothing are selected and filled, so a caller passes
-    ''' "" to request a field. Target is never read.
+    ''' "" to request a field.
     ''' </summary>
     Friend Sub GetSalesListMaster(ByVal SLID As Integer,
                                   Optional ByRef Description As String = Nothing, Optional ByRef Type As String = Nothing, Optional ByRef LocationID As String = Nothing,
@@ -173,6 +175,7 @@ ErrHandler:
         AddSelField(strSLFields, ActiveFrom, "ActiveFrom")
         AddSelField(strSLFields, ActiveTo, "ActiveTo")
         AddSelField(strSLFields, Priority, "Priority")
+        AddSelField(strSLFields, Target, "Target")
         ' The inner join means a list without a tblINVSalesListFor row is reported as not found.
         ' Only the first row is used.
         strSql = "SELECT " & strSLFields & " " &
@@ -193,6 +196,7 @@ ErrHandler:
             If ActiveFrom IsNot Nothing Then ActiveFrom = NZDate(dr.Item("ActiveFrom"), DateTime.MinValue)
             If ActiveTo IsNot Nothing Then ActiveTo = NZDate(dr.Item("ActiveTo"), DateTime.MinValue)
             If Priority IsNot Nothing Then Priority = NZInt(dr.Item("Priority"), 0)
+            If Target IsNot Nothing Then Target = NZStr(dr.Item("Target"), "")
 
             dr = Nothing
         Else
@@ -219,6 +223,7 @@ ErrHandler:
         End If
         AddInsertField(strInsertFields, strInsertValues, Description, "Description", DBType.DBStringN)
         AddInsertField(strInsertFields, strInsertValues, Type, "Type", DBType.DBStringN)
+        AddInsertField(strInsertFields, strInsertValues, Target, "Target", DBType.DBStringN)
 
         strSqlHdr = "INSERT INTO tblINVSalesList (" & strInsertFields & ") VALUES(" & strInsertValues & ");SELECT SCOPE_IDENTITY()"
         intSLID = NZInt(ExecSQLScalar(strSqlHdr, 240, False, ""), 0)
@@ -265,6 +270,7 @@ ErrHandler:
                 'update tblSalesList Fields
                 AddUpdField(strUpdFieldsHdr, Description, "Description", DBType.DBStringN, True)
                 AddUpdField(strUpdFieldsHdr, Type, "Type", DBType.DBStringN, True)
+                AddUpdField(strUpdFieldsHdr, Target, "Target", DBType.DBStringN, True)
                 strSqlHdr = "UPDATE [tblINVSalesList] " &
                             "SET " & strUpdFieldsHdr & " " &
                             "WHERE [SLID]=" & NZInt(SLID, 0)

@@ -81,7 +81,7 @@ Partial Public Module iInvMgmt
     Public Sub GetMovementMasterByReference(ByVal Ref1 As String, ByVal Ref2 As String, ByVal Ref3 As String, _
         ByVal Ref4 As String, ByVal Ref5 As String, ByVal Type As MovementType, _
         Optional ByRef MovementID As String = Nothing, Optional ByRef RecDate As String = Nothing, Optional ByRef LocationID As String = Nothing, _
-        Optional ByVal SubLocation As String = Nothing, Optional ByRef Status As String = Nothing, _
+        Optional ByRef SubLocation As String = Nothing, Optional ByRef Status As String = Nothing, _
         Optional ByRef MovementIDRef As String = Nothing, Optional ByRef Remarks As String = Nothing, _
         Optional ByRef DeliveryRoleID As String = Nothing, Optional ByRef DeliveryAddress As String = Nothing, _
         Optional ByRef AutoPrint As String = Nothing, Optional ByRef strError As String = Nothing)
@@ -348,9 +348,10 @@ Partial Public Module iInvMgmt
 
         ' The source line holds the quantity negated and the destination line holds it as given.
         ' For example, Qty "5" gives -5 at the source and 5 at the destination. CDbl raises an
-        ' error when Qty is not numeric.
-        CreateMovementDetails(SrcMovementID, SKU, CDbl(Qty) * -1, Remarks, Cost, strError)
-        CreateMovementDetails(DestMovementID, SKU, Qty, Remarks, Cost, strError)
+        ' error when Qty is not numeric. The rows of both sides are returned, so 2 means both
+        ' lines were written.
+        CreateMovementDetailsDoubleEntry = CreateMovementDetails(SrcMovementID, SKU, CDbl(Qty) * -1, Remarks, Cost, strError)
+        CreateMovementDetailsDoubleEntry += CreateMovementDetails(DestMovementID, SKU, Qty, Remarks, Cost, strError)
     End Function
 
 #End Region

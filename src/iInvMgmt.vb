@@ -90,7 +90,7 @@ Partial Public Module iInvMgmt
             '---------------------------------------------------------------------------
             ' FINALLY...
             '---------------------------------------------------------------------------
-            If Len(strError) = 0 Then Return True
+            Return True
 
         Catch ex As Exception
             strError &= ex.Message
@@ -110,7 +110,7 @@ Partial Public Module iInvMgmt
         Call InitApp(_ConnStr)
     End Sub
     Private Sub InitApp(ByVal _ConnStr As String)
-        FileLog2("iInvMgmt->InitINV-> _ConnStr:" & _ConnStr, 0)
+        FileLog2("iInvMgmt->InitINV", 0)
         ' An empty connection string skips all loading, and AppSettings keeps its previous
         ' contents, which may be Nothing.
         If Len(_ConnStr) > 0 Then
@@ -170,13 +170,12 @@ Partial Public Module iInvMgmt
         If ScriptID = "" Then
             ScriptID = "LID" & IGWebAppSecure.Main.GetCurrentLoginID() & "-000"
         Else
-            ' Keeps the prefix and re-pads the last three characters as a number, so "LID42-007"
-            ' stays "LID42-007".
-            ScriptID = Left(ScriptID, Len(ScriptID) - 3) & Format(NZInt(Right(ScriptID, 3), 0), "000")
+            ' Keeps the prefix and counts the last three characters on, so "LID42-007" becomes
+            ' "LID42-008".
+            ScriptID = Left(ScriptID, Len(ScriptID) - 3) & Format(NZInt(Right(ScriptID, 3), 0) + 1, "000")
         End If
-        ' ASP.NET ignores a second block with the same type and key, so only the first alert
-        ' registered in a request is emitted.
-        pg.ClientScript.RegisterClientScriptBlock(GetType(String), "", "<script>alert('" & ScriptQuotes(strMsg) & "')</script>")
+        ' Each alert is registered under its own ID, so every alert of a request is emitted.
+        pg.ClientScript.RegisterClientScriptBlock(GetType(String), ScriptID, "<script>alert('" & ScriptQuotes(strMsg) & "')</script>")
         pg.Session("InvScriptID") = ScriptID
     End Sub
     Friend Sub RefreshParent(ByVal Pg As Page, Optional Value As String = "1", Optional CloseME As Boolean = True)
@@ -265,6 +264,8 @@ Partial Public Module iInvMgmt
                         '----------------------------------------------------------------------------
                         strOper = "LIKE"
                         strArgs = If(AddWildCard, "%" & strMatch & "%", strMatch)
+                    Else
+                        strArgs = strMatch
                     End If
             End Select
             For intCnt = 0 To strArr.Length - 1

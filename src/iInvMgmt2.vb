@@ -184,9 +184,10 @@ Module iInvMgmt2
 
             'Update item cost
             If intMovementDetailsID > 0 Then
-                ' The cost update runs only when a line was added and Cost is a number greater
-                ' than zero. A blank, zero or negative cost leaves the item costs unchanged.
-                If IsNumeric(Cost) And modData.NZDbl(Cost, 0) > 0 Then
+                ' The cost update runs only when a line was added, Cost is a number greater than zero
+                ' and the line brings stock in. A blank, zero or negative cost, or an outgoing line,
+                ' leaves the item costs unchanged.
+                If IsNumeric(Cost) And modData.NZDbl(Cost, 0) > 0 And modData.NZDbl(Qty, 0) > 0 Then
                     ' Updates the cost fields on the item row. The new average cost is weighted by
                     ' the quantity on hand. For example, with AverageCost 10, QIH 20, Cost 13 and
                     ' Qty 10, the result is (10*20 + 13*10) / (20 + 10) = 11. An AverageCost or
@@ -199,11 +200,10 @@ Module iInvMgmt2
                         "LastCost = " & modData.SQLQuotes(Cost, modData.DBType.DBNumeric) & " " & _
                         "FROM " & _
                         "( " & _
-                            "SELECT SKU, SUM(Qty) QIH " & _
+                            "SELECT " & modData.SQLQuotes(SKU, modData.DBType.DBStringN) & " AS SKU, ISNULL(SUM(Qty),0) QIH " & _
                             "FROM tblINVMovementMaster MM " & _
                                 "INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID AND SKU = " & modData.SQLQuotes(SKU, modData.DBType.DBStringN) & " " & _
                                 "INNER JOIN tblINVMovementMaster MMN ON MMN.RecDate > MM.RecDate AND MMN.MovementID = " & modData.SQLQuotes(MovementID, modData.DBType.DBStringN) & " " & _
-                            "GROUP BY SKU " & _
                         ") TQ INNER JOIN tblINVItemMaster IM ON TQ.SKU = IM.SKU"
 
 
@@ -536,11 +536,11 @@ Module iInvMgmt2
 
                 Case "CP"
                     If Len(SKU1) > 0 And Len(SKU2) > 0 And Qty1 > 0 And Qty2 > 0 Then
-                        strInActive = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU1, modData.DBType.DBStringN) & _
-                            " AND ChildSKU = " & modData.SQLQuotes(SKU2, modData.DBType.DBStringN) & _
+                        strInActive = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU2, modData.DBType.DBStringN) & _
+                            " AND ChildSKU = " & modData.SQLQuotes(SKU1, modData.DBType.DBStringN) & _
                             " AND [Type] IN ('PC', 'CP')"
 
-                        'Check for existing in/active relationship: <SKU1> has an existing relationship in the same direction
+                        'Check for existing in/active relationship: <SKU2> is already stored as the parent of <SKU1>, as the row below would be
                         If modData.NZInt(modData.ExecSQLScalar(strInActive), 0) > 0 Then
                             strError = "<li>There is an existing relationship for the selected SKUs</li>"
                             Return 0

@@ -368,7 +368,7 @@ Public Class iInvMgmtItemPickerACTB
                             "&hid=" & HiddenFieldClientID & IIf(AutoPostBack, "&PB=y:" & actb.PBbtn_ClientID, "") & _
                             "&shid=" & IIf(ShowID, 1, 0) & _
                             "&cid=" & CookieID & _
-                            "&Desc='+" & actb.Actb_ClientID & ".value+'"
+                            "&Desc='+escape(" & actb.Actb_ClientID & ".value)+'"
         Return str
     End Function
 
@@ -378,18 +378,18 @@ Public Class iInvMgmtItemPickerACTB
         actb.ScriptPath = "~/Scripts/iInvMgmtACTB.js"
         actb.connStr = connStr
 
-        ' With neither DisplayField nor TableName set, suggestions come from the item master view.
-        ' A custom TableName needs DisplayField, or an exception is thrown.
+        ' Without a TableName, suggestions come from the item master view, shown as ItemDesc unless
+        ' DisplayField is set. A custom TableName needs DisplayField, or an exception is thrown.
         If Len(actb.strDisplay) = 0 And Len(TableName) = 0 Then
             actb.strDisplay = "ItemDesc"
             actb.strFrom = "vwINVItemMaster IM"
             actb.strDirectAssignFrom = "vwINVItemMaster IM"
         Else
             If Len(actb.strDisplay) = 0 Then Throw New Exception("DisplayField is required as it is currently drawing data from custom view/table.")
-            ' The alias IM is added to any custom table so the key field IM.SKU and the display
-            ' expression still resolve.
-            actb.strDirectAssignFrom = TableName + " IM"
-            actb.strFrom = TableName + " IM"
+            ' The alias IM is added to the table so the key field IM.SKU and the display expression
+            ' still resolve.
+            actb.strDirectAssignFrom = If(Len(TableName) > 0, TableName, "vwINVItemMaster") + " IM"
+            actb.strFrom = If(Len(TableName) > 0, TableName, "vwINVItemMaster") + " IM"
         End If
 
         actb.strKeyField = "IM.SKU"

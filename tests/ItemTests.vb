@@ -100,6 +100,9 @@ Public Class ItemTests
         Assert.Contains("SKU already exists.", s.Html)
         s.Get("ItemMain.aspx?SKU=" & b)
         Assert.Contains("value=""Test item " & b & """", s.Html)
+        ' A new item under a SKU that exists is refused.
+        SaveNewItem(s, b, "Copy of " & b)
+        Assert.DoesNotContain("Item is saved successfully", s.Html)
     End Sub
 
     <Fact>
@@ -121,6 +124,9 @@ Public Class ItemTests
         Dim s As New Site, sku = NewID("T-")
         SaveNewItem(s, sku, "Bad cost", cost:="abc")
         Assert.Contains("Please input numeric values for Last Purchase Cost", s.Html)
+        Assert.DoesNotContain("Item is saved", s.Html)
+        SaveNewItem(s, sku, "No type", type:="")
+        Assert.Contains("Please select Item Type", s.Html)
         Assert.DoesNotContain("Item is saved", s.Html)
         s.Get("ItemViewer.aspx?SKU=" & sku)
         s.Get("ItemMain.aspx?SKU=" & sku)
@@ -248,6 +254,9 @@ Public Class ItemTests
     <Fact>
     Public Sub Job27_DownloadOrViewImageWithNoImageFallback()
         Dim s As New Site, sku = CreateItem(s), f = TempFile("view.png", Red)
+        Dim log = IO.Path.Combine(RunDir, "logs", "Log_" & Format(Today, "yyyyMMdd") & ".txt")
+        Dim failures = Function() If(IO.File.Exists(log), Regex.Matches(IO.File.ReadAllText(log), "Exception in WriteFile DL file").Count, 0)
+        Dim before = failures()
         Upload(s, "SKU=" & sku, f)
         Dim id = ImageIds(s, sku)(0)
         Assert.Equal(IO.File.ReadAllBytes(f), Download(s, "ImgID=" & id))
@@ -257,6 +266,8 @@ Public Class ItemTests
         Assert.Equal(IO.File.ReadAllBytes(f), Download(s, "sku=" & sku & "&fn=view.png"))
         Assert.True(IsGif(Download(s, "ImgID=99999999")))
         Assert.True(IsGif(Download(s, "sku=" & sku & "&fn=DEFAULT.JPG")))
+        ' A download that ends the response is not logged as a failure.
+        Assert.Equal(before, failures())
     End Sub
 
     <Fact>
@@ -276,6 +287,12 @@ Public Class ItemTests
         s.Post("btnGenerate", D("cbxSubLocation", "on"))
         Assert.Contains("Cellar Warehouse<", s.Html)
         Assert.DoesNotContain("Cellar Warehouse/", s.Html)
+        ' A cancelled movement holds no stock.
+        s.Get("ItemMovementOut.aspx")
+        s.Post("btnAdd", D(s.FieldName("actb$hfld"), sku, "txtQty", "5"))
+        s.Post("btnUpdate", D("txtMoveID", NewID("IL"), "ddlLocation", "1", "ddlStatus", "X"))
+        s.Get("ItemLocations.aspx?SKU=" & sku)
+        Assert.DoesNotContain("Main Bar", s.Html)
         s.Get("ItemLocations.aspx?SKU=" & CreateItem(s))
         Assert.Contains("Item has not been added to any location via incoming movement.", s.Html)
     End Sub

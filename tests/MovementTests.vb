@@ -73,6 +73,11 @@ Public Class MovementTests
         s.Get("MoveMain.aspx?MoveID=" & id & "-SO")
         Assert.Contains("value=""INV-" & id & """", s.Html)
         Assert.Matches("<option selected=""selected"" value=""O""", s.Html)
+        ' A typed ID that carries its type's suffix keeps it once.
+        s.Get("MoveMain.aspx")
+        s.Post(Nothing, D("ddlType", "O"), "ddlType")
+        s.Post("btnUpdate", D("txtMoveID", id & "B-SO", "ddlLocation", "1", "ddlStatus", "P"))
+        Assert.Contains("MovementViewer.htm?MoveID=" & id & "B-SO&Key=2", s.Html)
     End Sub
 
     <Fact>
@@ -205,13 +210,32 @@ Public Class MovementTests
         Assert.Contains("Import file is missing the 'Remarks' column in [Sheet1$], please check!", s.Html)
         Upload(s, id, TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 3, "a"}, {1, "BR-00001", 2, "b"}, {1, Nothing, 5, "c"})))
         Assert.Contains("Imported 2/2 records.", s.Html)
+        ' Reloading the page shows the import's state.
+        s.Get("UploadMovement.aspx?MID=" & id)
+        Assert.Contains("Imported 2/2 records.", s.Html)
         s.Get("ItemMovementOut.aspx?MoveID=" & id)
         Assert.Equal({3.0, 2.0}, s.Fields().Where(Function(f) f.Key.EndsWith("txtDgQty")).Select(Function(f) CDbl(f.Value)))
         ' A transfer gets both of its sides, as a scan does.
         id = CreateMovement(s, "T", "P", "1", D("ddlDestLocation", "2"))
-        Upload(s, id, TempFile("lines.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 4, "t"})))
+        Upload(s, id, TempFile("LINES.XLSX", Workbook("Sheet1", columns, {1, "SP-00001", 4, "t"})))
         Assert.Contains("Imported 1/1 records.", s.Html)
         AssertBothSides(s, id, 4.0)
+    End Sub
+
+    <Fact>
+    Public Sub UploadsToTwoMovementsAtOnceKeepTheirOwnLines()
+        Dim s As New Site, t As New Site, a = CreateMovement(s, "I", "P"), b = CreateMovement(t, "I", "P")
+        Dim columns = {"LocationID", "SKU", "Quantity", "Remarks"}
+        Dim fa = TempFile("a.xlsx", Workbook("Sheet1", columns, {1, "SP-00001", 3, "a"})), fb = TempFile("b.xlsx", Workbook("Sheet1", columns, {1, "BR-00001", 4, "b"}))
+        s.Get("UploadMovement.aspx?MID=" & a)
+        t.Get("UploadMovement.aspx?MID=" & b)
+        Task.WaitAll(Task.Run(Sub() s.Post("btnUpload", files:=D(FileField(s), fa))), Task.Run(Sub() t.Post("btnUpload", files:=D(FileField(t), fb))))
+        For Each m In {(s, a, "SP-00001", "BR-00001"), (t, b, "BR-00001", "SP-00001")}
+            Assert.Contains("Imported 1/1 records.", m.Item1.Html)
+            m.Item1.Get("ItemMovementOut.aspx?MoveID=" & m.Item2)
+            Assert.Contains(m.Item3, m.Item1.Html)
+            Assert.DoesNotContain(m.Item4, m.Item1.Html)
+        Next
     End Sub
 
     <Fact>

@@ -5,10 +5,10 @@ Public Class RelationshipTests
     Private Const Add As String = "../ItemRelationship/AddRelatedItem.aspx?SKU="
 
     ''' <summary>Adds a child item of Parent through the Add Child popup and returns its new SKU.</summary>
-    Private Shared Function NewChild(s As Site, Parent As String, Optional UOM As String = "750ml") As String
+    Private Shared Function NewChild(s As Site, Parent As String, Optional UOM As String = "750ml", Optional Qty As String = "1") As String
         Dim before = s.Get("RelatedItems.aspx?SKU=" & Parent)
         s.Get(Add & Parent & "&add=chd&mode=new")
-        s.Post("sbAddChild", New Dictionary(Of String, String) From {{s.FieldName("txtQty"), "1"}, {s.FieldName("ddlChildUOM"), UOM}})
+        s.Post("sbAddChild", New Dictionary(Of String, String) From {{s.FieldName("txtQty"), Qty}, {s.FieldName("ddlChildUOM"), UOM}})
         Assert.Contains("self.close()", s.Html)
         s.Get("RelatedItems.aspx?SKU=" & Parent)
         Dim sku = Regex.Matches(s.Html, Regex.Escape(Parent) & "-\d+").Cast(Of Match).Select(Function(m) m.Value).First(Function(v) Not before.Contains(">" & v & "<"))
@@ -52,12 +52,14 @@ Public Class RelationshipTests
         Dim s As New Site
         s.Get("RelatedItems.aspx?SKU=WN-00001")
         Assert.Matches("id=""lbnAddChild""[^>]*display:\s*block", s.Html)
-        Dim c = NewChild(s, "WN-00001", "375ml")
+        Dim c = NewChild(s, "WN-00001", "375ml", "1.5")
         s.Get("RelatedItems.aspx?SKU=WN-00001")
         Dim row = Regex.Match(s.Html, "<tr[^>]*>((?:(?!</tr>).)*>" & Regex.Escape(c) & "<.*?)</tr>", RegexOptions.Singleline).Groups(1).Value
         Assert.Contains("Barossa Shiraz 2019", row)
         Assert.Contains("375ml", row)
-        Assert.Matches(">0\.50*<", row)
+        ' Half a bottle a unit, 1.5 units: 0.75 of the parent.
+        Assert.Matches(">0\.750*<", row)
+        Assert.Matches(">1\.50*<", row)
     End Sub
 
     <Fact>

@@ -55,6 +55,8 @@ Public Class ReportTests
         Assert.Contains("<td>BR-00001</td>", body)
         Assert.Contains("<td>FD-00001</td>", body)
         Assert.Contains("Location:Main Bar", body)
+        ' Without a location the export still answers.
+        Assert.Contains("<td>BR-00001</td>", s.Get("IMRDownload.aspx?Location=&SKU=BR-00001"))
     End Sub
 
     <Fact>
@@ -72,7 +74,8 @@ Public Class ReportTests
     Public Sub PrintShowsStockAtTheLocation()
         Dim s As New Site
         s.Get("LocationEntry.aspx")
-        s.Post("btnSave", D("ddlType", "WH", "txtName", NewID("Print "), "txtAddress", "1 Test St"))
+        Dim name = NewID("Café ")
+        s.Post("btnSave", D("ddlType", "WH", "txtName", name, "txtAddress", "1 Test St"))
         Dim loc = Regex.Match(s.Html, "name=""txtID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*name=""txtID""").Groups.Cast(Of Group).Skip(1).First(Function(g) g.Success).Value
         s.Get("ItemMovementOut.aspx")
         s.Post("btnAdd", D(s.FieldName("actb$hfld"), "WN-00001", "txtQty", "3"))
@@ -84,5 +87,9 @@ Public Class ReportTests
         Dim page = Text.Encoding.UTF8.GetString(Convert.FromBase64String(src))
         Assert.Contains("<td>WN-00001</td><td>Barossa Shiraz 2019</td><td>3.0000</td>", page)
         Assert.Contains("<td>SP-00001</td><td>Harbour Dry Gin</td><td>2.0000</td>", page)
+        ' The export's declared length counts the bytes of the name outside ASCII, so the whole report arrives.
+        Dim body = s.Get("IMRDownload.aspx?Location=" & loc & "&SKU=WN-00001")
+        Assert.Contains("Location:" & name, body)
+        Assert.EndsWith("</table>", body.TrimEnd())
     End Sub
 End Class

@@ -61,11 +61,13 @@ Public Class SalesListTests
         Dim slid = CreateList(s, n, "")
         s.Get("SalesListEntry.aspx?SLID=" & slid)
         Assert.Contains("value=""" & n & """", s.Html)
-        s.Post("btnSave", D("txtDesc", n & " edited", "ddlType", "WS", "txtTo", "31 12 2030"))
+        s.Post("btnSave", D("txtDesc", n & " edited", "ddlType", "WS", "txtTo", "31 12 2030", "txtTarget", "1|InvAdmin"))
         Assert.Contains("alert('Sales List saved successfully.')", s.Html)
         Assert.Contains("getElementById('hRefresh')", s.Html)
         ListSearch(s, n)
         Assert.Matches(n & " edited</a></td><td>Wholesale</td>.*31 Dec 2030", Regex.Replace(s.Html, "\s+", " "))
+        s.Get("SalesListEntry.aspx?SLID=" & slid)
+        Assert.Equal("1|InvAdmin", s.Fields()("txtTarget"))
         ' A at 0 and then B at 0 leaves B at 0 and A at 1; moving B to 1 and back swaps them.
         Dim a = CreateList(s, n & " A", "0"), b = CreateList(s, n & " B", "0")
         For Each p In {"1", "0"}
@@ -106,6 +108,15 @@ Public Class SalesListTests
         s.Post("btnGenerate", D("ddlSL1", slid, "ddlSL2", "1", "txtSKU", "=GN-00001"))
         s.Post("btnUpdate", D(Field(s, "txtUP2"), ""))
         Assert.Contains("alert('Sales List Pricing update successfully (1 records updated).')", s.Html)
+        ' A refused price keeps the page it was typed on.
+        Dim n = NewID("T65-")
+        Sql("INSERT INTO tblINVItemMaster (SKU, Description, Type, UOM, Status) " & String.Join(" UNION ALL ", Enumerable.Range(0, 51).Select(Function(i) "SELECT @p0 + '-" & i & "', @p0, 'WN', 'Each', 'A'")), n)
+        s.Post("btnGenerate", D("ddlSL1", "1", "ddlSL2", "0", "txtSKU", "", "txtDescription", n))
+        Dim first = Regex.Match(s.Html, "lblSKU[^>]*>([^<]+)<").Groups(1).Value
+        Assert.StartsWith(n, first)
+        s.Post(changes:=D(Field(s, "txtUP1"), "-1"), eventTarget:="NextPage")
+        Assert.Contains("must be > 0.", s.Html)
+        Assert.Equal(first, Regex.Match(s.Html, "lblSKU[^>]*>([^<]+)<").Groups(1).Value)
     End Sub
 
     <Fact>

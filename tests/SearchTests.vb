@@ -7,6 +7,10 @@ Public Class SearchTests
         s.Get("Search.aspx?tp=SearchBasic.aspx&bp=SearchResult.aspx")
         Assert.Matches("name=""SearchBar""[^>]*src=""SearchBasic.aspx\?bp=SearchResult.aspx""|src=""SearchBasic.aspx\?bp=SearchResult.aspx""[^>]*name=""SearchBar""", s.Html)
         Assert.Contains("src=""SearchResult.aspx?tp=SearchBasic.aspx""", s.Html)
+        ' An address with a query of its own keeps it, and reaches the other frame whole.
+        s.Get("Search.aspx?tp=" & Uri.EscapeDataString("SearchBasic.aspx?a=1&b=2") & "&bp=SearchResult.aspx")
+        Assert.Contains("src=""SearchBasic.aspx?a=1&amp;b=2&amp;bp=SearchResult.aspx""", s.Html)
+        Assert.Contains("src=""SearchResult.aspx?tp=SearchBasic.aspx%3fa%3d1%26b%3d2""", s.Html)
         s.Get("Search.aspx?tp=" & Uri.EscapeDataString("http://example.com/x.aspx"))
         Assert.DoesNotContain("example.com", s.Html)
         Assert.Contains("src=""SearchBasic.aspx?bp=SearchResult.aspx""", s.Html)

@@ -20,20 +20,6 @@ Public Class SettingsTests
         Return Regex.Match(row.Value, "__doPostBack\((?:'|&#39;)([^'&]*" & id & ")").Groups(1).Value
     End Function
 
-    ' Runs SQL through the T-SQL stand-in with the values as @p0, @p1, ...; returns the first value.
-    Private Shared Function Sql(query As String, ParamArray values As Object()) As Object
-        Using cn As New SqlServer.TSqlConnection("Data Source=127.0.0.1,33061;Initial Catalog=iinv;User ID=root;Password="), cmd = cn.CreateCommand()
-            cn.Open()
-            cmd.CommandText = query
-            For i = 0 To values.Length - 1
-                Dim p = cmd.CreateParameter()
-                p.ParameterName = "@p" & i : p.Value = values(i)
-                cmd.Parameters.Add(p)
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     Private Shared Function PostJson(action As String, data As String) As String
         Dim s As New Site
         Dim r = s.Client.PostAsync(Site.Base & "JSON.ashx?Action=" & action, New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"data", data}})).Result
@@ -123,6 +109,8 @@ Public Class SettingsTests
         Dim s As New Site
         s.Get("InitModule.ashx")
         Assert.Equal("OK", s.Html)
+        ' The start's log line leaves the connection string out.
+        Assert.DoesNotContain("Initial Catalog=", IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetTempPath(), "iInvMgmtLog_" & Format(Today, "yyyyMMdd") & ".txt")))
     End Sub
 
     <Fact>

@@ -71,7 +71,7 @@ Public Class Site
         Url = New Uri(New Uri(Url), action).ToString()
         Dim content As HttpContent
         If files Is Nothing Then
-            content = New FormUrlEncodedContent(f)
+            content = New StringContent(String.Join("&", f.Select(Function(kv) WebUtility.UrlEncode(kv.Key) & "=" & WebUtility.UrlEncode(kv.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")
         Else
             Dim mp As New MultipartFormDataContent
             For Each kv In f : mp.Add(New StringContent(kv.Value), kv.Key) : Next
@@ -103,6 +103,20 @@ End Class
 Public Module Helpers
     ''' <summary>The project's run folder (database, images, logs), beside the tests' build output.</summary>
     Public ReadOnly RunDir As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "run"))
+
+    ''' <summary>Runs SQL through the T-SQL stand-in with the values as @p0, @p1, ...; returns the first value.</summary>
+    Public Function Sql(query As String, ParamArray values As Object()) As Object
+        Using cn As New SqlServer.TSqlConnection("Data Source=127.0.0.1,33061;Initial Catalog=iinv;User ID=root;Password="), cmd = cn.CreateCommand()
+            cn.Open()
+            cmd.CommandText = query
+            For i = 0 To values.Length - 1
+                Dim p = cmd.CreateParameter()
+                p.ParameterName = "@p" & i : p.Value = values(i)
+                cmd.Parameters.Add(p)
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
 
     ''' <summary>A dictionary of form fields from name, value pairs.</summary>
     Public Function D(ParamArray kv() As String) As Dictionary(Of String, String)
