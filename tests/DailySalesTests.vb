@@ -59,6 +59,13 @@ Public Class DailySalesTests
         Add(s, a, "1", "HP", "60")
         Assert.Contains("<td>" & a & "</td>", Grid(s, "dgItemList"))
         Assert.Equal(2, Regex.Matches(Grid(s, "dgItemList"), "<td>" & child.Groups(1).Value & "</td>").Count)
+        ' The next movement's pour line shows its own line only, not the confirmed one's.
+        Dim dte = s.Fields()("dteRecDate")
+        s.Post("btnConfirm")
+        s.Get("ItemMovementLite.aspx")
+        s.Post(Nothing, D("dteRecDate", dte), "dteRecDate")
+        Add(s, a, "1", "HP", "60")
+        Assert.Equal(1, Regex.Matches(Grid(s, "dgItemList"), "<td>" & child.Groups(1).Value & "</td>").Count)
     End Sub
 
     <Fact>
