@@ -47,7 +47,7 @@ Public Class ItemTests
     End Function
 
     <Fact>
-    Public Sub Job12_ViewerShowsTabsForAnItemAndOnlyTheFirstForANewOne()
+    Public Sub ViewerShowsTabsForAnItemAndOnlyTheFirstForANewOne()
         Dim s As New Site, sku = CreateItem(s)
         s.Get("ItemViewer.aspx?SKU=" & sku & "&Key=2")
         Assert.Contains("Item: " & sku, s.Html)
@@ -62,7 +62,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job13_CreateItemWithTypedSku()
+    Public Sub CreateItemWithTypedSku()
         Dim s As New Site, sku = NewID("T-")
         SaveNewItem(s, sku, "Typed " & sku)
         Assert.Contains("alert('Item is saved successfully.')", s.Html)
@@ -74,7 +74,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job14_CreateItemWithBlankSkuGetsNextNumber()
+    Public Sub CreateItemWithBlankSkuGetsNextNumber()
         Dim s As New Site, desc = NewID("Auto ")
         SaveNewItem(s, "", desc, "SP")
         Assert.Contains("Item is saved successfully.", s.Html)
@@ -86,7 +86,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job15_EditAndRenameItemDuplicateRefused()
+    Public Sub EditAndRenameItemDuplicateRefused()
         Dim s As New Site, a = CreateItem(s), b = CreateItem(s), a2 = NewID("R-")
         s.Get("ItemMain.aspx?SKU=" & a)
         s.Post("btnSave", New Dictionary(Of String, String) From {{"txtSKU", a2}, {"txtDescription", "Renamed"}, {"txtRRP", "31.5"}})
@@ -106,7 +106,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job16_EditUserDefinedFields()
+    Public Sub EditUserDefinedFields()
         Dim s As New Site, sku = CreateItem(s), note = NewID("Notes ")
         s.Get("ItemMain.aspx?SKU=" & sku)
         s.Post("btnSave", New Dictionary(Of String, String) From {{s.FieldName("txtTextM"), note}, {s.FieldName("dpDate"), "2 Mar 2021"}})
@@ -120,7 +120,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job17_NonNumericCostRefused()
+    Public Sub NonNumericCostRefused()
         Dim s As New Site, sku = NewID("T-")
         SaveNewItem(s, sku, "Bad cost", cost:="abc")
         Assert.Contains("Please input numeric values for Last Purchase Cost", s.Html)
@@ -134,7 +134,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job18_DeleteItem()
+    Public Sub DeleteItem()
         Dim s As New Site, sku = CreateItem(s)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("name=""btnDelete""", s.Html)
@@ -146,7 +146,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job19_EditPermissionHidesSaveAndDelete()
+    Public Sub EditPermissionHidesSaveAndDelete()
         Dim s As New Site, sku = CreateItem(s)
         s.Get("ItemMain.aspx?SKU=WN-00001")
         Assert.Contains("name=""btnSave""", s.Html)
@@ -168,7 +168,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job20_AddSimilarItemPrefillsTheNewOne()
+    Public Sub AddSimilarItemPrefillsTheNewOne()
         Dim s As New Site, sku = CreateItem(s)
         s.Get("ItemMain.aspx?SKU=" & sku)
         Assert.Contains("ItemViewer.htm?Supplier=-1&amp;Status=A&amp;Type=WN&amp;UOM=750ml", s.Html)
@@ -183,7 +183,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job21_22_ListAndUploadImageWithThumbnails()
+    Public Sub ListAndUploadImageWithThumbnails()
         Dim s As New Site, sku = CreateItem(s)
         Assert.Empty(ImageIds(s, sku))
         Assert.Contains("No image record found.", s.Html)
@@ -199,7 +199,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job23_DuplicateImageNameRefused()
+    Public Sub DuplicateImageNameRefused()
         Dim s As New Site, sku = CreateItem(s), f = TempFile("same.png", Red)
         Upload(s, "SKU=" & sku, f)
         Upload(s, "SKU=" & sku, f)
@@ -208,7 +208,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job24_ReplaceImage()
+    Public Sub ReplaceImage()
         Dim s As New Site, sku = CreateItem(s)
         Upload(s, "SKU=" & sku, TempFile("old.png", Red))
         Dim id = ImageIds(s, sku)(0), newFile = TempFile("new.png", Blue)
@@ -221,7 +221,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job25_SetDefaultImage()
+    Public Sub SetDefaultImage()
         Dim s As New Site, sku = CreateItem(s)
         Upload(s, "SKU=" & sku, TempFile("a.png", Red), True)
         Assert.Contains("getElementById('hRefresh').value = '2'", s.Html)
@@ -238,7 +238,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job26_DeleteImageMovesDefault()
+    Public Sub DeleteImageMovesDefault()
         Dim s As New Site, sku = CreateItem(s)
         Upload(s, "SKU=" & sku, TempFile("a.png", Red))
         Upload(s, "SKU=" & sku, TempFile("b.png", Blue), True)
@@ -252,7 +252,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job27_DownloadOrViewImageWithNoImageFallback()
+    Public Sub DownloadOrViewImageWithNoImageFallback()
         Dim s As New Site, sku = CreateItem(s), f = TempFile("view.png", Red)
         Dim log = IO.Path.Combine(RunDir, "logs", "Log_" & Format(Today, "yyyyMMdd") & ".txt")
         Dim failures = Function() If(IO.File.Exists(log), Regex.Matches(IO.File.ReadAllText(log), "Exception in WriteFile DL file").Count, 0)
@@ -271,7 +271,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job28_StockPerLocation()
+    Public Sub StockPerLocation()
         Dim s As New Site
         s.Get("ItemLocations.aspx?SKU=WN-00001")
         Assert.Contains("Main Bar", s.Html)
@@ -298,7 +298,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job29_ReorderLevels()
+    Public Sub ReorderLevels()
         Dim s As New Site
         Dim box = Function() Regex.Match(s.Html, "Cellar Warehouse.*?value=""([^""]*)""[^>]*name=""([^""]*txtReorderQty)""", RegexOptions.Singleline).Groups
         s.Get("ItemLocations.aspx?SKU=WN-00001")
@@ -309,7 +309,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job30_MovementHistoryWithTotal()
+    Public Sub MovementHistoryWithTotal()
         Dim s As New Site
         s.Get("ItemMovement.aspx?SKU=WN-00001&MinDate=2024-01-01&MaxDate=2024-03-31")
         Assert.Contains("Mv: SI2401-0001", s.Html)
@@ -346,7 +346,7 @@ Public Class ItemTests
     End Sub
 
     <Fact>
-    Public Sub Job71_ItemMasterUploadImportsSheetAndRefusesOtherFiles()
+    Public Sub ItemMasterUploadImportsSheetAndRefusesOtherFiles()
         Dim s As New Site, a = NewID("IU"), b = NewID("IU"), c = NewID("IU")
         s.Get("ItemMasterUpload.aspx")
         Dim name = Regex.Match(s.Html, "<input[^>]*type=""file""[^>]*name=""([^""]+)""").Groups(1).Value

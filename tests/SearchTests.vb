@@ -40,7 +40,7 @@ Public Class SearchTests
     End Function
 
     <Fact>
-    Public Sub Job01_SearchItemsAndRefuseNoCriteria()
+    Public Sub SearchItemsAndRefuseNoCriteria()
         Dim s = Bar(), csid = Find(s, "IM.SKU", "=WN-00001")
         Assert.Equal(1, csid)
         Dim r = Results(csid)
@@ -52,7 +52,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job02_RefineSearch()
+    Public Sub RefineSearch()
         Dim s = Bar()
         Find(s, "IM.SKU", "-00001")
         Dim csid = Find(s, "IM.SKU", "", True, "SP")
@@ -63,7 +63,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job03_SaveResultsToShortlist()
+    Public Sub SaveResultsToShortlist()
         Dim s = Bar()
         Assert.Equal(0, SLCount(s))
         Find(s, "IM.SKU", "=WN-00001")
@@ -73,7 +73,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job04_RemoveResultsFromShortlist()
+    Public Sub RemoveResultsFromShortlist()
         Dim s = Bar()
         Find(s, "IM.SKU", "-00001")
         s.Post("btnSaveSL")
@@ -85,7 +85,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job05_IntersectShortlist()
+    Public Sub IntersectShortlist()
         Dim s = Bar()
         Find(s, "IM.SKU", "-00001")
         s.Post("btnSaveSL")
@@ -95,7 +95,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job06_ViewShortlist()
+    Public Sub ViewShortlist()
         Dim s = Bar()
         Find(s, "IM.SKU", "=BR-00001")
         s.Post("btnSaveSL")
@@ -108,7 +108,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job07_ClearShortlist()
+    Public Sub ClearShortlist()
         Dim s = Bar()
         Find(s, "IM.SKU", "=BR-00001")
         s.Post("btnSaveSL")
@@ -119,7 +119,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job08_UpdateShortlistQuantities()
+    Public Sub UpdateShortlistQuantities()
         Dim s = Bar()
         Find(s, "IM.SKU", "=FD-00001")
         s.Post("btnSaveSL")
@@ -136,7 +136,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job09_SaveDefaultSearchFields()
+    Public Sub SaveDefaultSearchFields()
         Dim s As New Site
         s.Get("SearchBasic.aspx")
         Assert.Matches("<option[^>]*selected[^>]*value=""IM.SKU""", s.Html)
@@ -147,7 +147,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job10_PrintBarcodeSheet()
+    Public Sub PrintBarcodeSheet()
         Dim s = Bar()
         Find(s, "IM.SKU", "=GN-00001")
         s.Post("btnSaveSL")
@@ -159,7 +159,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job11_PageThroughResults()
+    Public Sub PageThroughResults()
         Dim s As New Site, key = NewID("Pg")
         For i = 1 To 11
             s.Get("ItemMain.aspx")
@@ -179,7 +179,7 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub Job74_PleaseWaitPage()
+    Public Sub PleaseWaitPage()
         Dim s As New Site
         s.Get("PleaseWait.aspx")
         Assert.Contains("please wait", s.Html)

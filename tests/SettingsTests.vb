@@ -28,7 +28,7 @@ Public Class SettingsTests
     End Function
 
     <Fact>
-    Public Sub Job68_LookupsListCategoryAndDeleteRow()
+    Public Sub LookupsListCategoryAndDeleteRow()
         Dim s As New Site, key = NewID("T")
         AddSetting(s, key, "Shelf " & key)
         ShowCategory(s, "Cat=Storage&DO=1")
@@ -41,7 +41,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job69_AddEditSettingAndRefuseDuplicate()
+    Public Sub AddEditSettingAndRefuseDuplicate()
         Dim s As New Site, key = NewID("T")
         AddSetting(s, key, "Bin " & key)
         Assert.Contains("alert('Setting Saved Successfully')", s.Html)
@@ -69,7 +69,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job70_CreateAndEditLocation()
+    Public Sub CreateAndEditLocation()
         Dim s As New Site, name = "Store " & NewID("T")
         s.Get("LocationEntry.aspx")
         s.Post("btnSave", New Dictionary(Of String, String) From {{"ddlType", "WH"}, {"txtName", name}, {"txtAddress", "1 Test St"}})
@@ -87,7 +87,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job73_DeleteDocument()
+    Public Sub DeleteDocument()
         Dim s As New Site, name = "doc" & NewID("T") & ".txt"
         Dim dir = IO.Path.Combine(RunDir, "docs"), file = IO.Path.Combine(dir, name)
         IO.Directory.CreateDirectory(dir)
@@ -105,7 +105,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job75_ReloadModuleSettings()
+    Public Sub ReloadModuleSettings()
         Dim s As New Site
         s.Get("InitModule.ashx")
         Assert.Equal("OK", s.Html)
@@ -114,7 +114,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job76_ItemTabsJson()
+    Public Sub ItemTabsJson()
         Dim j = PostJson("GenItemTabs", "{""SKU"":""WN-00001""}")
         Assert.Contains("""ResultCode"":0", j)
         Assert.Contains("""Title"":""Item: WN-00001""", j)
@@ -125,7 +125,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job77_MovementTabsJson()
+    Public Sub MovementTabsJson()
         Dim j = PostJson("GenMovementTabs", "{""MoveID"":""SI2401-0001""}")
         Assert.Contains("""ResultCode"":0", j)
         Assert.Contains("""Title"":""Item Movement""", j)
@@ -133,7 +133,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Job78_ItemMasterListJson()
+    Public Sub ItemMasterListJson()
         Dim j = PostJson("GetItemMasterList", "{""Type"":""SP"",""Category"":"""",""ImgID"":""1""}")
         Assert.Contains("""ResultCode"":0", j)
         Assert.Contains("""SKU"":""SP-00001""", j)
