@@ -1,7 +1,7 @@
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports iCtcFinance
-Imports PetersDatePackage
+Imports PeterBlum.PetersDatePackage
 Imports IGWebAppSecure
 
 Partial Public Module iInvMgmt
@@ -298,17 +298,17 @@ Partial Public Module iInvMgmt
     'Function to link the movement master records (by inserting the MovementID into the MovementIDRef for both parent and child)
     Friend Function LinkMovementMaster(ByVal SrcMovementID As String, ByVal DestMovementID As String, _
         Optional ByRef strError As String = Nothing) As Integer
-        Dim strSQLUpd, strSQLUpd1, strSQL As String, rowsAffected As Integer
+        Dim strSQLUpdSrc, strSQLUpdDest, strSQL As String, rowsAffected As Integer
         strSQL = String.Empty
-        strSQLUpd = String.Empty
-        strSQLUpd1 = String.Empty
+        strSQLUpdSrc = String.Empty
+        strSQLUpdDest = String.Empty
 
         ' Each record's MovementIDRef is set to the other's MovementID, so either side of the
         ' transfer leads to its partner.
-        AddUpdField(strSQLUpd, DestMovementID, "MovementIDRef", DBType.DBStringN, True)
-        AddUpdField(strSQLUpd1, SrcMovementID, "MovementIDRef", DBType.DBStringN, True)
-        strSQL = "UPDATE tblINVMovementMaster SET " & strSQLUpd & " WHERE MovementID = " & SQLQuotes(SrcMovementID, DBType.DBStringN) & _
-            ";UPDATE tblINVMovementMaster SET " & strSQLUpd1 & " WHERE MovementID = " & SQLQuotes(DestMovementID, DBType.DBStringN)
+        AddUpdField(strSQLUpdSrc, DestMovementID, "MovementIDRef", DBType.DBStringN, True)
+        AddUpdField(strSQLUpdDest, SrcMovementID, "MovementIDRef", DBType.DBStringN, True)
+        strSQL = "UPDATE tblINVMovementMaster SET " & strSQLUpdSrc & " WHERE MovementID = " & SQLQuotes(SrcMovementID, DBType.DBStringN) & _
+            ";UPDATE tblINVMovementMaster SET " & strSQLUpdDest & " WHERE MovementID = " & SQLQuotes(DestMovementID, DBType.DBStringN)
         rowsAffected = ExecSQLNonQuery(strSQL, 240, False, "")
 
         ' Both UPDATE statements run as one batch, and 2 is expected, one row per statement. A

@@ -406,15 +406,15 @@ processEnd:
 
     ''' <summary>
     ''' Writes one thumbnail per ThumbnailHT entry, named ImgID, "T", the key, then the extension.
-    ''' For example, ID 42, key "S" and ".jpg" give "42TS.jpg". Non-image extensions return True
+    ''' For example, ID 42, key 2 and ".jpg" give "42T2.jpg". Non-image extensions return True
     ''' with no thumbnails. The first failure stops the loop and leaves earlier thumbnails on disk.
     ''' Callers here ignore the return and rely on strError.
     ''' </summary>
     Public Function GenThumbNails(ByVal ImgID As Integer, ByVal FilePath As String, ByVal FileExt As String, ByRef strError As String) As Boolean
         If Regex.IsMatch(FileExt, ImageExtRegex, RegexOptions.IgnoreCase) Then
-            For Each TName In ThumbnailHT.Keys
-                Dim TNameObj As ThumbNailStruct = ThumbnailHT(TName)
-                If FileMgmt.GenThumbnail(FilePath & "\" & ImgID & FileExt, FilePath & "\" & ImgID & "T" & TName & FileExt, TNameObj.Width, TNameObj.Height) = False Then
+            For Each ThumbIdx In ThumbnailHT.Keys
+                Dim ThumbSize As ThumbNailStruct = ThumbnailHT(ThumbIdx)
+                If FileMgmt.GenThumbnail(FilePath & "\" & ImgID & FileExt, FilePath & "\" & ImgID & "T" & ThumbIdx & FileExt, ThumbSize.Width, ThumbSize.Height) = False Then
                     strError = strError & "Error creating image thumbnail. Please check with the system administrator.<br>"
                     Return False
                 End If
@@ -429,12 +429,12 @@ processEnd:
     ''' </summary>
     Private Function DeleteThumbNails(ByVal ImgID As Integer, ByVal FilePath As String, ByVal FileExt As String, ByRef strError As String) As Boolean
         If Regex.IsMatch(FileExt, ImageExtRegex, RegexOptions.IgnoreCase) Then
-            For Each TName In ThumbnailHT.Keys
+            For Each ThumbIdx In ThumbnailHT.Keys
                 Try
                     ' File.Delete does not throw for an absent file, so a missing thumbnail is not
                     ' an error. The first failure stops the loop and leaves later thumbnails in
                     ' place.
-                    File.Delete(FilePath & "\" & ImgID & "T" & TName & FileExt)
+                    File.Delete(FilePath & "\" & ImgID & "T" & ThumbIdx & FileExt)
                 Catch ex As Exception
                     strError = strError & "Error deleting file. Please check with the system administrator.<br>"
                     ModuleLog("Error deleting file: " & ex.Message, modLogging.SeverityLvl.ErrorNotifyUrgent, False, False)

@@ -137,13 +137,12 @@ Partial Public Module iInvMgmt
 
 		Dim oItem As System.Web.UI.WebControls.DataGridItem
 		Dim lblFieldType, lblFieldNameMask, lblCat, lblFieldName, lblRefFieldID As System.Web.UI.WebControls.Label
-		Dim HtmlControl As System.Web.UI.HtmlControls.HtmlGenericControl
+		Dim divDate As System.Web.UI.HtmlControls.HtmlGenericControl
 		Dim dpDate As Telerik.Web.UI.RadDatePicker
 		Dim txtText As System.Web.UI.WebControls.TextBox, ddlList As System.Web.UI.WebControls.DropDownList, _
 				txtTextM As System.Web.UI.WebControls.TextBox, cbCheck As System.Web.UI.WebControls.CheckBox
 		Dim strUpdSQL As String = "UPDATE [tblINVItemMaster] SET "
 		Dim strSQL As String = String.Empty
-		Dim blnUpdFind, blnResult As Boolean
 
 		Try
 
@@ -155,8 +154,6 @@ Partial Public Module iInvMgmt
 				lblFieldName = oItem.FindControl("lblFieldName")
 				lblRefFieldID = oItem.FindControl("lblRefFieldID")
 
-				blnUpdFind = True
-
 				' Field type codes: 1 date, 4 free text, 5 list, 7 multi-line text, 8 check box.
 				' Any other code reads the plain text box, where 2 is number, 3 is decimal, and
 				' the rest are skipped.
@@ -164,10 +161,10 @@ Partial Public Module iInvMgmt
 
 					Case 1		'Date
 						dpDate = oItem.FindControl("dpDate")
-						HtmlControl = oItem.FindControl("divDate")
+						divDate = oItem.FindControl("divDate")
 						' A hidden date section means the field is not saved, and its column keeps
 						' its value.
-						If HtmlControl.Visible = True Then
+						If divDate.Visible = True Then
 
 							If Not dpDate Is Nothing Then
 
@@ -175,7 +172,7 @@ Partial Public Module iInvMgmt
 									' The text of lblRefFieldID is used as the column name in the
 									' SET list.
 									strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-													 SQLQuotes(CType(dpDate.DateInput.SelectedDate, Object), DBType.DBDateTime)
+													 SQLQuotes(dpDate.DateInput.SelectedDate, DBType.DBDateTime)
 								End If
 
 							End If
@@ -186,7 +183,7 @@ Partial Public Module iInvMgmt
 						txtText = oItem.FindControl("txtText")
 						If Not txtText Is Nothing = True And txtText.Visible = True Then
 							strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-											 SQLQuotes(CType(txtText.Text, Object), DBType.DBStringN)
+											 SQLQuotes(txtText.Text, DBType.DBStringN)
 						End If
 
 					Case 5 'List Box      ddl()
@@ -195,7 +192,7 @@ Partial Public Module iInvMgmt
 							' With no selection, the column is left unchanged rather than cleared.
 							If ddlList.SelectedIndex <> -1 Then
 								strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-												 SQLQuotes(CType(ddlList.SelectedValue, Object), DBType.DBStringN)
+												 SQLQuotes(ddlList.SelectedValue, DBType.DBStringN)
 							End If
 						End If
 
@@ -203,14 +200,14 @@ Partial Public Module iInvMgmt
 						txtTextM = oItem.FindControl("txtTextM")
 						If Not txtTextM Is Nothing = True And txtTextM.Visible = True Then
 							strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-											 SQLQuotes(CType(txtTextM.Text, Object), DBType.DBStringN)
+											 SQLQuotes(txtTextM.Text, DBType.DBStringN)
 						End If
 
 					Case 8  'Check
 						cbCheck = oItem.FindControl("cbCheck")
 						If Not cbCheck Is Nothing = True And cbCheck.Visible = True Then
 							strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-											 SQLQuotes(CType(NZStr(cbCheck.Checked, ""), Object), DBType.DBStringN)
+											 SQLQuotes(NZStr(cbCheck.Checked, ""), DBType.DBStringN)
 						End If
 
 					Case Else
@@ -220,25 +217,23 @@ Partial Public Module iInvMgmt
 							Select Case NZInt(lblFieldType.Text, 0)
 
 								Case 2    'Number
-									blnResult = IsNumeric(txtText.Text)
-									If blnResult = True Then
+									If IsNumeric(txtText.Text) Then
 										' Non-numeric input skips the field and leaves the column
 										' unchanged.
 										strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-														 SQLQuotes(CType(Format(NZInt(txtText.Text, 0), ""), Object), DBType.DBStringN)
+														 SQLQuotes(Format(NZInt(txtText.Text, 0), ""), DBType.DBStringN)
 									Else
 										Continue For
 									End If
 
 								Case 3    'Decimal
-									blnResult = IsNumeric(txtText.Text)
-									If blnResult = True Then
+									If IsNumeric(txtText.Text) Then
 										' The decimal is stored as currency-formatted text. For
 										' example, 1234.5 is saved as "$1,234.50", with separators
 										' following the current culture. Non-numeric input is
 										' skipped.
 										strSQL = strSQL & IIf(Len(strSQL) > 0, ",", "") & lblRefFieldID.Text & "=" & _
-														SQLQuotes(CType(Format((NZDec(txtText.Text, 0D)), "$#,##0.00"), Object), DBType.DBStringN)
+														SQLQuotes(Format(NZDec(txtText.Text, 0D), "$#,##0.00"), DBType.DBStringN)
 									End If
 
 								Case Else
@@ -478,13 +473,10 @@ Partial Public Module iInvMgmt
 																	As Integer
 
 		Dim strSQL As String
-		Dim intResult As Integer
 
 		strSQL = "SELECT ImgID FROM tblINVItemImages WHERE SKU = " & SQLQuotes(SKU, DBType.DBStringN) & " AND FileName = " & SQLQuotes(FileName, DBType.DBStringN)
 		' Returns 0 when no image has this SKU and file name.
-		intResult = NZInt(ExecSQLScalar(strSQL, 240, False, ""), 0)
-
-		Return intResult
+		Return NZInt(ExecSQLScalar(strSQL, 240, False, ""), 0)
 
 	End Function
 

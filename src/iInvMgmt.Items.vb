@@ -320,7 +320,7 @@ ErrHandler:
                 strSQL = "INSERT INTO tblINVItemMaster (" & strFields & ") VALUES(" & strValues & ")"
                 ' The GUID is returned only if the insert reported affected rows. Otherwise "" is
                 ' returned, and StrError is never written here.
-                If NZInt(ExecSQLNonQuery(strSQL)) > 0 Then
+                If ExecSQLNonQuery(strSQL) > 0 Then
                     Return NewGUID.ToString("B")
                 Else
                     Return ""

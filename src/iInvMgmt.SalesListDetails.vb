@@ -5,7 +5,7 @@ Imports iControls
 Imports System.Data.SqlClient
 Imports IGWebAppSecure.Main
 Imports iContact.Main
-Imports PetersDatePackage
+Imports PeterBlum.PetersDatePackage
 Imports BizCube.Main
 Imports iInvMgmt.iPickSvcAcces
 Imports Mediachase.FileUploader
@@ -194,7 +194,7 @@ Partial Public Module iInvMgmt
         ChildSKU = Replace(ChildSKUFormat, SKUFormat, ParentSKU)
 
         pos = InStrRev(ChildSKU, "-")
-        Return Format(modData.GetNextNo("RIGHT(ChildSKU," & CInt(Len(ChildSKU) - pos).ToString & ")", "tblINVItemRelationship", "WHERE ParentSKU = " & SQLQuotes(ParentSKU, DBType.DBStringN), 240), ChildSKU)
+        Return Format(modData.GetNextNo("RIGHT(ChildSKU," & (Len(ChildSKU) - pos).ToString & ")", "tblINVItemRelationship", "WHERE ParentSKU = " & SQLQuotes(ParentSKU, DBType.DBStringN), 240), ChildSKU)
     End Function
 
 

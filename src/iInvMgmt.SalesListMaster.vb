@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Imports iContactClass.iContact
 Imports IGWebAppSecure
 Imports clsEncryptDecrypt
-Imports PetersDatePackage
+Imports PeterBlum.PetersDatePackage
 Imports ICSharpCode.SharpZipLib.Zip
 Imports ICSharpCode.SharpZipLib.Core
 Imports ClosedXML
@@ -211,11 +211,11 @@ ErrHandler:
         Dim strInsertFields, strInsertValues As String
         Dim intStatus, intSLID As Integer
         Dim strSqlHdr, strSqlDtl As String
-        Dim strConSMCFields, strConSMCValues As String
+        Dim strInsertFieldsDtl, strInsertValuesDtl As String
 
         strInsertFields = String.Empty : strInsertValues = String.Empty
         strSqlHdr = String.Empty : strSqlDtl = String.Empty
-        strConSMCFields = String.Empty : strConSMCValues = String.Empty
+        strInsertFieldsDtl = String.Empty : strInsertValuesDtl = String.Empty
 
         'insert tblInvSaleslist Fields
         If ShiftPriorityDown(IIf(IsNumeric(Priority), Priority, 0), Nothing, strError) < 0 Then
@@ -233,14 +233,14 @@ ErrHandler:
 
 
             'prepare tblInvSalesListFor FieldnValues
-            AddInsertField(strConSMCFields, strConSMCValues, LocationID, "LocationID", DBType.DBNumeric)
-            AddInsertField(strConSMCFields, strConSMCValues, ContactGroup, "ForTagName", DBType.DBStringN)
+            AddInsertField(strInsertFieldsDtl, strInsertValuesDtl, LocationID, "LocationID", DBType.DBNumeric)
+            AddInsertField(strInsertFieldsDtl, strInsertValuesDtl, ContactGroup, "ForTagName", DBType.DBStringN)
             ' When ActiveFrom is not a date, the list becomes active from the current time.
-            AddInsertField(strConSMCFields, strConSMCValues, IIf(IsDate(ActiveFrom), ActiveFrom, Now), "ActiveFrom", DBType.DBDateTime)
-            AddInsertField(strConSMCFields, strConSMCValues, ActiveTo, "ActiveTo", DBType.DBDateTime)
-            AddInsertField(strConSMCFields, strConSMCValues, IIf(IsNumeric(Priority), Priority, 0), "Priority", DBType.DBNumeric)
+            AddInsertField(strInsertFieldsDtl, strInsertValuesDtl, IIf(IsDate(ActiveFrom), ActiveFrom, Now), "ActiveFrom", DBType.DBDateTime)
+            AddInsertField(strInsertFieldsDtl, strInsertValuesDtl, ActiveTo, "ActiveTo", DBType.DBDateTime)
+            AddInsertField(strInsertFieldsDtl, strInsertValuesDtl, IIf(IsNumeric(Priority), Priority, 0), "Priority", DBType.DBNumeric)
             ' intSLID is returned even if this insert fails, so callers must also check strError.
-            strSqlDtl = "INSERT INTO tblINVSalesListFor (SLID," & strConSMCFields & ") VALUES(" & SQLQuotes(intSLID, DBType.DBStringN) & "," & strConSMCValues & ");"
+            strSqlDtl = "INSERT INTO tblINVSalesListFor (SLID," & strInsertFieldsDtl & ") VALUES(" & SQLQuotes(intSLID, DBType.DBStringN) & "," & strInsertValuesDtl & ");"
             intStatus = ExecSQLNonQuery(strSqlDtl, 240, False, "")
             If intStatus = 0 Then
                 strError &= "Error creating sales list record.<br>"

@@ -1,6 +1,6 @@
 Imports System.Web.UI, System.Web.UI.WebControls
 Imports System.Configuration, System.IO, System.Data, System.Data.SqlClient, System.Text.RegularExpressions
-Imports iControls, PetersDatePackage, ClosedXML.Excel, JsonFx.Json
+Imports iControls, PeterBlum.PetersDatePackage, ClosedXML.Excel, JsonFx.Json
 Imports iContact.iContactComm, iContact.iContactMain
 Imports ICSharpCode.SharpZipLib.Zip, System.Web
 Imports iContact
@@ -293,9 +293,9 @@ ErrorHandler:
             '----------------------------------------------------------------------------
             ' CHECK IF VALUE EXISTS IGNORING CASE.
             '----------------------------------------------------------------------------
-            For Each thoItem As ListItem In DDL.Items
-                If UCase(thoItem.Value) = UCase(NZStr(Value, "")) Then
-                    DDL.SelectedValue = thoItem.Value
+            For Each lstItem As ListItem In DDL.Items
+                If UCase(lstItem.Value) = UCase(NZStr(Value, "")) Then
+                    DDL.SelectedValue = lstItem.Value
                     Exit Sub
                 End If
             Next
@@ -322,9 +322,9 @@ ErrorHandler:
             '----------------------------------------------------------------------------
             ' CHECK IF VALUE EXISTS IGNORING CASE.
             '----------------------------------------------------------------------------
-            For Each thoItem As ListItem In DDL.Items
-                If UCase(thoItem.Value) = UCase(Value) Then
-                    DDL.SelectedValue = thoItem.Value
+            For Each lstItem As ListItem In DDL.Items
+                If UCase(lstItem.Value) = UCase(Value) Then
+                    DDL.SelectedValue = lstItem.Value
                     Exit Sub
                 End If
             Next

@@ -164,7 +164,7 @@ Module iInvMgmt2
     Public Function CreateMovementDetails2(ByVal MovementID As String, ByVal SKU As String, ByVal Qty As String, ByVal AddRemoveRelItems As Boolean, Optional ByVal Depth As Integer = 0, Optional ByVal Remarks As String = "", Optional ByVal Cost As String = "", Optional ByRef StrError As String = "") As Integer
         Dim sqlAddSKU As String = String.Empty
         Dim sqlUpdateCost As String = String.Empty
-        Dim intMovementDetailsID As Integer = 0
+        Dim intLineNo As Integer = 0
         Try
             sqlAddSKU = "DECLARE @Line_No SMALLINT; " & _
                         "EXECUTE spINV_AddSKU " & _
@@ -180,10 +180,10 @@ Module iInvMgmt2
 
             ' The procedure reports the new line number through its output parameter, and the
             ' batch selects it. A null or missing result becomes 0, which is the failure value.
-            intMovementDetailsID = modData.NZInt(modData.ExecSQLScalar(sqlAddSKU), 0)
+            intLineNo = modData.NZInt(modData.ExecSQLScalar(sqlAddSKU), 0)
 
             'Update item cost
-            If intMovementDetailsID > 0 Then
+            If intLineNo > 0 Then
                 ' The cost update runs only when a line was added, Cost is a number greater than zero
                 ' and the line brings stock in. A blank, zero or negative cost, or an outgoing line,
                 ' leaves the item costs unchanged.
@@ -215,7 +215,7 @@ Module iInvMgmt2
                 End If
                 ' The new line number is returned even when the cost update failed. Callers have
                 ' to check StrError to see that failure.
-                Return intMovementDetailsID
+                Return intLineNo
             Else
                 Call FileLog2("iInvMgmt2", "CreateMovementDetails2", "sqlAddSKU: " & sqlAddSKU)
             End If
@@ -413,7 +413,7 @@ Module iInvMgmt2
     ''' has this ID, the ByRef outputs keep their passed-in values and strError is set.
     ''' </summary>
     Friend Sub GetRelationshipDetails(ByVal RelID As Integer, Optional ByRef ParentSKU As String = "", Optional ByRef ParentQty As Double = 0, Optional ByRef ChildSKU As String = "", Optional ByRef ChildQty As Double = 0, Optional ByRef RelType As String = "", Optional ByRef RelTypeID As String = "", Optional ByRef RelStatus As String = "", Optional ByRef ActiveBit As Boolean = False, Optional ByRef strError As String = "")
-        Dim sql As String = String.Empty, strInActive As String = String.Empty
+        Dim sql As String = String.Empty
         Dim dt As DataTable = Nothing
         Try
             sql = "SELECT ParentSKU, ParentQty, ChildSKU, ChildQty, Type, (SELECT Description FROM tblINVLookup WHERE LookupCat = 'ItemRelType' AND LookupKey = Type) RelType, ActiveBit, " & _
@@ -500,18 +500,17 @@ Module iInvMgmt2
     ''' the Integer default of 0 is returned.
     ''' </summary>
     Friend Function AddRelationship(ByVal SKU1 As String, ByVal SKU2 As String, ByVal Qty1 As Double, ByVal Qty2 As Double, ByVal RelType As String, ByVal RelStatus As Integer, Optional ByRef strError As String = "") As Integer
-        Dim sql As String = String.Empty, strInActive As String = String.Empty
-        Dim blnExists As Boolean = False
+        Dim sql As String = String.Empty, sqlExists As String = String.Empty
         Try
             Select Case RelType
                 Case "PC"
                     If Len(SKU1) > 0 And Len(SKU2) > 0 And Qty1 > 0 And Qty2 > 0 Then
-                        strInActive = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU1, modData.DBType.DBStringN) & _
+                        sqlExists = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU1, modData.DBType.DBStringN) & _
                             " AND ChildSKU = " & modData.SQLQuotes(SKU2, modData.DBType.DBStringN) & _
                             " AND [Type] IN ('PC', 'CP')"
 
                         'Check for existing in/active relationship: <SKU1> has an existing relationship in the same direction
-                        If modData.NZInt(modData.ExecSQLScalar(strInActive), 0) > 0 Then
+                        If modData.NZInt(modData.ExecSQLScalar(sqlExists), 0) > 0 Then
                             strError = "<li>There is an existing relationship for the selected SKUs</li>"
                             Return 0
                         End If
@@ -536,12 +535,12 @@ Module iInvMgmt2
 
                 Case "CP"
                     If Len(SKU1) > 0 And Len(SKU2) > 0 And Qty1 > 0 And Qty2 > 0 Then
-                        strInActive = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU2, modData.DBType.DBStringN) & _
+                        sqlExists = "SELECT 1 FROM tblINVItemRelationship WHERE ParentSKU = " & modData.SQLQuotes(SKU2, modData.DBType.DBStringN) & _
                             " AND ChildSKU = " & modData.SQLQuotes(SKU1, modData.DBType.DBStringN) & _
                             " AND [Type] IN ('PC', 'CP')"
 
                         'Check for existing in/active relationship: <SKU2> is already stored as the parent of <SKU1>, as the row below would be
-                        If modData.NZInt(modData.ExecSQLScalar(strInActive), 0) > 0 Then
+                        If modData.NZInt(modData.ExecSQLScalar(sqlExists), 0) > 0 Then
                             strError = "<li>There is an existing relationship for the selected SKUs</li>"
                             Return 0
                         End If
