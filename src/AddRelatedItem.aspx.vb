@@ -167,7 +167,6 @@ Partial Public Class AddRelatedItem
     End Sub
 
     Private Sub BindControls()
-        Dim strSQL As String = String.Empty
 
         'Bind dropdownlist controls
         With ddlRelType
@@ -279,7 +278,7 @@ Partial Public Class AddRelatedItem
         Dim sNextChildSKU As String = String.Empty
         Dim dbQty As Double = 0
         Dim sUDFList As String = String.Empty
-        Dim sEday As String = String.Empty
+        Dim sUOMQty As String = String.Empty
         Dim sParentQty As String = String.Empty
         Dim strUDF As String = String.Empty
         Dim sUDFs As String = String.Empty
@@ -309,16 +308,16 @@ Partial Public Class AddRelatedItem
                 If Not IsNumeric(sParentQty) Then sParentQty = "1"
 
                 'remove 5- from ddl list unit value
-                sEday = ddlChildUOM.SelectedValue
+                sUOMQty = ddlChildUOM.SelectedValue
                 ' This drops the last two characters of the UOM value, e.g. "24AB" becomes "24". A
                 ' remainder that is not numeric falls back to 1. A value shorter than two
                 ' characters throws here, and the Catch returns 0.
-                sEday = sEday.Substring(0, sEday.Length - 2)
-                'validate numeric value for end day
-                If Not IsNumeric(sEday) Then sEday = "1"
+                sUOMQty = sUOMQty.Substring(0, sUOMQty.Length - 2)
+                'validate numeric value for UOM quantity
+                If Not IsNumeric(sUOMQty) Then sUOMQty = "1"
 
                 'New child quantity per UOM
-                dbQty = CInt(sEday) / CInt(sParentQty)
+                dbQty = CInt(sUOMQty) / CInt(sParentQty)
                 ' The "/" gives a floating result, and FormatNumber rounds it to 4 places. For
                 ' example, UOM 10 over parent quantity 3 gives 3.3333. FormatNumber returns a
                 ' string, which is converted back to Double.

@@ -34,7 +34,7 @@ Public Class BarcodeInput
                 "	" &
                 "	<LINK href=""" & HttpContext.Current.Session("SkinPath") & "/css/iInvMgmt/iInvMgmt.css"" type=""text/css"" rel=""stylesheet"">"
 
-        Dim MoveID As String = String.Empty, MoveDate As String = String.Empty, Remarks As String
+        Dim MoveDate As String = String.Empty, Remarks As String
         Try
             lblError.Text = ""
             lblError.Visible = True
@@ -81,7 +81,6 @@ Public Class BarcodeInput
         Dim SaveMaster As Boolean
         Dim ExtSKU As String = String.Empty
         Dim ExtDesc As String = String.Empty
-        Dim Sql As String = String.Empty
         Dim currentQty As Double = 0
         Dim actualQty As Double = 0
         '-1 for source 1 for destination
@@ -276,7 +275,6 @@ Public Class BarcodeInput
     End Sub
 
     Private Sub RemoveScannedItem(ByVal MID As String, ByVal SKU As String, Optional ByVal RefMid As String = "", Optional ByRef StrError As String = "")
-        Dim Sql As String = String.Empty
 
         Try
             If Len(MID) > 0 And Len(RefMid) > 0 Then
@@ -304,7 +302,7 @@ Public Class BarcodeInput
             If Len(FieldRef) > 0 Then
                 Sql = "SELECT [SKU] FROM [tblINVItemMaster] WHERE " & FieldRef & "=" & SQLQuotes(Content, DBType.DBStringN)
                 ExecSQLDR(Sql, dt, 240, False, "")
-                Count = NZInt(dt.Rows.Count, 0)
+                Count = dt.Rows.Count
                 If Count = 1 Then
                     Return NZStr(dt.Rows(0)("SKU"), "")
                 ElseIf Count > 1 Then

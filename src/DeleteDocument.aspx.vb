@@ -41,15 +41,15 @@ Public Class DeleteDocument
     Private Sub LoadData()
         Dim strSQL As String
         Dim sError As String
-        Dim dr As DataTable
+        Dim dt As DataTable
 
         'Download name
         strSQL = "SELECT DocID, DocName, FileName" & _
                  " FROM tblComDocument" & _
                  " WHERE DocID = " & SQLQuotes(Request.QueryString("DocID"), DBType.DBNumeric)
-        dr = Nothing
-        If ExecSQLDR(strSQL, dr, lCmdTimeoutSecs, EnableLogging, sError) > 0 Then
-            dgFiles.DataSource = dr
+        dt = Nothing
+        If ExecSQLDR(strSQL, dt, lCmdTimeoutSecs, EnableLogging, sError) > 0 Then
+            dgFiles.DataSource = dt
             dgFiles.DataBind()
             dgFiles.Visible = True
         Else
@@ -59,7 +59,6 @@ Public Class DeleteDocument
     End Sub
 
     Private Sub DeleteDocAttach(ByVal lCurrRecID As Integer, ByVal sFileName As String, ByVal iType As Integer)
-        Dim sError As String
 
         If modDocument.DeleteDocument(Request.QueryString("DocID"), sFileName, Me.lblError.Text) Then
             LoadData()

@@ -30,7 +30,6 @@ Public Class DownloadImage
         Dim strFullPathFileName As String = String.Empty
         Dim tSKU As String = String.Empty
         Dim tFName As String = String.Empty
-        Dim strDefault As String = String.Empty
 
 
         If Not IsPostBack Then

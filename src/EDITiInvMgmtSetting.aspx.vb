@@ -43,7 +43,7 @@ Public Class EditiInvMgmtSetting
 
     Private Sub LoadData()
         Dim strSQL As String = String.Empty
-        Dim drLook As DataTable = Nothing
+        Dim dtLook As DataTable = Nothing
 
         txtKey.Visible = (Len(Request.QueryString("Key")) = 0)
         rfvKey.Enabled = txtKey.Visible
@@ -74,9 +74,9 @@ Public Class EditiInvMgmtSetting
                                 SQLQuotes(ViewState("Category"), DBType.DBStringN) & " AND LookupKey = " & _
                                 SQLQuotes(lblKey.Text, DBType.DBStringN)
 
-            If ExecSQLDR(strSQL, drLook, 240, False, "") > 0 Then
+            If ExecSQLDR(strSQL, dtLook, 240, False, "") > 0 Then
 
-                With drLook.Rows(0)
+                With dtLook.Rows(0)
                     txtDesc.Text = NZStr(.Item(0), "")
                     txtDispOrder.Text = NZInt(.Item(1), 0)
                 End With
@@ -118,7 +118,6 @@ Public Class EditiInvMgmtSetting
     End Sub
 
     Private Function UpdateSetting(ByVal Cat As String, ByVal Key As String, ByVal Description As String, ByVal DispOrder As Integer) As Integer
-        Dim retVal As Integer
         Dim strUpdate = String.Empty
         Dim strSql = String.Empty
 
@@ -132,12 +131,10 @@ Public Class EditiInvMgmtSetting
                     & " AND LookupKey = " _
                     & SQLQuotes(Key, DBType.DBStringN)
 
-        retVal = ExecSQLNonQuery(strSql, 240, False, "")
-        Return retVal
+        Return ExecSQLNonQuery(strSql, 240, False, "")
     End Function
 
     Private Function InsertSetting(ByVal Cat As String, ByVal Key As String, ByVal Description As String, ByVal DispOrder As Integer) As Integer
-        Dim retVal As Integer
         Dim strFields As String = String.Empty
         Dim strValues As String = String.Empty
         Dim strSql As String = String.Empty
@@ -151,9 +148,7 @@ Public Class EditiInvMgmtSetting
             & " (" & strFields & ") VALUES(" _
             & strValues & ")"
 
-        retVal = ExecSQLNonQuery(strSql, 240, False, "")
-
-        Return retVal
+        Return ExecSQLNonQuery(strSql, 240, False, "")
 
     End Function
 

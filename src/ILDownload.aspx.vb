@@ -71,7 +71,6 @@ Public Class ILDownload
     Private Sub LoadData()
         Dim Data As DataTable
         Dim strSQL As String
-        Dim strLocIDs As String
 
         Dim strSQLWhere As String
         Dim strSQLLocFld As String

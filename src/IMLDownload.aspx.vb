@@ -44,7 +44,7 @@ Public Class IMLDownload
     End Sub
 
     Private Sub LoadData()
-        Dim dr As DataTable
+        Dim dt As DataTable
         Dim strSQL, sWhere As String
         Dim sError As String = ""
 
@@ -79,9 +79,9 @@ Public Class IMLDownload
                  & " INNER JOIN tblINVLookup ITS ON IM.Status = ITS.LookupKey AND ITS.LookupCat = 'ItemStatus'" _
                  & sWhere _
                  & " ORDER BY IM.CreatedDate DESC, SKU"
-        dr = Nothing
-        If ExecSQLDR(strSQL, dr, 240, False, sError) > 0 Then
-            dgItemMaster.DataSource = dr
+        dt = Nothing
+        If ExecSQLDR(strSQL, dt, 240, False, sError) > 0 Then
+            dgItemMaster.DataSource = dt
             dgItemMaster.DataBind()
         End If
     End Sub

@@ -61,7 +61,7 @@ Public Class IMRDownload
         Dim SKUs() As String
         Dim CriteriaDate As String = ""
         Dim CriteriaSearch As String = ""
-        Dim CriteriaOrderBy As String = ""
+        Dim CriteriaSKU As String = ""
         Dim CriteriaIR As String = ""
         Dim CriteriaOGO As String = ""
         Dim Location As String = ""
@@ -98,9 +98,9 @@ Public Class IMRDownload
             SKUs = Split(Request.QueryString("SKU"), ",")
             Dim SKU As String
             For Each SKU In SKUs
-                CriteriaOrderBy = CriteriaOrderBy & " OR MD.SKU " & GetMatchCond(Trim(SKU))
+                CriteriaSKU = CriteriaSKU & " OR MD.SKU " & GetMatchCond(Trim(SKU))
             Next
-            CriteriaSearch = CriteriaSearch & " AND (" & Mid(CriteriaOrderBy, 5) & ")"
+            CriteriaSearch = CriteriaSearch & " AND (" & Mid(CriteriaSKU, 5) & ")"
         End If
 
         CriteriaSearch = "MD.Qty <> 0 AND (MM.Status = 'C' OR MM.Status = 'D')" & CriteriaSearch

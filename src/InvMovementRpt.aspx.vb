@@ -36,19 +36,19 @@ Public Class InvMovementRpt
 
     Private Sub btnGenerate_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles btnGenerate.Click
 
-        Dim strParam As String = String.Empty
+        Dim strReportNameOrMsg As String = String.Empty
         Dim jobid As Integer
 
-        jobid = BizCubeMain.PrintMain.RequestPrintReport("InvMovementRpt", ddlLocation.SelectedValue, ConnStr, IGWebAppSecure.Main.GetCurrentLoginID(), "", "", False, strParam, False, "")
+        jobid = BizCubeMain.PrintMain.RequestPrintReport("InvMovementRpt", ddlLocation.SelectedValue, ConnStr, IGWebAppSecure.Main.GetCurrentLoginID(), "", "", False, strReportNameOrMsg, False, "")
         If jobid > 0 Then
-            Dim print As String = FetchPrintJobHTML(jobid, False, 500, 500, strParam, "MyFile.pdf")
-            If Len(print) > 0 Then
-                fmPrintPDF.Attributes("Src") = print
+            Dim strPrintURL As String = FetchPrintJobHTML(jobid, False, 500, 500, strReportNameOrMsg, "MyFile.pdf")
+            If Len(strPrintURL) > 0 Then
+                fmPrintPDF.Attributes("Src") = strPrintURL
             Else
-                ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strParam) & "');</script>")
+                ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strReportNameOrMsg) & "');</script>")
             End If
         Else
-            ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strParam) & "');</script>")
+            ClientScript.RegisterStartupScript(Me.Page.GetType, "err", "<script>alert('" & ScriptQuotes(strReportNameOrMsg) & "');</script>")
         End If
 
 

@@ -58,9 +58,9 @@ Public Class InvMvRpt
         Dim bValid As Boolean = False
         Dim strPFilter As String = "" ' for inventory list from Movements
         Dim strIRFilter As String = ""
-        Dim strOFilter As String = ""
-        Dim strOrderFilter As String = ""
-        Dim strPPCFilter As String = ""
+        Dim strExportURL As String = ""
+        Dim strTypeFilter As String = ""
+        Dim strDateFilter As String = ""
         Dim strDestFilter As String = ""
         Dim strSKUFilter As String = ""
 
@@ -69,17 +69,17 @@ Public Class InvMvRpt
             lblFilters.Text &= " Location: " & Server.HtmlEncode(ddlLocation.SelectedItem.Text)
             strPFilter &= " AND MM.LocationID = " & SQLQuotes(ddlLocation.SelectedValue, DBType.DBNumeric)
             strIRFilter &= " AND IIR.LocationID = " & SQLQuotes(ddlLocation.SelectedValue, DBType.DBNumeric)
-            strOFilter &= "&Location=" & Server.UrlEncode(ddlLocation.SelectedValue)
+            strExportURL &= "&Location=" & Server.UrlEncode(ddlLocation.SelectedValue)
             bValid = True
         End If
 
         ' Create clause for Type
         If ddlType.SelectedValue <> "" Then
             lblFilters.Text &= " Type: " & Server.HtmlEncode(ddlType.SelectedItem.Text)
-            ' This is the only clause in strOrderFilter and it is used as the whole WHERE, so it
+            ' This is the only clause in strTypeFilter and it is used as the whole WHERE, so it
             ' has no leading AND.
-            strOrderFilter &= "IM.Type = " & SQLQuotes(ddlType.SelectedValue, DBType.DBStringN)
-            strOFilter &= "&Type=" & Server.UrlEncode(ddlType.SelectedValue)
+            strTypeFilter &= "IM.Type = " & SQLQuotes(ddlType.SelectedValue, DBType.DBStringN)
+            strExportURL &= "&Type=" & Server.UrlEncode(ddlType.SelectedValue)
         End If
 
         If Trim(txtDestination.Text) <> "" Then
@@ -87,7 +87,7 @@ Public Class InvMvRpt
             ' The destination is the referenced movement's location name, or the delivery role's
             ' display name when there is none.
             strDestFilter &= " AND ISNULL(RL.Name,PR.DisplayName) " & GetMatchCond(Trim(txtDestination.Text))
-            strOFilter &= "&Destination=" & Server.UrlEncode(Trim(txtDestination.Text))
+            strExportURL &= "&Destination=" & Server.UrlEncode(Trim(txtDestination.Text))
         End If
 
         If Not (txtMinDate.xIsEmpty And txtMaxDate.xIsEmpty) Then
@@ -103,7 +103,7 @@ Public Class InvMvRpt
                 ' The upper bound is the day after the max date with a strict "<", so every time
                 ' on the max date is included. For example, a max of 5 Mar 2024 gives RecDate < 6
                 ' Mar 2024.
-                strPPCFilter &= " AND MM.RecDate >= " & _
+                strDateFilter &= " AND MM.RecDate >= " & _
                     SQLQuotes(txtMinDate.xDate, DBType.DBDate) & _
                     " AND MM.RecDate < " & SQLQuotes(txtMaxDate.xDate.AddDays(1), DBType.DBDate)
 
@@ -111,14 +111,14 @@ Public Class InvMvRpt
                 If Not txtMinDate.xIsEmpty Then
                     lblFilters.Text &= " Dated: after " & Format(txtMinDate.xDate, "d MMM yyyy")
 
-                    strPPCFilter &= " AND MM.RecDate >= " & SQLQuotes(txtMinDate.xDate, DBType.DBDate)
+                    strDateFilter &= " AND MM.RecDate >= " & SQLQuotes(txtMinDate.xDate, DBType.DBDate)
                 Else
                     lblFilters.Text &= " Dated: before " & Format(txtMaxDate.xDate, "d MMM yyyy")
-                    strPPCFilter &= " AND MM.RecDate < " & _
+                    strDateFilter &= " AND MM.RecDate < " & _
                         SQLQuotes(txtMaxDate.xDate.AddDays(1), DBType.DBDate)
                 End If
             End If
-            strOFilter &= IIf(txtMinDate.xIsEmpty, "", "&MinDate=" & Format(txtMinDate.xDate, "d MMM yyyy")) & IIf(txtMaxDate.xIsEmpty, "", "&MaxDate=" & Format(txtMaxDate.xDate, "d MMM yyyy"))
+            strExportURL &= IIf(txtMinDate.xIsEmpty, "", "&MinDate=" & Format(txtMinDate.xDate, "d MMM yyyy")) & IIf(txtMaxDate.xIsEmpty, "", "&MaxDate=" & Format(txtMaxDate.xDate, "d MMM yyyy"))
         End If
 
         If Trim(txtSKU.Text) <> "" Then
@@ -134,7 +134,7 @@ Public Class InvMvRpt
             ' Mid from position 5 drops the leading " OR ". For example, "A,B" becomes "MD.SKU ...
             ' OR MD.SKU ...".
             strPFilter &= " AND (" & Mid(strSKUFilter, 5) & ")"
-            strOFilter &= "&SKU=" & Server.UrlEncode(Trim(txtSKU.Text))
+            strExportURL &= "&SKU=" & Server.UrlEncode(Trim(txtSKU.Text))
         End If
 
         If bValid = True Then
@@ -143,8 +143,8 @@ Public Class InvMvRpt
             strPFilter = "MD.Qty <> 0 AND (MM.Status = 'C' OR MM.Status = 'D')" & strPFilter
 
             ' The first "&" becomes "?" to start the query string. Location is always set here, so
-            ' strOFilter is never empty.
-            rlbExport.URL = "IMRDownload.aspx" & Replace(strOFilter, "&", "?", 1, 1)
+            ' strExportURL is never empty.
+            rlbExport.URL = "IMRDownload.aspx" & Replace(strExportURL, "&", "?", 1, 1)
 
             Dim PSQL As New DGPaging2(rptInventory, 50, pnlPaging, lblError)
             If Len(strDestFilter) > 0 Then
@@ -152,7 +152,7 @@ Public Class InvMvRpt
                 ' constant placeholders so the repeater bindings and footer totals still find
                 ' every column.
                 PSQL.strFields = "IM.SKU, IM.Description, UOM, 0 AS CURBAL, 0 AS CURBALV, 0 AS BAL, 0 AS BALV, 0 AS ICO, 0 AS ICOV, ISNULL(OGO.OGO,0) AS OGO, ISNULL(OGO.OGO,0) * LastCost AS OGOV, '' AS Err, 0 AS Reorder"
-                PSQL.strFrom = "tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strPPCFilter & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU"
+                PSQL.strFrom = "tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strDateFilter & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU"
             Else
                 ' Items with UOM 'M' and no ReorderQty use 5. For example, a balance of 3 gives
                 ' 'Low Stock' and a balance of 5 gives 'Healthy'. A zero balance is always 'Sold
@@ -182,9 +182,9 @@ Public Class InvMvRpt
                 ' movements in the date range are listed. ICO and OGO are outer joins and default
                 ' to 0. The location filter sits in the reorder join's ON clause, so items without
                 ' a reorder row stay in the list.
-                PSQL.strFrom = "tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS CURBAL FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & " GROUP BY SKU) CURBAL ON CURBAL.SKU = IM.SKU INNER JOIN (SELECT SKU, SUM(Qty) AS BAL FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strPPCFilter & " GROUP BY SKU) BAL ON BAL.SKU = IM.SKU LEFT OUTER JOIN (SELECT SKU, SUM(Qty) AS ICO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strPPCFilter & " AND MM.Type = 'I' GROUP BY SKU) ICO ON ICO.SKU = IM.SKU LEFT OUTER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strPPCFilter & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU LEFT OUTER JOIN tblINVItemReorder IIR ON IIR.SKU = IM.SKU " & strIRFilter
+                PSQL.strFrom = "tblINVItemMaster IM INNER JOIN (SELECT SKU, SUM(Qty) AS CURBAL FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & " GROUP BY SKU) CURBAL ON CURBAL.SKU = IM.SKU INNER JOIN (SELECT SKU, SUM(Qty) AS BAL FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strDateFilter & " GROUP BY SKU) BAL ON BAL.SKU = IM.SKU LEFT OUTER JOIN (SELECT SKU, SUM(Qty) AS ICO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strDateFilter & " AND MM.Type = 'I' GROUP BY SKU) ICO ON ICO.SKU = IM.SKU LEFT OUTER JOIN (SELECT SKU, SUM(Qty) AS OGO FROM tblINVMovementMaster MM INNER JOIN tblINVLocations CL ON MM.LocationID = CL.LocationID LEFT OUTER JOIN (tblINVMovementMaster RMM INNER JOIN tblINVLocations RL ON RMM.LocationID = RL.LocationID) ON MM.MovementIDRef=RMM.MovementID LEFT OUTER JOIN vwCtcPRoles PR ON MM.DeliveryRoleID = PR.RoleID INNER JOIN tblINVMovementDetails MD ON MM.MovementID = MD.MovementID WHERE " & strPFilter & strDestFilter & strDateFilter & " AND MM.Type = 'O' GROUP BY SKU) OGO ON OGO.SKU = IM.SKU LEFT OUTER JOIN tblINVItemReorder IIR ON IIR.SKU = IM.SKU " & strIRFilter
             End If
-            PSQL.strWhere = strOrderFilter
+            PSQL.strWhere = strTypeFilter
             PSQL.strKeyField = "IM.SKU"
             PSQL.strOrderBy = "IM.SKU"
             FileLog2("123:" & PSQL.GetPagingSQL, 0)
@@ -253,30 +253,30 @@ Public Class InvMvRpt
             dTOGO += NZDbl(e.Item.DataItem("OGO"), 0)
             dTOGOV += NZDbl(e.Item.DataItem("OGOV"), 0)
         ElseIf e.Item.ItemType = ListItemType.Footer Then
-            Dim lbICOD As Literal = e.Item.FindControl("litICO")
+            Dim lbICO As Literal = e.Item.FindControl("litICO")
             Dim lbICOV As Literal = e.Item.FindControl("litICOV")
             Dim lbOGO As Literal = e.Item.FindControl("litOGO")
             Dim lbOGOV As Literal = e.Item.FindControl("litOGOV")
 
-            Dim lbBALD As Literal = e.Item.FindControl("litBAL")
+            Dim lbBAL As Literal = e.Item.FindControl("litBAL")
             Dim lbBALV As Literal = e.Item.FindControl("litBALV")
 
-            Dim lbCURBALD As Literal = e.Item.FindControl("litCURBAL")
+            Dim lbCURBAL As Literal = e.Item.FindControl("litCURBAL")
             Dim lbCURBALV As Literal = e.Item.FindControl("litCURBALV")
 
             ' This lets a literal that is missing from the footer template skip its own total
             ' without stopping the rest.
             On Error Resume Next
             ' For example, 1234.5 shows as "1,234.50".
-            lbICOD.Text = Format(dTICO, "#,##0.00")
+            lbICO.Text = Format(dTICO, "#,##0.00")
             lbICOV.Text = Format(dTICOV, "#,##0.00")
             lbOGO.Text = Format(dTOGO, "#,##0.00")
             lbOGOV.Text = Format(dTOGOV, "#,##0.00")
 
-            lbBALD.Text = Format(dTBal, "#,##0.00")
+            lbBAL.Text = Format(dTBal, "#,##0.00")
             lbBALV.Text = Format(dTBalV, "#,##0.00")
 
-            lbCURBALD.Text = Format(dTCurBal, "#,##0.00")
+            lbCURBAL.Text = Format(dTCurBal, "#,##0.00")
             lbCURBALV.Text = Format(dTCurBalV, "#,##0.00")
         End If
     End Sub

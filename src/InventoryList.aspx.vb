@@ -67,7 +67,7 @@ Public Class InventoryList
     ''' </summary>
     Private Sub LoadData(Optional PagingOpt As DGPaging2.Paging = DGPaging2.Paging.RegenPagingAndGrid)
         Dim bFiltered As Boolean = False, strExportURL As String = ""
-        Dim sqlw As String = "", strGroupBy As String = "", strName As String = ""
+        Dim sqlw As String = "", strHaving As String = "", strName As String = ""
         ' The filter row starts hidden and is shown again only in the unfiltered branch below.
         trFilters.Style.Add("display", "none")
         lblFilters.Text = ""
@@ -114,7 +114,7 @@ Public Class InventoryList
         ' and drops one with 10.
         If IsNumeric(Trim(txtMaxQty.Text)) Then
             lblFilters.Text &= " Qty below: " & CStr(NZDbl(Trim(txtMaxQty.Text), 0))
-            strGroupBy = strGroupBy & " HAVING SUM(Qty) < " & SQLQuotes(Trim(txtMaxQty.Text), DBType.DBNumeric)
+            strHaving = strHaving & " HAVING SUM(Qty) < " & SQLQuotes(Trim(txtMaxQty.Text), DBType.DBNumeric)
             strExportURL &= "&MaxQty=" & Server.UrlEncode(Trim(txtMaxQty.Text))
         End If
 
@@ -148,7 +148,7 @@ Public Class InventoryList
             pg.strWhere = sqlw
             ' Every non-aggregated SELECT expression must appear here, including
             ' ISNULL(IR.ReorderQty,0) from the CASE.
-            pg.strGroupBy = strName & ", MM.LocationID, MD.SKU, IM.UOM, IM.Description, ISNULL(IR.ReorderQty,0)" & strGroupBy
+            pg.strGroupBy = strName & ", MM.LocationID, MD.SKU, IM.UOM, IM.Description, ISNULL(IR.ReorderQty,0)" & strHaving
             ' The key joins location ID and SKU with a separator, matching the grouping by location
             ' and SKU.
             pg.strKeyField = "CAST(MM.LocationID AS NVARCHAR)+'|'+MD.SKU"

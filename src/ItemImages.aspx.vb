@@ -42,16 +42,16 @@ Public Class ItemImages
     Private Sub LoadData()
         Dim strSQL As String
         Dim sError As String = ""
-        Dim dr As DataTable
+        Dim dt As DataTable
 
         'Data
         strSQL = "SELECT ImgID, ISNULL(DefaultImgID,0) AS DefaultImgID, II.Description, FileName" _
                  & " FROM tblInvItemImages II" _
                  & " LEFT OUTER JOIN tblInvItemMaster IM ON II.ImgID = IM.DefaultImgID" _
                  & " WHERE II.SKU = " & SQLQuotes(Server.UrlDecode(Request.QueryString("SKU")), DBType.DBStringN)
-        dr = Nothing
-        If ExecSQLDR(strSQL, dr, 240, False, sError) > 0 Then
-            dgImages.DataSource = dr
+        dt = Nothing
+        If ExecSQLDR(strSQL, dt, 240, False, sError) > 0 Then
+            dgImages.DataSource = dt
             dgImages.DataBind()
             dgImages.Visible = True
         Else

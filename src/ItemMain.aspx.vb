@@ -171,7 +171,7 @@ Public Class ItemMain
     End Sub
 
     Private Sub dgUDF_ItemDataBound(sender As Object, e As DataGridItemEventArgs) Handles dgUDF.ItemDataBound
-        Dim strSQL As String = "", strValue As String = ""
+        Dim strValue As String = ""
         Dim dt As System.Data.DataTable = Nothing ''tblINVItemMaster.*
         Dim strSKU As String = NZStr(Request.QueryString("SKU"), "")
 
@@ -375,7 +375,6 @@ Public Class ItemMain
         Dim strRRP As String, strLPC As String, tempSKU As String
 
         strRRP = "" : strLPC = "" : tempSKU = ""
-        Dim intID As String = String.Empty
         If ValidateFields(lblError.Text) > 0 Then Exit Sub
         If Request.QueryString("SKU") <> "" Then 'Update
             If IsNumeric(txtRRP.Text) Then

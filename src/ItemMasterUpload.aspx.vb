@@ -16,9 +16,8 @@ Partial Public Class ItemMasterUpload
         Dim strTableName As String = String.Empty
         Dim strTableColList As String = String.Empty
         Dim dt As DataTable = Nothing
-        Dim strSpecImport As String = String.Empty
-        Dim strTransType As String = String.Empty
-        Dim intAddType As Integer = 0
+        Dim strSheetName As String = String.Empty
+        Dim strSPToExecute As String = String.Empty
 
         Try
             lblError.Visible = True
@@ -50,12 +49,12 @@ Partial Public Class ItemMasterUpload
                                 ' Keys are compared in lower case. If a key appears twice, the
                                 ' last row wins.
                                 If LCase(modData.NZStr(drR("LookupKey"), "")) = "sheetname" Then
-                                    strSpecImport = modData.NZStr(drR("Description"), "")
+                                    strSheetName = modData.NZStr(drR("Description"), "")
                                 ElseIf LCase(modData.NZStr(drR("LookupKey"), "")) = "sptoexecute" Then
-                                    strTransType = modData.NZStr(drR("Description"), "")
+                                    strSPToExecute = modData.NZStr(drR("Description"), "")
                                     ' Kept in ViewState so the import and status methods can read
                                     ' it on later postbacks.
-                                    ViewState("SPToExecute") = strTransType
+                                    ViewState("SPToExecute") = strSPToExecute
                                 ElseIf LCase(modData.NZStr(drR("LookupKey"), "")) = "tablecollist" Then
                                     strTableColList = modData.NZStr(drR("Description"), "")
                                 ElseIf LCase(modData.NZStr(drR("LookupKey"), "")) = "tablename" Then
@@ -71,7 +70,7 @@ Partial Public Class ItemMasterUpload
                         ' The sheet's rows go into the import table under a new ImportID, and the
                         ' import runs on them.
                         ViewState("ImportID") = modData.GetNextNo("ImportID", strTableName)
-                        ImportSheet(strExcelFile, strExt, strSpecImport, strTableColList, strTableName, ViewState("ImportID"))
+                        ImportSheet(strExcelFile, strExt, strSheetName, strTableColList, strTableName, ViewState("ImportID"))
                         ProcessImport(lblError.Text)
                     Case Else
                         lblError.Text &= "<li>Please select an excel file (.xls, .xlsx) to upload.</li>"

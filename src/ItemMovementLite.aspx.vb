@@ -64,7 +64,6 @@ Public Class ItemMovementLite
         On Error GoTo ErrHandler
 
         Dim SQL As String = ""
-        Dim SQLSub As String = ""
         Dim dt As DataTable = Nothing
 
         SQL = "SELECT im.SKU AS SKU, md.Line_No, md.ParentLineNo, md.ParentSKU, " & _
@@ -216,13 +215,10 @@ ErrHandler:
         Dim SQLSize As String = ""
 
         Dim MovementID As String = ""
-        Dim ChildSKU As String = ""
 
         Dim strNewSKU As String = ""
 
-        Dim intNewSKU As Integer = 0
-
-        Dim Size As Double = 0
+        Dim ParentQty As Double = 0
 
         ' Only emptiness of SKU and quantity is checked. Any other quantity problem surfaces in
         ' CreateMovementDetails2.
@@ -249,7 +245,7 @@ ErrHandler:
             Case "HP" 'House pour
                 ' A SKU that is already a child is itself a pour item, so it is moved as is and no
                 ' further child is created.
-                If IsAlareadyChild(iactbItemMaster.SKU) Then
+                If IsAlreadyChild(iactbItemMaster.SKU) Then
                     'the Selected SKU has already a child.
                     Dim blnMovedChild As Boolean = False
 
@@ -293,8 +289,8 @@ ErrHandler:
                             ExecSQLNonQuery(SQL)
 
                             'We need to create the relationship between the sellable and the parent item
-                            Size = Math.Round(CDbl(iddlSize.SelectedItem.Value) / GetSize(iactbItemMaster.SKU), 3, MidpointRounding.AwayFromZero)
-                            CreateItemRelationship(iactbItemMaster.SKU, strNewSKU, "CP", Size, 1, True)
+                            ParentQty = Math.Round(CDbl(iddlSize.SelectedItem.Value) / GetSize(iactbItemMaster.SKU), 3, MidpointRounding.AwayFromZero)
+                            CreateItemRelationship(iactbItemMaster.SKU, strNewSKU, "CP", ParentQty, 1, True)
                         Else
                             Exit Sub
                         End If
@@ -347,7 +343,7 @@ ErrHandler:
         Dim SKU As String = ""
         Dim Dt As DataTable = Nothing
 
-        Dim DataItem As GridDataItem = CType(e.DetailTableView.ParentItem, GridDataItem)
+        Dim DataItem As GridDataItem = e.DetailTableView.ParentItem
         SKU = NZStr(DataItem.GetDataKeyValue("SKU"))
 
         SQL = "SELECT * FROM (SELECT im.SKU, " & _
@@ -436,8 +432,7 @@ ErrHandler:
     End Sub
 
     Private Sub dgMoveList_ItemDataBound(ByVal sender As Object, ByVal e As GridItemEventArgs) Handles dgMoveList.ItemDataBound
-        Dim Total As Literal
-        Dim IncomeingQty As Literal
+        Dim IncomingQty As Literal
         Dim IncomingValue As Literal
         Dim OutgoingQty As Literal
         Dim OutgoingValue As Literal
@@ -449,9 +444,8 @@ ErrHandler:
         Dim tblBalance As HtmlControls.HtmlTable = Nothing
 
         ' Me. is needed on the totals because the local Literal variables share their names.
-        ' IncomingQty alone still refers to the field, because the local is spelled IncomeingQty.
         If e.Item.ItemType = GridItemType.Item Or e.Item.ItemType = GridItemType.AlternatingItem Then
-            IncomingQty += NZDbl(CType(e.Item.DataItem, Data.DataRowView)("IncomingQty"), 0)
+            Me.IncomingQty += NZDbl(CType(e.Item.DataItem, Data.DataRowView)("IncomingQty"), 0)
             Me.IncomingValue += NZDbl(CType(e.Item.DataItem, Data.DataRowView)("IncomingValue"), 0)
             Me.OutgoingQty += NZDbl(CType(e.Item.DataItem, Data.DataRowView)("OutgoingQty"), 0)
             Me.OutgoingValue += NZDbl(CType(e.Item.DataItem, Data.DataRowView)("OutgoingValue"), 0)
@@ -469,7 +463,7 @@ ErrHandler:
                 If tblBalance IsNot Nothing Then tblBalance.Style.Add("color", "red")
             End If
         ElseIf e.Item.ItemType = GridItemType.Footer Then
-            IncomeingQty = CType(e.Item.FindControl("litIncomingQty"), Literal)
+            IncomingQty = CType(e.Item.FindControl("litIncomingQty"), Literal)
             IncomingValue = CType(e.Item.FindControl("litIncomingValue"), Literal)
             OutgoingQty = CType(e.Item.FindControl("litOutgoingQty"), Literal)
             OutgoingValue = CType(e.Item.FindControl("litOutgoingValue"), Literal)
@@ -478,7 +472,7 @@ ErrHandler:
             ' If a footer literal is missing, the failing assignment is skipped and the rest still
             ' run.
             On Error Resume Next
-            IncomeingQty.Text = IncomingQty
+            IncomingQty.Text = Me.IncomingQty
             IncomingValue.Text = Format(Me.IncomingValue, "#,##0.00")
             OutgoingQty.Text = Me.OutgoingQty
             OutgoingValue.Text = Format(Me.OutgoingValue, "#,##0.00")
@@ -486,8 +480,8 @@ ErrHandler:
             BalanceValue.Text = Format(Me.BalanceValue, "#,##0.00")
 
             ' A footer cell turns red only when both its quantity and its value are negative.
-            If NZDbl(IncomeingQty.Text, 0) < 0 And NZDbl(IncomingValue.Text, 0) < 0 Then
-                IncomeingQty.Text = "<span style='color:red;'>" & IncomeingQty.Text & "</span>"
+            If NZDbl(IncomingQty.Text, 0) < 0 And NZDbl(IncomingValue.Text, 0) < 0 Then
+                IncomingQty.Text = "<span style='color:red;'>" & IncomingQty.Text & "</span>"
                 IncomingValue.Text = "<span style='color:red;'>" & IncomingValue.Text & "</span>"
             End If
 
@@ -524,7 +518,7 @@ ErrHandler:
         Dim ParentSKU As String = ""
         Dim dt As DataTable = Nothing
 
-        Dim dataItem As GridDataItem = CType(e.DetailTableView.ParentItem, GridDataItem)
+        Dim dataItem As GridDataItem = e.DetailTableView.ParentItem
         ParentLineNo = NZInt(dataItem.GetDataKeyValue("ParentLineNo"), 0)
         ParentSKU = NZStr(dataItem.GetDataKeyValue("ParentSKU"), "")
 
@@ -565,7 +559,7 @@ ErrHandler:
                     "INNER JOIN tblINVMovementMaster mm " & _
                     "ON md.MovementID = mm.MovementID " & _
                     "WHERE mm.MovementID = " & SQLQuotes(ViewState("MovementID"), DBType.DBStringN) & " " & _
-                    "AND (md.Line_No = " & NZInt(intParentLine, 0) & " OR (md.Line_No = @p0 AND md.SKU = @p1))"
+                    "AND (md.Line_No = " & intParentLine & " OR (md.Line_No = @p0 AND md.SKU = @p1))"
                 ExecSQLNonQuery(SQL, 240, False, "", {NZInt(dataItem.GetDataKeyValue("ParentLineNo"), 0), NZStr(dataItem.GetDataKeyValue("ParentSKU"), "")})
 
                 LoadItemList(CStr(ViewState("MovementID")))
@@ -597,7 +591,6 @@ ErrHandler:
     Private Sub iactbItemMaster_OnChange(ByVal Sender As System.Object, ByVal E As System.EventArgs) Handles iactbItemMaster.OnChange
         Dim SQL As String = ""
         Dim strValue As String = ""
-        Dim Size As Double = 0
 
         SQL = "SELECT UOM FROM tblINVItemMaster WHERE SKU = " & SQLQuotes(iactbItemMaster.SKU, DBType.DBStringN)
         strValue = Replace(NZStr(ExecSQLScalar(SQL), ""), "ml", "")
@@ -618,7 +611,6 @@ ErrHandler:
         Dim SQLChild As String = ""
         Dim SQLType As String = ""
         Dim Type As String = ""
-        Dim Result As String = ""
 
         SQL = "UPDATE tblINVMovementMaster " & _
             "SET Status = 'C' " & _
@@ -626,7 +618,7 @@ ErrHandler:
         FileLog2("ItemMovementLite.SqlMaster: " & SQL, 5)
 
         ' The details are only touched when the master row was actually updated.
-        If NZInt(ExecSQLNonQuery(SQL)) > 0 Then
+        If ExecSQLNonQuery(SQL) > 0 Then
 
             SQLType = "SELECT Type FROM tblINVMovementMaster " & _
                 "WHERE MovementID = " & SQLQuotes(ViewState("MovementID"), DBType.DBStringN)
@@ -653,7 +645,7 @@ ErrHandler:
                     FileLog2("ItemMovementLite.SqlChild-I: " & SQLChild, 5)
             End Select
 
-            If NZInt(ExecSQLNonQuery(SQLChild)) = 0 Then
+            If ExecSQLNonQuery(SQLChild) = 0 Then
                 lblError.Text &= "<li>Unable to update movement details!</li>"
             End If
 
@@ -697,16 +689,11 @@ ErrHandler:
     End Sub
 
     Private Sub ReorderColumns()
-        Dim ParentCol As GridColumn = Nothing
+        Dim ActionCol As GridColumn = Nothing
         Dim f As GridColumn
 
         Dim arrGcol() As GridColumn
         Dim arrGCol2() As GridColumn
-
-        Dim DetailCol As GridColumn = Nothing
-        Dim DetailCol2 As GridColumn = Nothing
-        Dim DetailColortm As GridColumn = Nothing
-        Dim DetailColortm2 As GridColumn = Nothing
 
         arrGcol = dgMoveList.MasterTableView.AutoGeneratedColumns
         Dim IncomingCol As GridColumn = dgMoveList.MasterTableView.Columns.FindByUniqueName("Incoming")
@@ -740,10 +727,10 @@ ErrHandler:
         dgMoveList.Rebind()
 
         arrGCol2 = dgItemList.MasterTableView.AutoGeneratedColumns
-        ParentCol = dgItemList.MasterTableView.Columns.FindByUniqueName("Action")
+        ActionCol = dgItemList.MasterTableView.Columns.FindByUniqueName("Action")
 
-        If ParentCol IsNot Nothing Then
-            ParentCol.OrderIndex += arrGCol2.Length + 1
+        If ActionCol IsNot Nothing Then
+            ActionCol.OrderIndex += arrGCol2.Length + 1
         End If
 
         For Each f In arrGCol2
@@ -768,8 +755,6 @@ ErrHandler:
 
     Private Sub BindControls()
         On Error GoTo ErrHandler
-
-        Dim SQL As String = ""
 
         'Bind Sales Type
         irblSalesType.ConnectionString = ConnStr
@@ -854,7 +839,7 @@ ErrHandler:
     ''' True when the SKU is listed as a child in any relationship. No row or an ID of 0 counts as
     ''' false.
     ''' </summary>
-    Private Function IsAlareadyChild(ByVal SKU As String) As Boolean
+    Private Function IsAlreadyChild(ByVal SKU As String) As Boolean
         Dim SQL As String = ""
 
         SQL = "SELECT DISTINCT ID FROM tblINVItemRelationship " & _

@@ -117,23 +117,23 @@ Partial Class ItemMovementOut
         Dim ItemMovementDt As String = ""
         Dim ItemMovementFrom As String = ""
         Dim ItemMovementDest As String = ""
-        Dim ItemMgmtSID As String = ""
-        Dim ItemServiceSID As String
+        Dim DeliveryRoleID As String = ""
+        Dim Ref3 As String
         Dim ItemMovementType As String = ""
         Dim Status As String = ""
-        Dim VendorMgmtSID As String
-        Dim CustomerMgmtSID As String
-        Dim UserMgmtRID As String
+        Dim SubLocation As String
+        Dim Ref4 As String
+        Dim Ref5 As String
 
         Call GetMovementMaster( _
-            txtMoveID.Text(), ItemMovementDt, ItemMovementFrom, VendorMgmtSID, ItemMovementType, Status, litMoveIDRef.Text, _
-            txtRefID.Text, txtOrderNo.Text, ItemServiceSID, CustomerMgmtSID, UserMgmtRID, txtRemarks.Text(), ItemMgmtSID, _
+            txtMoveID.Text(), ItemMovementDt, ItemMovementFrom, SubLocation, ItemMovementType, Status, litMoveIDRef.Text, _
+            txtRefID.Text, txtOrderNo.Text, Ref3, Ref4, Ref5, txtRemarks.Text(), DeliveryRoleID, _
             txtAddress.Text(), Nothing, lblError.Text())
 
         txtDate.xDate = NZDate(ItemMovementDt, Date.MinValue)
         AssignDDLValue(ItemMovementFrom, ddlLocation, False, "", -1, True)
         AssignDDLValue(Status, ddlStatus, False, "", -1, True)
-        txtRoleID.RoleID = NZInt(ItemMgmtSID, 0)
+        txtRoleID.RoleID = NZInt(DeliveryRoleID, 0)
         Call GetMovementDetails(txtMoveID.Text(), dtItems, lblError.Text())
 
         LoadDataDG()
@@ -251,13 +251,13 @@ Partial Class ItemMovementOut
                 Call GetNextMovementID( _
                     ddlType.SelectedValue, txtMoveID.Text(), litMoveIDRef.Text())
             ElseIf Not txtMoveID.ReadOnly Then
-                Dim RetVal As String
+                Dim PromisedMoveIDRef As String
                 Dim PromisedMoveID As String
                 PromisedMoveID = String.Empty
-                RetVal = String.Empty
+                PromisedMoveIDRef = String.Empty
                 ' Fetch the next ID for the type to see whether the existing ID follows the
                 ' current numbering.
-                Call GetNextMovementID(ddlType.SelectedValue, PromisedMoveID, RetVal)
+                Call GetNextMovementID(ddlType.SelectedValue, PromisedMoveID, PromisedMoveIDRef)
 
                 If txtMoveID.Text <> PromisedMoveID Then
                     ' Checking the last three characters keeps the suffix from being added twice.
@@ -277,14 +277,14 @@ Partial Class ItemMovementOut
                 End If
             End If
 
-            Dim Q As Double
-            Dim PromisedStatus As String
+            Dim Qty As Double
+            Dim Remarks As String
             Dim dgItem As DataGridItem
-            Dim Q2 As Double
-            Dim PromisedStatus2 As String
+            Dim Qty2 As Double
+            Dim Remarks2 As String
             Dim dgItem2 As DataGridItem
-            Dim Q3 As Double
-            Dim PromisedStatus3 As String
+            Dim Qty3 As Double
+            Dim Remarks3 As String
             Dim dgItem3 As DataGridItem
             ' A loaded movement keeps its ID: its header is updated and its lines are written afresh.
             Dim bUpdated As Boolean
@@ -310,12 +310,12 @@ Partial Class ItemMovementOut
                         ' Quantity and remarks are read from the grid text boxes, so edits made in
                         ' the grid are saved. Each line is keyed by its row's data key.
                         For Each dgItem In dgItems.Items
-                            Q = NZDbl(CType(dgItem.FindControl("txtDgQty"), TextBox).Text(), 0)
-                            PromisedStatus = NZStr(CType(dgItem.FindControl("txtDgRemarks"), TextBox).Text(), "")
+                            Qty = NZDbl(CType(dgItem.FindControl("txtDgQty"), TextBox).Text(), 0)
+                            Remarks = NZStr(CType(dgItem.FindControl("txtDgRemarks"), TextBox).Text(), "")
                             ' Outgoing quantities are stored negative, so 5 is saved as -5.
                             ' Incoming and transfer quantities are passed positive.
                             Call CreateMovementDetails( _
-                                txtMoveID.Text(), dgItems.DataKeys(dgItem.ItemIndex()), Q * -1, PromisedStatus, _
+                                txtMoveID.Text(), dgItems.DataKeys(dgItem.ItemIndex()), Qty * -1, Remarks, _
                                 , lblError.Text())
                         Next
                     End If
@@ -325,10 +325,10 @@ Partial Class ItemMovementOut
                         ddlType.SelectedValue, ddlStatus.SelectedValue, , txtRefID.Text(), txtOrderNo.Text(), , , , _
                         txtRemarks.Text(), , , , ddlType.SelectedValue, lblError.Text()) > 0) Then
                         For Each dgItem2 In dgItems.Items
-                            Q2 = NZDbl(CType(dgItem2.FindControl("txtDgQty"), TextBox).Text(), 0)
-                            PromisedStatus2 = NZStr(CType(dgItem2.FindControl("txtDgRemarks"), TextBox).Text(), "")
+                            Qty2 = NZDbl(CType(dgItem2.FindControl("txtDgQty"), TextBox).Text(), 0)
+                            Remarks2 = NZStr(CType(dgItem2.FindControl("txtDgRemarks"), TextBox).Text(), "")
                             Call CreateMovementDetails( _
-                                txtMoveID.Text, dgItems.DataKeys(dgItem2.ItemIndex), Q2, PromisedStatus2, _
+                                txtMoveID.Text, dgItems.DataKeys(dgItem2.ItemIndex), Qty2, Remarks2, _
                                 , lblError.Text())
                         Next
                     End If
@@ -340,10 +340,10 @@ Partial Class ItemMovementOut
                     If If(txtMoveID.ReadOnly, bUpdated, CreateMovementMasterDoubleEntry( _
                         txtMoveID.Text(), litMoveIDRef.Text, txtDate.xDate(), ddlLocation.SelectedValue(), "", ddlDestLocation.SelectedValue(), "", ddlStatus.SelectedValue(), , , , , , txtRemarks.Text(), ddlType.SelectedValue(), lblError.Text()) > 0) Then
                         For Each dgItem3 In dgItems.Items
-                            Q3 = NZDbl(CType(dgItem3.FindControl("txtDgQty"), TextBox).Text(), 0)
-                            PromisedStatus3 = NZStr(CType(dgItem3.FindControl("txtDgRemarks"), TextBox).Text(), "")
+                            Qty3 = NZDbl(CType(dgItem3.FindControl("txtDgQty"), TextBox).Text(), 0)
+                            Remarks3 = NZStr(CType(dgItem3.FindControl("txtDgRemarks"), TextBox).Text(), "")
                             Call CreateMovementDetailsDoubleEntry( _
-                                txtMoveID.Text(), litMoveIDRef.Text(), dgItems.DataKeys(dgItem3.ItemIndex), Q3, PromisedStatus3, , lblError.Text())
+                                txtMoveID.Text(), litMoveIDRef.Text(), dgItems.DataKeys(dgItem3.ItemIndex), Qty3, Remarks3, , lblError.Text())
                         Next
                     End If
             End Select
@@ -359,9 +359,7 @@ Partial Class ItemMovementOut
     ''' Returns True for every input, so every save goes ahead.
     ''' </summary>
     Private Function DataOK() As Boolean
-        Dim Retval As Boolean = True
-
-        Return Retval
+        Return True
     End Function
 
     Private Sub ddlType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddlType.SelectedIndexChanged

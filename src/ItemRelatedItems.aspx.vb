@@ -33,18 +33,18 @@ Public Class ItemRelatedItems
         On Error GoTo ErrorHandler
 
         Dim SqlRel As String = ""
-        Dim drs As DataTable = Nothing
+        Dim dt As DataTable = Nothing
         SqlRel = "SELECT RelID, ParentSKU, ParentDesc, ParentQty, PUOM, ChildSKU, ChildDesc, ChildQty, CUOM, Type, Status FROM vwINVItemRelationship WHERE ParentSKu = " & _
         modData.SQLQuotes(Request.QueryString("SKU"), modData.DBType.DBStringN) & " OR ChildSKU = " & _
         modData.SQLQuotes(Request.QueryString("SKU"), modData.DBType.DBStringN)
 
         iInvMgmt.FileLog2("ItemRelatedItems.SqlRel: " & SqlRel, 5)
 
-        modData.ExecSQLDR(SqlRel, drs)
+        modData.ExecSQLDR(SqlRel, dt)
 
         ' The result table is kept in ViewState so NeedDataSource can rebind on postbacks without
         ' querying again.
-        ViewState("RelatedItems") = drs
+        ViewState("RelatedItems") = dt
 
         If Not ViewState("RelatedItems") Is Nothing Then
             dgRelatedItems.DataSource = ViewState("RelatedItems")
@@ -125,10 +125,9 @@ ErrorHandler:
     Private Function AddItem() As Integer
         On Error GoTo ErrorHandler
 
-        Dim sErr As String = ""
         Dim sqlnew As String = ""
         Dim sql As String = ""
-        Dim dblQty As Double = 0
+        Dim dblParentQty As Double = 0
         Dim dblChildQty As Double = 0
 
         If Not DataOk() Then
@@ -137,7 +136,7 @@ ErrorHandler:
 
             ' Every character except digits, minus and dot is stripped, so "1,250 ea" becomes
             ' "1250" and "$-3.5" becomes "-3.5".
-            dblQty = modData.NZDbl(Regex.Replace(txtParentQty.Text, "[^-.0-9]", ""), 0)
+            dblParentQty = modData.NZDbl(Regex.Replace(txtParentQty.Text, "[^-.0-9]", ""), 0)
             dblChildQty = modData.NZDbl(Regex.Replace(txtChildQty.Text, "[^-.0-9]", ""), 0)
 
             ' Looks for an existing link of the same type in the opposite direction, with the
@@ -152,7 +151,7 @@ ErrorHandler:
 
             ' The page's SKU is always the parent and the picked item always the child.
             sqlnew = "INSERT INTO tblINVItemRelationship(ParentSKU, ParentQty, ChildSKU, ChildQty, Type, ActiveBit) VALUES(" & _
-            modData.SQLQuotes(Request.QueryString("SKU"), modData.DBType.DBStringN) & ", " & dblQty & ", " & modData.SQLQuotes(iactbRelatedItem.SKU, modData.DBType.DBStringN) & _
+            modData.SQLQuotes(Request.QueryString("SKU"), modData.DBType.DBStringN) & ", " & dblParentQty & ", " & modData.SQLQuotes(iactbRelatedItem.SKU, modData.DBType.DBStringN) & _
             ", " & dblChildQty & ", " & modData.SQLQuotes(iddlRelType.SelectedItem.Value, modData.DBType.DBStringN) & ", " & _
             modData.SQLQuotes(CBool(iddlIsActive.SelectedItem.Value), modData.DBType.DBStringN) & ")"
 

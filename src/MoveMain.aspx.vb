@@ -22,7 +22,7 @@ Public Class MoveMain
 
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        CType(txtDate, PeterBlum.PetersDatePackage.BaseDateTextBox).xDateTimeFormatInfo = DTFI
+        txtDate.xDateTimeFormatInfo = DTFI
         lblError.Text = ""
 
         If Not IsPostBack Then
@@ -207,7 +207,6 @@ Public Class MoveMain
     End Sub
 
     Private Function DataOK() As Boolean
-        Dim bOK As Boolean = True
-        Return bOK
+        Return True
     End Function
 End Class

@@ -19,19 +19,19 @@ Public Class MovementImport
     End Sub
 
     Private Sub ImportMovement(Optional ByRef strerror As String = "")
-        Dim lo_Filename As String
+        Dim strExtension As String
         Dim infilename As String
         infilename = ""
-        lo_Filename = ""
+        strExtension = ""
 
         infilename = Me.McHtmlInputMovement.PostedFile.FileName
         ' Len returns 0 for Nothing too, so an empty name skips this.
         If Len(infilename) > 0 Then
             ' The extension keeps its dot: "stock.csv" gives ".csv"; a name without one gives "".
-            lo_Filename = Path.GetExtension(infilename)
+            strExtension = Path.GetExtension(infilename)
             ' The client-supplied name and extension are HTML-encoded because Label text is
             ' rendered unescaped.
-            lblInfo.Text = "<li>infilename: " & Server.HtmlEncode(infilename) & ">extension: " & Server.HtmlEncode(lo_Filename) & "</li>"
+            lblInfo.Text = "<li>infilename: " & Server.HtmlEncode(infilename) & ">extension: " & Server.HtmlEncode(strExtension) & "</li>"
         End If
     End Sub
 

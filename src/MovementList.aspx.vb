@@ -25,8 +25,8 @@ Public Class MovementList
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblError.Text = ""
 
-        txtMinDate.xDateTimeFormatInfo = CType(DTFI, DateTimeFormatInfo)
-        txtMaxDate.xDateTimeFormatInfo = CType(DTFI, DateTimeFormatInfo)
+        txtMinDate.xDateTimeFormatInfo = DTFI
+        txtMaxDate.xDateTimeFormatInfo = DTFI
         'Putting user code to initialize the page here
         If Not IsPostBack Then
             ddlType.ConnectionString = ConnStr

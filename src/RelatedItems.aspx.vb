@@ -205,16 +205,16 @@ Public Class RelatedItems
     ''' empty or unreadable.
     ''' </summary>
     Private Sub dgChildItems_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles dgChildItems.ItemCommand
-        Dim iResult As Integer, sKey As String = String.Empty,
-            iParentID As Integer
+        Dim iResult As Integer,
+            iRelID As Integer
 
         Try
 
             Select Case e.CommandName
                 Case "DeleteCmd"
 
-                    iParentID = NZInt(e.CommandArgument, 0)
-                    iResult = iInvMgmt2.DeleteRelationship(iParentID, lblError.Text)
+                    iRelID = NZInt(e.CommandArgument, 0)
+                    iResult = iInvMgmt2.DeleteRelationship(iRelID, lblError.Text)
 
                     ' On success, the page reloads itself with a plain GET so both grids are
                     ' re-queried. On failure, the error stays in lblError and is logged.
@@ -253,16 +253,16 @@ Public Class RelatedItems
     End Sub
 
     Private Sub dgParentItems_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles dgParentItems.ItemCommand
-        Dim iResult As Integer, sKey As String = String.Empty,
-            iParentID As Integer
+        Dim iResult As Integer,
+            iRelID As Integer
 
         Try
 
             Select Case e.CommandName
                 Case "DeleteCmd"
 
-                    iParentID = NZInt(e.CommandArgument, 0)
-                    iResult = iInvMgmt2.DeleteRelationship(iParentID, lblError.Text)
+                    iRelID = NZInt(e.CommandArgument, 0)
+                    iResult = iInvMgmt2.DeleteRelationship(iRelID, lblError.Text)
 
                     If iResult > 0 Then
                         ClientScript.RegisterStartupScript(Me.GetType(), "deleted", "<script type='text/javascript'>window.location = window.location;</script>")

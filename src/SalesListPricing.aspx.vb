@@ -296,8 +296,7 @@ Partial Public Class SalesListPricing
         Dim intSLNo As Integer = CInt(Right(DirectCast(sender, Button).ID, 1))
         Dim txtMU As TextBox = DirectCast(Page.FindControl("txtMU" & intSLNo), TextBox)
         Dim strSQL As String = String.Empty
-        Dim strSQL2 As String = String.Empty
-        Dim strRtn As String = String.Empty
+        Dim strWhere As String = String.Empty
         Dim intSLID As Integer = 0, decMU As Decimal = 0, intAffectedRowCount As Integer = 0
         Try
 
@@ -310,19 +309,19 @@ Partial Public Class SalesListPricing
 
                 ' Reuses the filter from the last generate. The markup therefore applies to every
                 ' filtered item on all pages, not just the rows shown.
-                strSQL2 = IIf(Len(ViewState("strWhere")) > 0, " WHERE " & ViewState("strWhere"), "")
+                strWhere = IIf(Len(ViewState("strWhere")) > 0, " WHERE " & ViewState("strWhere"), "")
                 ' The first statement reprices items that already have a row on the list. The
                 ' second inserts rows for filtered items that have none. Only UnitPrice is set, so
                 ' existing discounts are left as they were.
                 strSQL = "UPDATE tblINVSalesListDetails" &
                         " SET UnitPrice = IM.LastCost * " & decMU &
                         " FROM tblINVSalesListDetails SLD INNER JOIN tblINVItemMaster IM ON SLD.SKU = IM.SKU AND SLD.SLID = " & intSLID &
-                        strSQL2 & ";" &
+                        strWhere & ";" &
                         "INSERT INTO tblINVSalesListDetails" &
                                 " (SLID, SKU, UOM, UnitPrice)" &
                         " SELECT " & intSLID & ", IM.SKU, IM.UOM, IM.LastCost * " & decMU &
                         " FROM tblINVItemMaster IM LEFT OUTER JOIN tblINVSalesListDetails SLD ON IM.SKU = SLD.SKU AND SLD.SLID = " & intSLID &
-                        strSQL2 & IIf(Len(strSQL2) > 0, " AND ", " WHERE ") & "SLD.SKU IS NULL;"
+                        strWhere & IIf(Len(strWhere) > 0, " AND ", " WHERE ") & "SLD.SKU IS NULL;"
 
                 intAffectedRowCount = ExecSQLNonQuery(strSQL, 240, False, "")
                 If intAffectedRowCount > 0 Then
@@ -331,7 +330,7 @@ Partial Public Class SalesListPricing
                     If intSLID = DefaultSalesListID Then
                         strSQL = "UPDATE tblINVItemMaster" &
                                 " SET RRP = SLD.UnitPrice" &
-                                " FROM tblINVItemMaster IM INNER JOIN tblINVSalesListDetails SLD ON IM.SKU = SLD.SKU AND SLD.SLID = " & intSLID & strSQL2
+                                " FROM tblINVItemMaster IM INNER JOIN tblINVSalesListDetails SLD ON IM.SKU = SLD.SKU AND SLD.SLID = " & intSLID & strWhere
                         ExecSQLNonQuery(strSQL, 240, False, "")
                     End If
                     txtMU.Text = ""
@@ -354,8 +353,8 @@ Partial Public Class SalesListPricing
     Private Function SaveData() As Boolean
         Dim strDA As String, strDP As String
         Dim intID As Integer, strOldUP As String, strOldDA As String, strOldDP As String, strUOM As String
-        Dim intUpdateCount As Integer = 0, intFailCount As Integer = 0, intLoopMax As Integer = 1
-        Dim strUP As String, strErrMsg As String = String.Empty, blnAllSaved As Boolean = True
+        Dim intUpdateCount As Integer = 0, intAttemptCount As Integer = 0, intLoopMax As Integer = 1
+        Dim strUP As String, blnAllSaved As Boolean = True
         ' Works because btnGenerate_Click packs lists to the left. A list in slot 3 implies slots
         ' 1 and 2 are filled.
         If ViewState("SL3") <> 0 Then
@@ -384,7 +383,7 @@ Partial Public Class SalesListPricing
                         ' so "10" against "10.00" counts as a change.
                         If strUP = "" And strOldUP <> "" Then
                             ' Counts every attempted write, so the alert reads saved/attempted.
-                            intFailCount += 1
+                            intAttemptCount += 1
                             Dim intDelRtn As Integer = DeleteSalesListDetails(intID, strSKU, lblError.Text)
                             If intDelRtn = 0 Then
                                 blnAllSaved = False
@@ -392,15 +391,15 @@ Partial Public Class SalesListPricing
                                 intUpdateCount += 1
                             End If
                         ElseIf strOldUP = "" And strUP <> "" Then
-                            intFailCount += 1
-                            Dim intDelRtn As Integer = CreateSalesListDetails(intID, strSKU, strUOM, strUP, strDA, strDP, lblError.Text)
-                            If intDelRtn = 0 Then
+                            intAttemptCount += 1
+                            Dim intCreateRtn As Integer = CreateSalesListDetails(intID, strSKU, strUOM, strUP, strDA, strDP, lblError.Text)
+                            If intCreateRtn = 0 Then
                                 blnAllSaved = False
                             Else
                                 intUpdateCount += 1
                             End If
                         ElseIf strUP <> strOldUP Or strDA <> strOldDA Or strDP <> strOldDP Then
-                            intFailCount += 1
+                            intAttemptCount += 1
                             Dim intUpdtRtn As Integer = UpdateSalesListDetails(intID, strSKU, strUOM, strUP, strDA, strDP, lblError.Text, True, Nothing, Nothing)
                             If intUpdtRtn = 0 Then
                                 blnAllSaved = False
@@ -418,10 +417,10 @@ Partial Public Class SalesListPricing
             If blnAllSaved Then
                 JSAlert(Page, "Sales List Pricing update successfully (" & intUpdateCount & " records updated).")
             Else
-                JSAlert(Page, "Error updating Sales List Pricing (" & intUpdateCount & "/" & intFailCount & " records updated).")
+                JSAlert(Page, "Error updating Sales List Pricing (" & intUpdateCount & "/" & intAttemptCount & " records updated).")
             End If
-        ElseIf intFailCount > 0 Then
-            JSAlert(Page, "Error updating Sales List Pricing (" & intUpdateCount & "/" & intFailCount & " records updated).")
+        ElseIf intAttemptCount > 0 Then
+            JSAlert(Page, "Error updating Sales List Pricing (" & intUpdateCount & "/" & intAttemptCount & " records updated).")
         Else
             JSAlert(Page, "No changes detected. No record updated.")
         End If

@@ -172,11 +172,11 @@ Public Class SalesLists
         If strCmd = "SHIFTDOWN" Then
             ' CommandArgument carries the row's priority and the DataKey its SLID. ShiftDown lowers
             ' the priority number by one (the row moves up the list); ShiftUp raises it by one.
-            Dim SLForID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
-            ShiftPriorityDown(NZInt(e.CommandArgument, 0) - 1, SLForID, Nothing)
+            Dim strSLID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
+            ShiftPriorityDown(NZInt(e.CommandArgument, 0) - 1, strSLID, Nothing)
         ElseIf strCmd = "SHIFTUP" Then
-            Dim SLForID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
-            ShiftPriorityUp(NZInt(e.CommandArgument, 0) + 1, SLForID, Nothing)
+            Dim strSLID As String = CStr(dgSalesLists.DataKeys(e.Item.ItemIndex))
+            ShiftPriorityUp(NZInt(e.CommandArgument, 0) + 1, strSLID, Nothing)
         End If
         ' Rebinds only the grid so the user stays on the current page and sees the new order.
         LoadData(DGPaging2.Paging.RegenGridOnly)	' Rebind Data to the DataGrid

@@ -37,7 +37,7 @@ Public Class Search
         Dim tp As String
         Dim bp As String
 
-        Dim myVar As String
+        Dim strKey As String
 
         ' Only local addresses are taken from the request. Otherwise the existing src attribute is
         ' kept.
@@ -61,19 +61,19 @@ Public Class Search
         frmBottom.Attributes("src") += "&tp=" + Server.UrlEncode(tp)
 
         'For next variables only
-        For Each myVar In Request.QueryString.Keys
-            Select Case myVar
+        For Each strKey In Request.QueryString.Keys
+            Select Case strKey
                 Case "bp"
                     'do nothing
                 Case "tp"
                     'do nothing
                 Case Else
-                    frmTop.Attributes("src") += "&" & myVar & "=" _
-                                + Server.UrlEncode(Request.QueryString.Item(myVar))
-                    frmBottom.Attributes("src") += "&" & myVar & "=" _
-                        + Server.UrlEncode(Request.QueryString.Item(myVar))
+                    frmTop.Attributes("src") += "&" & strKey & "=" _
+                                + Server.UrlEncode(Request.QueryString.Item(strKey))
+                    frmBottom.Attributes("src") += "&" & strKey & "=" _
+                        + Server.UrlEncode(Request.QueryString.Item(strKey))
             End Select
-        Next myVar
+        Next strKey
 
         ' Every parameter was added with a leading "&", so the first one becomes "?" unless the
         ' address has its own query. For example, "Top.aspx&bp=B.aspx&x=1" becomes

@@ -72,10 +72,8 @@ Public Class UploadMovement
 
         Dim FilePath As String = String.Empty
         Dim FExt As String = String.Empty
-        Dim StrError As String = String.Empty
 
         Dim Cnxn As SqlConnection = Nothing
-        Dim Cmmd As SqlCommand = Nothing
 
         '----- Check invalid movement id.
         IF Len(MovementID) = 0 Then
@@ -132,7 +130,7 @@ Public Class UploadMovement
         Dim oledbAdapter As OleDbDataAdapter = Nothing
         Dim SqlStat As String = ""
         Dim SqlInsert As String = ""
-        Dim sqlCreate As String = ""
+        Dim SqlSelect As String = ""
         Dim strConnection As String = ""
         Dim curRow As Integer = 0
         Dim ThisWorksheet As String = ""
@@ -174,8 +172,8 @@ Public Class UploadMovement
 
                         'Don't look at non data sheets
                         If ThisWorksheet.EndsWith("$") Or ThisWorksheet.EndsWith("$'") Then
-                            sqlCreate = "SELECT * FROM [" & ThisWorksheet & "]"
-                            cmd = New OleDbCommand(sqlCreate, Cnxn)
+                            SqlSelect = "SELECT * FROM [" & ThisWorksheet & "]"
+                            cmd = New OleDbCommand(SqlSelect, Cnxn)
                             oledbAdapter = New OleDbDataAdapter(cmd)
                             SheetCount += 1
                             oledbAdapter.Fill(ds, "Tbl" & SheetCount)
@@ -312,11 +310,8 @@ Public Class UploadMovement
 
     PRIVATE SUB DoImportMovement2()
 
-        Dim drImport As DataTable = Nothing
-        Dim DBParam() As SqlClient.SqlParameter = Nothing
-        Dim StrError As String = ""
+        Dim dtImport As DataTable = Nothing
         Dim StrLoad As String = String.Empty
-        Dim SPROC As String = ""
         Dim DR As DataRow
 
         Try
@@ -324,13 +319,13 @@ Public Class UploadMovement
             StrLoad = "SELECT RowNo, SKU, RefID, Qty, Remarks, ImportRemarks FROM tblINVTempMovementImport WHERE LEN(ISNULL(ImportRemarks, '')) = 0 AND RefID = @p0"
 
 
-            IF ExecSQLDR(StrLoad, drImport, 240, False, "", {MovementID}) > 0 Then
+            IF ExecSQLDR(StrLoad, dtImport, 240, False, "", {MovementID}) > 0 Then
 
                 StrLoad = "UPDATE tblINVLookup SET [Description] = 'Importing' WHERE LookupCat = 'ImportStatus' AND LookupKey = @p0 IF @@ROWCOUNT = 0 INSERT INTO tblINVLookup(LookupCat, LookupKey, [Description], DispOrder) VALUES('ImportStatus', @p0, 'Importing', 0)"
 
                 ExecSQLNonQuery(StrLoad, 240, False, "", {MovementID})
 
-                FOR EACH DR IN drImport.Rows
+                FOR EACH DR IN dtImport.Rows
 
                     'V1.2 we add some more fields in as we are using the same one for load and unload
                     'V1.2 IF we pass 0 into move log ID it will create a new move log ID in the proc
@@ -417,7 +412,7 @@ Public Class UploadMovement
     PROTECTED SUB lbnDownload_Click(sender As Object, e As EventArgs) Handles lbnDownload.Click
 
         Dim SqlStat As String = String.Empty
-        Dim drLoc As DataTable = Nothing
+        Dim dtLoc As DataTable = Nothing
         Dim LocationID As Integer = 0
 
         Try
@@ -429,8 +424,8 @@ Public Class UploadMovement
             IF LocationID > 0 Then
                 SqlStat = "EXECUTE spINV_GetBalanceAtLocation " & SQLQuotes(LocationID, DBType.DBNumeric) & ", ''"
 
-                IF ExecSQLDR(SqlStat, drLoc, 240, False, "") > 0 Then
-                    modExport.SendHTML(drLoc, "StockInHand.xls")
+                IF ExecSQLDR(SqlStat, dtLoc, 240, False, "") > 0 Then
+                    modExport.SendHTML(dtLoc, "StockInHand.xls")
                 End If
             End If
 
