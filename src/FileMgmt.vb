@@ -109,22 +109,22 @@ err_cUpload:
             Try
                 System.Web.HttpContext.Current.Response.ClearContent()
                 System.Web.HttpContext.Current.Response.BufferOutput = False
-                Dim [ctype] As String
+                Dim strContentType As String
                 Select Case UCase(Mid(FileExt, 2))
-                    Case "ZIP" : [ctype] = "application/x-zip-compressed"
-                    Case "PDF" : [ctype] = "application/pdf"
-                    Case "GIF" : [ctype] = "image/gif"
-                    Case "JPG", "JPEG" : [ctype] = "image/jpeg"
-                    Case "HTM", "HTML" : [ctype] = "text/html"
-                    Case "DOC" : [ctype] = "application/msword"
-                    Case "TXT" : [ctype] = "text/plain"
-                    Case "BMP" : [ctype] = "image/bmp"
-                    Case "TIF", "TIFF" : [ctype] = "image/tiff"
-                    Case "XLS" : [ctype] = "application/vnd.ms-excel"
-                    Case Else : [ctype] = "application/octet-stream"
+                    Case "ZIP" : strContentType = "application/x-zip-compressed"
+                    Case "PDF" : strContentType = "application/pdf"
+                    Case "GIF" : strContentType = "image/gif"
+                    Case "JPG", "JPEG" : strContentType = "image/jpeg"
+                    Case "HTM", "HTML" : strContentType = "text/html"
+                    Case "DOC" : strContentType = "application/msword"
+                    Case "TXT" : strContentType = "text/plain"
+                    Case "BMP" : strContentType = "image/bmp"
+                    Case "TIF", "TIFF" : strContentType = "image/tiff"
+                    Case "XLS" : strContentType = "application/vnd.ms-excel"
+                    Case Else : strContentType = "application/octet-stream"
 
                 End Select
-                System.Web.HttpContext.Current.Response.ContentType = [ctype]
+                System.Web.HttpContext.Current.Response.ContentType = strContentType
                 If inline Then
                     System.Web.HttpContext.Current.Response.AddHeader("Content-Disposition", "inline; filename*=UTF-8''" & Uri.EscapeDataString(FileName))
                 Else

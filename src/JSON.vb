@@ -16,14 +16,6 @@ Public Class JSON
         Dim jsonReader As New JsonFx.Json.JsonReader
         Obj = jsonReader.Read(context.Request.Form("data"))
 
-        Dim Sql As String
-        Dim rowsAffected As Integer
-
-        Dim strSQLWhere As String = String.Empty
-        Dim strSQLOrder As String = String.Empty
-
-        rowsAffected = 0
-
         ' Action is read from the request params, not from the JSON body. An Action not listed
         ' here sends no response.
         Select Case context.Request.Params("Action")
@@ -75,14 +67,12 @@ ErrorHandler:
 
         If Data.Rows.Count > 0 Then
             Dim drRow As DataRow
-            Dim iIndx As Integer
 
             Data.Columns.Add("FullPath")
             For Each drRow In Data.Rows
                 ' Any "~" in the URL routes it through VirtualPathUtility.ToAbsolute. Other URLs
                 ' are used as stored.
-                iIndx = InStr(drRow("Url").ToString, "~")
-                If iIndx > 0 Then
+                If InStr(drRow("Url").ToString, "~") > 0 Then
                     ' The separator depends on whether the URL already has a query. For example,
                     ' "Detail.aspx?x=1" gives "Detail.aspx?x=1&SKU=A1", and "Detail.aspx" gives
                     ' "Detail.aspx?SKU=A1".
@@ -133,12 +123,10 @@ ErrorHandler:
 
         If Data.Rows.Count > 0 Then
             Dim drRow As DataRow
-            Dim iIndx As Integer
 
             Data.Columns.Add("FullPath")
             For Each drRow In Data.Rows
-                iIndx = InStr(drRow("Url").ToString, "~")
-                If iIndx > 0 Then
+                If InStr(drRow("Url").ToString, "~") > 0 Then
                     drRow("FullPath") = VirtualPathUtility.ToAbsolute(drRow("Url").ToString) & IIf(InStr(drRow("Url"), "?") > 0, "&MoveID=", "?MoveID=") & NZStr(MoveID)
                 Else
                     drRow("FullPath") = drRow("Url").ToString & IIf(InStr(drRow("Url"), "?") > 0, "&MoveID=", "?MoveID=") & NZStr(MoveID)

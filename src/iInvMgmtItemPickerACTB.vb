@@ -364,12 +364,11 @@ Public Class iInvMgmtItemPickerACTB
     Private Function PopUpQueryString() As String
         EnsureChildControls()
 
-        Dim str As String = "tid=" & TextboxClientID & _
+        Return "tid=" & TextboxClientID & _
                             "&hid=" & HiddenFieldClientID & IIf(AutoPostBack, "&PB=y:" & actb.PBbtn_ClientID, "") & _
                             "&shid=" & IIf(ShowID, 1, 0) & _
                             "&cid=" & CookieID & _
                             "&Desc='+escape(" & actb.Actb_ClientID & ".value)+'"
-        Return str
     End Function
 
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)

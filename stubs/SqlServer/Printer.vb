@@ -256,8 +256,7 @@ Namespace SqlServer
                     Dim j = CType(t, QualifiedJoin)
                     Dim a = TRef(j.FirstTableReference), b = TRef(j.SecondTableReference)
                     If TypeOf j.SecondTableReference Is JoinTableReference Then b = "(" & b & ")"
-                    Dim k = JoinKw(j.QualifiedJoinType)
-                    Return a & k & b & " ON " & Bool(j.SearchCondition)
+                    Return a & JoinKw(j.QualifiedJoinType) & b & " ON " & Bool(j.SearchCondition)
                 Case TypeOf t Is JoinParenthesisTableReference
                     Return "(" & TRef(CType(t, JoinParenthesisTableReference).Join) & ")"
             End Select
